@@ -1,0 +1,3 @@
+Friend Class AddAssessmentQuestionPopup
+
+End Class

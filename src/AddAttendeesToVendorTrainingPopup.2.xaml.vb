@@ -1,0 +1,3 @@
+Friend Class AddAttendeesToVendorTrainingPopup
+
+End Class

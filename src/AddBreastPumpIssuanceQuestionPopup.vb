@@ -1,0 +1,3 @@
+Friend Class AddBreastPumpIssuanceQuestionPopup
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class AddCommunicationTypePopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class AddEditPricingTierPopup
+
+End Class

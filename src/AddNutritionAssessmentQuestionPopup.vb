@@ -1,0 +1,3 @@
+Friend Class AddNutritionAssessmentQuestionPopup
+
+End Class

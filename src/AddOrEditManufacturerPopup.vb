@@ -1,0 +1,3 @@
+Public Class AddOrEditManufacturerPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class AddRevenueExpense
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class AdjunctControlView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

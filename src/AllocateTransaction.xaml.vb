@@ -1,0 +1,3 @@
+Friend Class AllocateTransaction
+
+End Class

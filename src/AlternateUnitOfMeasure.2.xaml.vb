@@ -1,0 +1,3 @@
+Public Class AlternateUnitOfMeasure
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class AppointmentCommunicationControl
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class AppointmentStatistics
+    Inherits Tormevo.Clinic.View.ViewBase
+End Class

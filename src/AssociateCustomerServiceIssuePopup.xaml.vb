@@ -1,0 +1,3 @@
+Public Class AssociateCustomerServiceIssuePopup
+
+End Class

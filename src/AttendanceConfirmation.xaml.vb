@@ -1,0 +1,3 @@
+Friend Class AttendanceConfirmation
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class AttendanceConfirmationView
+    Inherits ViewBase
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Only one declaration of this class may omit Partial.
+''' </summary>
+Public Class AuthorizedStates
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class AutomatedProcessingScheduleList
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class AutomatedProcessingTaskDetail
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class BankDrawDownFundsPopUp
+
+End Class

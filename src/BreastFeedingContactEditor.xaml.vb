@@ -1,0 +1,6 @@
+''' <summary>
+''' No code-behind logic; the markup names this control BreastFeedingContactControl.
+''' </summary>
+Public Class BreastFeedingContactEditor
+
+End Class

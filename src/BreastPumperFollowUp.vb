@@ -1,0 +1,2 @@
+Public Class BreastPumperFollowUp
+End Class

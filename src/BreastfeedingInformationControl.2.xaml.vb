@@ -1,0 +1,3 @@
+Public Class BreastfeedingInformationControl
+
+End Class

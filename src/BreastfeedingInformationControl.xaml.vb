@@ -1,0 +1,8 @@
+Imports System.Windows.Controls
+
+''' <summary>
+'''   Interaction logic for BreastfeedingInformationControl.xaml
+''' </summary>
+Partial Public Class BreastfeedingInformationUserControl
+   Inherits UserControl
+End Class

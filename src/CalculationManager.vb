@@ -1,0 +1,3 @@
+Public Class CalculationManager
+
+End Class

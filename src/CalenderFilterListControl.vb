@@ -1,0 +1,3 @@
+Public Class CalenderFilterListControl
+
+End Class

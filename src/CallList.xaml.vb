@@ -1,0 +1,3 @@
+Public Class CallList
+
+End Class

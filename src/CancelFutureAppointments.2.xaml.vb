@@ -1,0 +1,3 @@
+Public Class CancelFutureAppointments
+
+End Class

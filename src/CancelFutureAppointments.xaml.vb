@@ -1,0 +1,4 @@
+Partial Public Class CancelFutureAppointments
+    Inherits Windows.Controls.UserControl
+
+End Class

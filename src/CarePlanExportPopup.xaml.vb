@@ -1,0 +1,3 @@
+Friend Class CarePlanExportPopup
+
+End Class

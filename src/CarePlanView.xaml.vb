@@ -1,0 +1,4 @@
+Partial Public Class CarePlanView
+    Inherits ViewBase
+
+End Class

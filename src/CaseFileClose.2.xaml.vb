@@ -1,0 +1,3 @@
+Public Class CaseFileClose
+
+End Class

@@ -1,0 +1,8 @@
+Imports System.Windows.Controls
+
+''' <summary>
+'''   Interaction logic for CaseFileClose.xaml
+''' </summary>
+Partial Public Class CaseFileCloseView
+   Inherits ViewBase
+End Class

@@ -1,0 +1,3 @@
+Public Class CaseloadAllocation
+
+End Class

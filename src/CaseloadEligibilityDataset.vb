@@ -1,0 +1,3 @@
+Public Class CaseloadEligibilityDataset
+
+End Class

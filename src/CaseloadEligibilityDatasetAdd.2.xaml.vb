@@ -1,0 +1,3 @@
+Public Class CaseloadEligibilityDatasetAdd
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CaseloadFundAllocation
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CaseloadMonitor
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class CashOutlook
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ChangeRebateContractFormula
+
+End Class

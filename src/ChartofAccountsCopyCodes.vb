@@ -1,0 +1,3 @@
+Public Class ChartofAccountsCopyCodes
+
+End Class

@@ -1,0 +1,2 @@
+Friend Class CheckImagePopup
+End Class

@@ -1,0 +1,3 @@
+Friend Class ClinicMonitoring
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ClinicRoomMaintenance
+
+End Class

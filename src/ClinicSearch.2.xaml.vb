@@ -1,0 +1,3 @@
+Friend Class ClinicSearch
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CloseMonitoringTaskPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CommunicationPopup
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class CompareForecastModel
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CompareHistoricalCaseloadData
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class CompleteFunctionalAreaPopup
+
+End Class

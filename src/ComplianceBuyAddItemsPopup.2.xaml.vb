@@ -1,0 +1,3 @@
+Public Class ComplianceBuyAddItemsPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ConfigRequirementsCYRENOR
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class ConfigureIssuanceFrequency
+    Inherits System.Windows.Controls.UserControl
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CreateAndMaintainManufacturer
+
+End Class

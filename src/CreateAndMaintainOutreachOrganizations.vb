@@ -1,0 +1,3 @@
+Public Class CreateAndMaintainOutreachOrganizations
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CreateCaseFilePopup
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class CustomAppointment
+    Inherits Windows.Controls.UserControl
+
+End Class

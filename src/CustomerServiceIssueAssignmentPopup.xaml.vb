@@ -1,0 +1,3 @@
+Public Class CustomerServiceIssueAssignmentPopup
+
+End Class

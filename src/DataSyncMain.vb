@@ -1,0 +1,3 @@
+Public Class DataSyncMain
+
+End Class

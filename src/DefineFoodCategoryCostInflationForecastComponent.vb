@@ -1,0 +1,3 @@
+Public Class DefineFoodCategoryCostInflationForecastComponent
+
+End Class

@@ -1,0 +1,3 @@
+Public Class DefineForecastComponentRebateContractChange
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class DefineForecastComponentforFoodBasket
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class DefineParticipationGrowthForecastComponent
+    Inherits ViewBase
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class DefineRebateContract
+    Inherits ViewBase
+
+End Class

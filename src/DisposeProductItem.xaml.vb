@@ -1,0 +1,3 @@
+Partial Public Class DisposeProductItemView
+
+End Class

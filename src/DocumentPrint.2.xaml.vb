@@ -1,0 +1,3 @@
+Public Class DocumentPrint
+
+End Class

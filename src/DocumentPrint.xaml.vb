@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+Partial Public Class DocumentPrintView
+    Inherits UserControl
+
+End Class

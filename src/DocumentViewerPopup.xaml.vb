@@ -1,0 +1,6 @@
+''' <summary>
+''' This inherits ViewBase through the XAML root element, which also declares DataContextReference.
+''' </summary>
+Public Class DocumentViewerPopup
+
+End Class

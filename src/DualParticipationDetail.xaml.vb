@@ -1,0 +1,3 @@
+Partial Public Class DualParticipationDetail
+	Inherits ViewBase
+End Class

@@ -1,0 +1,3 @@
+Friend Class EBTACHPaymentRequest
+
+End Class

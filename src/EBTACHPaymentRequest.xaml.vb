@@ -1,0 +1,10 @@
+Public Class EBTACHPaymentRequest
+    Inherits ViewBase
+
+    ''' <summary>
+    ''' Builds the XAML layout; code touching named controls must run after InitializeComponent.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+End Class

@@ -1,0 +1,3 @@
+Public Class EBTActivityHistory
+
+End Class

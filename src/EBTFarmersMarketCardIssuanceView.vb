@@ -1,0 +1,3 @@
+Public Class EBTFarmersMarketCardIssuanceView
+
+End Class

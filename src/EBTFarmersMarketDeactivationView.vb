@@ -1,0 +1,3 @@
+Public Class EBTFarmersMarketDeactivationView
+
+End Class

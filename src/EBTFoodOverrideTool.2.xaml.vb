@@ -1,0 +1,3 @@
+Friend Class EBTFoodOverrideTool
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class EBTMontheEndClose
+
+End Class

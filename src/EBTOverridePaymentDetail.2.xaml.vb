@@ -1,0 +1,3 @@
+Friend Class EBTOverridePaymentDetail
+
+End Class

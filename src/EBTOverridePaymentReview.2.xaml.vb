@@ -1,0 +1,3 @@
+Public Class EBTOverridePaymentReview
+
+End Class

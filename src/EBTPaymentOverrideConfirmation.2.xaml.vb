@@ -1,0 +1,3 @@
+Friend Class EBTPaymentOverrideConfirmation
+
+End Class

@@ -1,0 +1,15 @@
+Public Class EBTPaymentOverrideConfirmation
+    Inherits ViewBase
+
+#Region "Methods"
+    ''' <summary>
+    ''' Builds the XAML layout; code touching named controls must run after InitializeComponent.
+    ''' </summary>
+    Public Sub New()
+
+        InitializeComponent()
+
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class EBTRedemptionDiscrepancies
+    Inherits ViewBase
+End Class

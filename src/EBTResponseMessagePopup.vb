@@ -1,0 +1,3 @@
+Public Class EBTResponseMessagePopup
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class EBTTransactionCardDeactivationDetail
+
+End Class

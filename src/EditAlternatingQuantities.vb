@@ -1,0 +1,3 @@
+Friend Class EditAlternatingQuantities
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class EditCategoryMaximums
+
+End Class

@@ -1,0 +1,3 @@
+Public Class EditFinanceDashboard
+
+End Class

@@ -1,0 +1,3 @@
+Public Class EditPrintPreviewTemplate
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class EditVendorDashboard
+
+End Class

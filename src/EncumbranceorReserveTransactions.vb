@@ -1,0 +1,3 @@
+Public Class EncumbranceorReserveTransactions
+
+End Class

@@ -1,0 +1,3 @@
+Public Class EodProcessDetail
+
+End Class

@@ -1,0 +1,5 @@
+Imports System.Windows
+
+Partial Class ExistingVendor
+
+End Class

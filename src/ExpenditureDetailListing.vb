@@ -1,0 +1,3 @@
+Friend Class ExpenditureDetailListing
+
+End Class

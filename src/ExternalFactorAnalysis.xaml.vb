@@ -1,0 +1,3 @@
+Public Class ExternalFactorAnalysis
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ExternalFactorDataPoints
+
+End Class

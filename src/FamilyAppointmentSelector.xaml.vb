@@ -1,0 +1,3 @@
+Public Class FamilyAppointmentSelector
+
+End Class

@@ -1,0 +1,4 @@
+Imports Tormevo.Framework.Base
+
+Partial Public Class FamilyBannerControl
+End Class

@@ -1,0 +1,3 @@
+Friend Class FamilyCommunicationControl
+
+End Class

@@ -1,0 +1,7 @@
+''' <summary>
+''' Interaction logic for FamilySearch.xaml
+''' </summary>
+
+Public Class FamilySearchPanel
+
+End Class

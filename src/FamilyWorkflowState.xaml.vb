@@ -1,0 +1,3 @@
+Public Class FamilyWorkflowState
+
+End Class

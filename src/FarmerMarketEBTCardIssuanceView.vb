@@ -1,0 +1,3 @@
+Public Class FarmerMarketEBTCardIssuanceView
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class FarmersMarketDelayedSignatureList
+
+End Class

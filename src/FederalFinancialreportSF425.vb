@@ -1,0 +1,3 @@
+Friend Class FederalFinancialreportSF425
+
+End Class

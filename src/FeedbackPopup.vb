@@ -1,0 +1,3 @@
+Public Class FeedbackPopup
+
+End Class

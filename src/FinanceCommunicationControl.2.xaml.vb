@@ -1,0 +1,3 @@
+Friend Class FinanceCommunicationControl
+
+End Class

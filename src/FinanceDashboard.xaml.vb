@@ -1,0 +1,3 @@
+Public Class FinanceDashboard
+
+End Class

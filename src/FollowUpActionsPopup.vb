@@ -1,0 +1,3 @@
+Public Class FollowUpActionsPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class FoodAuthorizationTimeframe
+
+End Class

@@ -1,0 +1,2 @@
+Partial Class FoodBasketDetail
+End Class

@@ -1,0 +1,3 @@
+Friend Class FoodCommunicationControl
+
+End Class

@@ -1,0 +1,3 @@
+Public Class FoodItemInformationOverrideTool
+
+End Class

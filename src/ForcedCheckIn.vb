@@ -1,0 +1,3 @@
+Public Class ForcedCheckIn
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ForecastComponentChartControl
+
+End Class

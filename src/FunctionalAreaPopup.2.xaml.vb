@@ -1,0 +1,3 @@
+Friend Class FunctionalAreaPopup
+
+End Class

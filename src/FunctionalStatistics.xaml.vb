@@ -1,0 +1,4 @@
+Partial Public Class FunctionalStatistics
+    Inherits Tormevo.Clinic.View.ViewBase
+
+End Class

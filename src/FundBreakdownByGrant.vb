@@ -1,0 +1,3 @@
+Public Class FundBreakdownByGrant
+
+End Class

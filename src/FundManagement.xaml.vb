@@ -1,0 +1,3 @@
+Public Class FundManagement
+
+End Class

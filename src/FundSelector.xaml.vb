@@ -1,0 +1,3 @@
+Friend Class FundSelector
+
+End Class

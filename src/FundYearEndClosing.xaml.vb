@@ -1,0 +1,3 @@
+Friend Class FundYearEndClosing
+
+End Class

@@ -1,0 +1,3 @@
+Public Class FutureBenefitsTransferConfirm
+
+End Class

@@ -1,0 +1,5 @@
+Imports Tormevo.Clinic.ViewModel
+
+Friend Class GenerateFNS798
+
+End Class

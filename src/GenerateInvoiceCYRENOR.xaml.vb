@@ -1,0 +1,3 @@
+Public Class GenerateInvoiceCYRENOR
+
+End Class

@@ -1,0 +1,3 @@
+Public Class GenerateInvoiceEBCIEBT
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+Imports System.Windows
+
+Partial Class GeographicArea
+
+End Class

@@ -1,0 +1,7 @@
+''' <summary>
+''' Only one declaration of this class may omit Partial.
+''' </summary>
+Public Class GrocerySupplier
+
+
+End Class

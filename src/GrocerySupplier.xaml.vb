@@ -1,0 +1,18 @@
+Imports Tormevo.Clinic.Model
+Imports Tormevo.Clinic.ViewModel
+
+Partial Public Class GrocerySupplierView
+  Inherits ViewBase
+
+#Region " Constructor "
+
+  Public Sub New()
+
+    ' Builds the layout; this view exposes no named controls to its code.
+    Me.InitializeComponent()
+
+  End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class HisWindowView
+    Inherits ViewBase
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Interaction logic for ImmunizationHistory.xaml
+''' </summary>
+Public Class ImmunizationHistory
+End Class

@@ -1,0 +1,3 @@
+Public Class ImportFilePopup
+
+End Class

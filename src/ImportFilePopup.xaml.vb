@@ -1,0 +1,3 @@
+Partial Public Class ImportFilePopupView
+    Inherits Windows.Controls.UserControl
+End Class

@@ -1,0 +1,9 @@
+Imports System.Windows.Controls
+
+''' <summary>
+''' Interaction logic for InStateClinicToClinicTransferConfirm.xaml
+''' </summary>
+Partial Public Class InStateClinicToClinicTransferConfirm
+    Inherits UserControl
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class InsertTable
+
+End Class

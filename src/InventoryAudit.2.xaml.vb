@@ -1,0 +1,3 @@
+Partial Class InventoryAudit
+
+End Class

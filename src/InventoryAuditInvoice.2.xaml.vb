@@ -1,0 +1,2 @@
+Partial Class InventoryAuditInvoice
+End Class

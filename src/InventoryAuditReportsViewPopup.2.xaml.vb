@@ -1,0 +1,3 @@
+Public Class InventoryAuditReportsViewPopup
+
+End Class

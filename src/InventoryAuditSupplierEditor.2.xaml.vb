@@ -1,0 +1,3 @@
+Public Class InventoryAuditSupplierEditor
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+Partial Public Class InventoryAuditSupplierEditor
+    Inherits UserControl
+
+End Class

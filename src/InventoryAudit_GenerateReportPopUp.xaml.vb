@@ -1,0 +1,3 @@
+Public Class InventoryAudit_GenerateReportPopUp
+
+End Class

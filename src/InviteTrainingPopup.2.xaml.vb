@@ -1,0 +1,3 @@
+Public Class InviteTrainingPopup
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+Partial Public Class InviteTrainingPopup
+    Inherits UserControl
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class IssueStampPopup
+    Inherits ViewBase
+End Class

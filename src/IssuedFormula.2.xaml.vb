@@ -1,0 +1,3 @@
+Public Class IssuedFormula
+
+End Class

@@ -1,0 +1,8 @@
+Imports System.Windows.Controls
+
+''' <summary>
+'''   Interaction logic for IssuedFormula.xaml
+''' </summary>
+Partial Public Class IssuedFormulaView
+   Inherits ViewBase
+End Class

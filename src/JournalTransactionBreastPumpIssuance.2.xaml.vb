@@ -1,0 +1,3 @@
+Public Class JournalTransactionBreastPumpIssuance
+
+End Class

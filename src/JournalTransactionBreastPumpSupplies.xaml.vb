@@ -1,0 +1,3 @@
+Public Class JournalTransactionBreastPumpSupplies
+
+End Class

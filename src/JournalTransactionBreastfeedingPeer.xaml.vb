@@ -1,0 +1,3 @@
+Public Class JournalTransactionBreastfeedingPeer
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionCertificationDetail
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class JournalTransactionCommunications
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionEBTCard
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionFarmersMarketFI
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionFoodInstrument
+
+End Class

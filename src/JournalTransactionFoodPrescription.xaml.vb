@@ -1,0 +1,3 @@
+Public Class JournalTransactionFoodPrescription
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionGoals
+
+End Class

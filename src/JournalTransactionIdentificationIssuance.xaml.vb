@@ -1,0 +1,3 @@
+Public Class JournalTransactionIdentificationIssuance
+
+End Class

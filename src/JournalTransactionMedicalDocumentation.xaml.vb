@@ -1,0 +1,3 @@
+Public Class JournalTransactionMedicalDocumentation
+
+End Class

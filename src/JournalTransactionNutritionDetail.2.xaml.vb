@@ -1,0 +1,3 @@
+Public Class JournalTransactionNutritionDetail
+
+End Class

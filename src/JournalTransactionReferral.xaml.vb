@@ -1,0 +1,3 @@
+Public Class JournalTransactionReferral
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionReturnedFormula
+
+End Class

@@ -1,0 +1,3 @@
+Public Class JournalTransactionTransfers
+
+End Class

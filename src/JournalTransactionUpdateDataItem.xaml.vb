@@ -1,0 +1,3 @@
+Public Class JournalTransactionUpdateDataItem
+
+End Class

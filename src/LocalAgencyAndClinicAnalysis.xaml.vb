@@ -1,0 +1,3 @@
+Public Class LocalAgencyAndClinicAnalysis
+
+End Class

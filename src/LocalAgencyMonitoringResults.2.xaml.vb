@@ -1,0 +1,3 @@
+Friend Class LocalAgencyMonitoringResults
+
+End Class

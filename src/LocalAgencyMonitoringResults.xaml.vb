@@ -1,0 +1,4 @@
+Partial Public Class LocalAgencyMonitoringResultsView
+    Inherits View.ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class LocalAgencyMonitoringResultsControl
+
+End Class

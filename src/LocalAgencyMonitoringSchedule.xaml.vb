@@ -1,0 +1,3 @@
+Friend Class LocalAgencyMonitoringSchedule
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class LocalAgencyStatisticsControl
+    Inherits ViewBase
+End Class

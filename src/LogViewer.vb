@@ -1,0 +1,3 @@
+Public Class LogViewer
+
+End Class

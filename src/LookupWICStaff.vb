@@ -1,0 +1,3 @@
+Public Class LookupWICStaff
+
+End Class

@@ -1,0 +1,3 @@
+Public Class MCHProductInventory
+
+End Class

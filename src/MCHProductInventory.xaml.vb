@@ -1,0 +1,8 @@
+Imports System.Windows.Controls
+
+''' <summary>
+'''   Interaction logic for MCHProductInventory.xaml
+''' </summary>
+Partial Public Class MchProductInventoryView
+   Inherits ViewBase
+End Class

@@ -1,0 +1,3 @@
+Friend Class MaintainForecastComponents
+
+End Class

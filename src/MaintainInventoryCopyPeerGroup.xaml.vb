@@ -1,0 +1,17 @@
+Partial Public Class MaintainInventoryCopyPeerGroupControl
+    Inherits System.Windows.Controls.UserControl
+
+#Region " Constructor "
+
+    ''' <summary>
+    ''' InitializeComponent loads the XAML; named elements are unusable before this call.
+    ''' </summary>
+    Public Sub New()
+
+        InitializeComponent()
+
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+Imports Tormevo.Framework.Utility
+
+Partial Public Class ManageAppointmentTypeDisplayOrder
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class ManageAppointmentTypes
+    Inherits View.ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageAssessmentQuestions
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageBreastPumpIssuanceQuestions
+
+End Class

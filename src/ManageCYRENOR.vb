@@ -1,0 +1,3 @@
+Public Class ManageCYRENOR
+
+End Class

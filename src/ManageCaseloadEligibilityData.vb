@@ -1,0 +1,3 @@
+Public Class ManageCaseloadEligibilityData
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageCommunicationQueue
+
+End Class

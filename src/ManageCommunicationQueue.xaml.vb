@@ -1,0 +1,4 @@
+Partial Public Class ManageCommunicationQueueView
+    Inherits View.ViewBase
+
+End Class

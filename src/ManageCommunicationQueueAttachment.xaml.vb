@@ -1,0 +1,3 @@
+Friend Class ManageCommunicationQueueAttachment
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageCommunicationTemplates
+
+End Class

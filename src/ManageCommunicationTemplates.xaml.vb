@@ -1,0 +1,4 @@
+Partial Public Class ManageCommunicationTemplatesView
+    Inherits View.ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageCommunicationTypes
+
+End Class

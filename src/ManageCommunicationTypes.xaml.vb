@@ -1,0 +1,4 @@
+Partial Public Class ManageCommunicationTypes
+    Inherits View.ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageFundYearEndClosing
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Markup must name this class exactly as declared here.
+''' </summary>
+Public Class ManageHighRiskVendors
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageMonthEndClosing
+
+End Class

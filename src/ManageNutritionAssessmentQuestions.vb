@@ -1,0 +1,3 @@
+Friend Class ManageNutritionAssessmentQuestions
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ManageOtherIcome
+
+End Class

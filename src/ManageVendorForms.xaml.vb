@@ -1,0 +1,4 @@
+Partial Public Class ManageVendorFormsView
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ManageVendorFormsDetail
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class ManageVendorFormsDetailView
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ManageYearEndClosing
+
+End Class

@@ -1,0 +1,3 @@
+Public Class MedicaidBillingFileDetail
+
+End Class

@@ -1,0 +1,3 @@
+Public Class MedicaidBillingFileManagement
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class MedicaidBillingProcessFlow
+
+End Class

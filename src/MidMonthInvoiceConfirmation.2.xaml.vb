@@ -1,0 +1,3 @@
+Public Class MidMonthInvoiceConfirmation
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ModifyNewsItem
+
+End Class

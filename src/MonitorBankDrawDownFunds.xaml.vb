@@ -1,0 +1,3 @@
+Friend Class MonitorBankDrawDownFunds
+
+End Class

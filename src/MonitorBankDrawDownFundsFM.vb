@@ -1,0 +1,2 @@
+Friend Class MonitorBankDrawDownFundsFM
+End Class

@@ -1,0 +1,3 @@
+Friend Class MonitorBankDrawDownFundsWIC
+
+End Class

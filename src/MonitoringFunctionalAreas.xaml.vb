@@ -1,0 +1,3 @@
+Friend Class MonitoringFunctionalAreas
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class MonitoringSchedulePopup
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class MonitoringTeamPopup
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Markup naming this class in x:Class must match this name exactly.
+''' </summary>
+Public Class MonitoringVisitClosure
+
+End Class

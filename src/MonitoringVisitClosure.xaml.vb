@@ -1,0 +1,4 @@
+Partial Public Class MonitoringVisitClosureView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

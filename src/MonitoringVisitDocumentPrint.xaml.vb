@@ -1,0 +1,4 @@
+Partial Public Class MonitoringVisitDocumentPrintView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

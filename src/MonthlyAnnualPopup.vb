@@ -1,0 +1,3 @@
+Public Class MonthlyAnnualPopup
+
+End Class

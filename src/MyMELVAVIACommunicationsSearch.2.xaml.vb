@@ -1,0 +1,3 @@
+Public Class MyMELVAVIACommunicationsSearch
+
+End Class

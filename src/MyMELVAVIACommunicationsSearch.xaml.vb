@@ -1,0 +1,4 @@
+Partial Public Class MyMELVAVIACommunicationsSearch
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Class NameEntry
+
+End Class

@@ -1,0 +1,3 @@
+Public Class NavPageByAppointmentType
+
+End Class

@@ -1,0 +1,3 @@
+Public Class NavPageByClinicRoom
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class NavigationBarView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class NewFundConversion
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class NewsItemsList
+
+End Class

@@ -1,0 +1,3 @@
+Public Class NsaAllocation
+
+End Class

@@ -1,0 +1,9 @@
+Imports Tormevo.ProxyService.FacadeProxy
+
+''' <summary>
+''' Markup naming this class in x:Class must match this name exactly.
+''' </summary>
+Public Class NutritionEducationTopics
+
+
+End Class

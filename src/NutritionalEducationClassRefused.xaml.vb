@@ -1,0 +1,13 @@
+Imports System.Windows.Controls
+
+Partial Public Class NutritionalEducationClassRefused
+    Inherits UserControl
+
+    ''' <summary>
+    ''' InitializeComponent loads the XAML; named elements are unusable before this call.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+
+    End Sub
+End Class

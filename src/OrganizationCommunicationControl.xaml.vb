@@ -1,0 +1,3 @@
+Friend Class OrganizationCommunicationControl
+
+End Class

@@ -1,0 +1,9 @@
+Imports System.Windows.Controls
+
+''' <summary>
+''' Interaction logic for OutOfStateTransferConfirm.xaml
+''' </summary>
+Partial Public Class OutOfStateTransferConfirm
+    Inherits UserControl
+
+End Class

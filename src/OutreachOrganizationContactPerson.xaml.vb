@@ -1,0 +1,3 @@
+Public Class OutreachOrganizationContactPerson
+
+End Class

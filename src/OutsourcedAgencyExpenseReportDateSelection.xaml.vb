@@ -1,0 +1,3 @@
+Public Class OutsourcedAgencyExpenseReportDateSelection
+
+End Class

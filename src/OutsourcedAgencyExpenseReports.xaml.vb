@@ -1,0 +1,3 @@
+Public Class OutsourcedAgencyExpenseReports
+
+End Class

@@ -1,0 +1,3 @@
+Public Class OutsourcedAgencyExpenseSubmittal
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class PCMDSControl
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ParticipantAndProgramCharacteristicsStudy
+
+End Class

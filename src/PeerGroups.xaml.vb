@@ -1,0 +1,10 @@
+Imports System.Windows.Controls.Primitives
+Imports System.Windows
+Imports System.Windows.Controls
+
+''' <summary>
+''' The XAML root element sets ViewBase as this partial class's base.
+''' </summary>
+Public Class PeerGroupsView
+
+End Class

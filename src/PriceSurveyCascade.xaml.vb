@@ -1,0 +1,6 @@
+''' <summary>
+''' The XAML root is UserControl, so this class derives from UserControl.
+''' </summary>
+Public Class PriceSurveyCascadeView
+
+End Class

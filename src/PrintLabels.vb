@@ -1,0 +1,3 @@
+Public Class PrintLabels
+
+End Class

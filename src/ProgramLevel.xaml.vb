@@ -1,0 +1,3 @@
+Public Class ProgramLevel
+
+End Class

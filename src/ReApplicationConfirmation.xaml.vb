@@ -1,0 +1,4 @@
+Partial Public Class ReApplicationConfirmation
+  Inherits System.Windows.Controls.UserControl
+
+End Class

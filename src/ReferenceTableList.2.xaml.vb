@@ -1,0 +1,3 @@
+Public Class ReferenceTableList
+
+End Class

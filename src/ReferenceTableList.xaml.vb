@@ -1,0 +1,4 @@
+Partial Public Class ReferenceTableList
+    Inherits ViewBase
+
+End Class

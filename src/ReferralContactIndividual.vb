@@ -1,0 +1,3 @@
+Public Class ReferralContactIndividual
+
+End Class

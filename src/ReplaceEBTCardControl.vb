@@ -1,0 +1,3 @@
+Public Class ReplaceEBTCardControl
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ReplaceEBTFarmersMarketCardControl
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ReportViewerControl
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class ReportViewerPopup
+
+End Class

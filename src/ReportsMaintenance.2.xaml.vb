@@ -1,0 +1,3 @@
+Friend Class ReportsMaintenance
+
+End Class

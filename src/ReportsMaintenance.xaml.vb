@@ -1,0 +1,4 @@
+Partial Public Class ReportsMaintenanceView
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ResolutionReasonPopup
+
+End Class

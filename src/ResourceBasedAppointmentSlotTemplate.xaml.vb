@@ -1,0 +1,11 @@
+Partial Public Class ResourceAppointmentSlotPage
+
+    ''' <summary>
+    ''' InitializeComponent loads the XAML; named elements are unusable before this call.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+
+    End Sub
+
+End Class

@@ -1,0 +1,3 @@
+Public Class RetrieveTrialAllocation
+
+End Class

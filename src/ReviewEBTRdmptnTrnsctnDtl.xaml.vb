@@ -1,0 +1,3 @@
+Public Class ReviewEBTRdmptnTrnsctnDtl
+
+End Class

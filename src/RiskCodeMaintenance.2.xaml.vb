@@ -1,0 +1,3 @@
+Public Class RiskCodeMaintenance
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class RiskCodeMaintenance
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,12 @@
+Imports System.Windows
+
+Public Class RiskContactSummaryControl
+
+    ''' <summary>
+    ''' Loads the XAML, creating ContactySummaryTitle and cmdNavigate before any use.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class

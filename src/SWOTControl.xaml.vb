@@ -1,0 +1,3 @@
+Friend Class SWOTControl
+
+End Class

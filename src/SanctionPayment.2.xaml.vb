@@ -1,0 +1,3 @@
+Public Class SanctionPayment
+
+End Class

@@ -1,0 +1,3 @@
+Public Class SanctionPaymentAdjustment
+
+End Class

@@ -1,0 +1,3 @@
+Public Class SanctionedIndividuals
+
+End Class

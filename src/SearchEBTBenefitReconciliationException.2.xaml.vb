@@ -1,0 +1,3 @@
+Friend Class SearchEBTBenefitReconciliationException
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class SearchEBTBenefitReconciliationExceptionDetail
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class SearchEBTTransactionsByClinic
+
+End Class

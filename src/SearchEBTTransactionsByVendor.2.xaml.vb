@@ -1,0 +1,3 @@
+Friend Class SearchEBTTransactionsByVendor
+
+End Class

@@ -1,0 +1,3 @@
+Public Class SearchOtherIncome
+
+End Class

@@ -1,0 +1,3 @@
+Public Class SecurityProcessFlow
+
+End Class

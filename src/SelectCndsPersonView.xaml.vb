@@ -1,0 +1,19 @@
+Imports System.Windows.Controls
+
+Partial Public Class SelectCndsPersonPage
+    Inherits UserControl
+
+#Region " Constructor "
+
+    ''' <summary>
+    ''' InitializeComponent loads the XAML; named elements are unusable before this call.
+    ''' </summary>
+    Public Sub New()
+
+        InitializeComponent()
+
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,2 @@
+Partial Friend Class SendEmailPopup
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class SingleProcessDetail
+    Inherits Windows.Controls.UserControl
+End Class

@@ -1,0 +1,3 @@
+Public Class StaffTrainingMasterCalendar
+
+End Class

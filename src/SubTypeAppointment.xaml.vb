@@ -1,0 +1,4 @@
+Partial Public Class SubTypeAppointment
+    Inherits Windows.Controls.UserControl
+
+End Class

@@ -1,0 +1,13 @@
+Imports System.Windows
+Imports System.Windows.Controls
+
+Public Class SummaryControl
+    Inherits UserControl
+
+    ''' <summary>
+    ''' Loads the XAML layout; any code using its content must come after this call.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class SystemDefinedAppointmentType
+    Inherits Windows.Controls.UserControl
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class SystemDefinedNutritionEducationAppointmentType
+    Inherits Windows.Controls.UserControl
+
+End Class

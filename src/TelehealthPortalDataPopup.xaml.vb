@@ -1,0 +1,3 @@
+Friend Class TelehealthPortalDataPopup
+
+End Class

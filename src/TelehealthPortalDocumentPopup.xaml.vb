@@ -1,0 +1,3 @@
+Friend Class TelehealthPortalDocumentPopup
+
+End Class

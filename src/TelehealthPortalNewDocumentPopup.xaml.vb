@@ -1,0 +1,4 @@
+Partial Public Class TelehealthPortalNewDocumentPopup
+   Inherits ViewBase
+
+End Class

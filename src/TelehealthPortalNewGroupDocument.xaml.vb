@@ -1,0 +1,2 @@
+Public Class TelehealthPortalNewGroupDocument
+End Class

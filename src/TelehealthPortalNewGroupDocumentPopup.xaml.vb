@@ -1,0 +1,4 @@
+Partial Public Class TelehealthPortalNewGroupDocumentPopup
+   Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Class TelehealthPortalVideoLinkPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class TelehealthUserMaintenance
+
+End Class

@@ -1,0 +1,3 @@
+Public Class TestCalendarSearchPanel
+
+End Class

@@ -1,0 +1,6 @@
+Imports Tormevo.Clinic.View
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class LocalAgencyStatisticsAppointmentsCharts
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Imports Tormevo.Clinic.View
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class MaintainGoals
+  Inherits System.Windows.Controls.ViewBase
+
+End Class
+End Namespace

@@ -1,0 +1,3 @@
+Public Class TwoWayFileProcessDetail
+
+End Class

@@ -1,0 +1,3 @@
+Public Class UserRoleManagement
+
+End Class

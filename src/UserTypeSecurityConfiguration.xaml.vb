@@ -1,0 +1,3 @@
+Public Class UserTypeSecurityConfiguration
+
+End Class

@@ -1,0 +1,9 @@
+Imports Tormevo.Framework.Base
+Imports Tormevo.Framework
+
+''' <summary>
+''' Markup must use this class name, not the file name.
+''' </summary>
+Public Class VendorApplicationAuthorizationPopup
+
+End Class

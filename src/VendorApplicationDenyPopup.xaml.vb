@@ -1,0 +1,6 @@
+''' <summary>
+''' The XAML root is UserControl, not ViewBase, so this class derives from UserControl.
+''' </summary>
+Public Class VendorApplicationDenyPopup
+
+End Class

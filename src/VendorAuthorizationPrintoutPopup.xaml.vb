@@ -1,0 +1,3 @@
+Public Class VendorAuthorizationPrintoutPopup
+
+End Class

@@ -1,0 +1,4 @@
+Public Partial Class VendorCMP
+    Inherits System.Windows.Controls.ViewBase
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' x:Name generates fields here for cboTemplates and cboSentByLevel.
+''' </summary>
+Public Class VendorCommunicationView
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class VendorCommunicationControl
+
+End Class

@@ -1,0 +1,3 @@
+Public Class VendorCommunicationStatusUpdate
+
+End Class

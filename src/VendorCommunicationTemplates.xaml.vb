@@ -1,0 +1,3 @@
+Public Class VendorCommunicationTemplates
+
+End Class

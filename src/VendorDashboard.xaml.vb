@@ -1,0 +1,3 @@
+Friend Class VendorDashboard
+
+End Class

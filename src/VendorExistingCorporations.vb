@@ -1,0 +1,3 @@
+Public Class VendorExistingCorporations
+
+End Class

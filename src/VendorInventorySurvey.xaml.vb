@@ -1,0 +1,6 @@
+''' <summary>
+''' Inventory survey screen; adds nothing to ViewBase beyond its XAML.
+''' </summary>
+Public Class VendorInventorySurvey
+    Inherits ViewBase
+End Class

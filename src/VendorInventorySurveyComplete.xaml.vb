@@ -1,0 +1,5 @@
+Imports System.Windows
+Imports System.Windows.Controls
+
+Partial Class VendorInventorySurveyComplete
+End Class

@@ -1,0 +1,3 @@
+Public Class VendorMandatoryTrainingCompletionPopup
+
+End Class

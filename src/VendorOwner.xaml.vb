@@ -1,0 +1,3 @@
+Partial Public Class VendorOwnerView
+    Inherits ViewBase
+End Class

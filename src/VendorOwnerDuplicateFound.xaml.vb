@@ -1,0 +1,5 @@
+Partial Public Class VendorOwnerDuplicateFound
+    Inherits System.Windows.Controls.UserControl
+
+
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class VendorParentView
+    Inherits ViewBase
+
+
+End Class

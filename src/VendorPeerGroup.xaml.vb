@@ -1,0 +1,5 @@
+Imports System.Windows
+Imports Tormevo.Framework
+
+Partial Public Class PeerGroupAssignment
+End Class

@@ -1,0 +1,3 @@
+Public Class VendorPriceSurvey
+
+End Class

@@ -1,0 +1,10 @@
+Imports System.Windows.Controls
+Imports Tormevo.Framework.Base
+Imports Tormevo.Framework
+
+''' <summary>
+''' Markup must name this class as spelled here, not as the file is named.
+''' </summary>
+Public Class VendorPriceSurveyExeptionReasonPopup
+
+End Class

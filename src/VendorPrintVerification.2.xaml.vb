@@ -1,0 +1,5 @@
+''' <summary>
+''' Shares the root namespace with every view here; keep the name unique.
+''' </summary>
+Public Class VendorPrintVerification
+End Class

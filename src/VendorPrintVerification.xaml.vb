@@ -1,0 +1,6 @@
+Imports Tormevo.Framework.Characteristics
+
+Partial Public Class VendorPrintVerificationView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

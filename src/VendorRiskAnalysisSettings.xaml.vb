@@ -1,0 +1,4 @@
+Partial Public Class VendorRiskAnalysisSettingsView
+    Inherits System.Windows.Controls.UserControl
+
+End Class

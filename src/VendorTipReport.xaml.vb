@@ -1,0 +1,2 @@
+Partial Class VendorTipReport
+End Class

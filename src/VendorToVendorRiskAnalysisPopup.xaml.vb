@@ -1,0 +1,3 @@
+Public Class VendorToVendorRiskAnalysisPopup
+
+End Class

@@ -1,0 +1,3 @@
+Public Class VendorTrainingCompliance
+
+End Class

@@ -1,0 +1,3 @@
+Public Class VendorTrainingHistory
+
+End Class

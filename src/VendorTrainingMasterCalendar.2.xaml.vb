@@ -1,0 +1,3 @@
+Public Class VendorTrainingMasterCalendar
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class VendorTrainingMasterCalendar
+    Inherits View.ViewBase
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Interaction logic for VendorViolationControl.xaml
+''' </summary>
+Public Class VendorViolationPanel
+
+End Class

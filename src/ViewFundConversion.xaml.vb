@@ -1,0 +1,3 @@
+Friend Class ViewFundConversion
+
+End Class

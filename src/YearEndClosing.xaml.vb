@@ -1,0 +1,3 @@
+Friend Class YearEndClosing
+
+End Class

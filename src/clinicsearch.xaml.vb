@@ -1,0 +1,6 @@
+Imports Tormevo.Clinic.ViewModel.Appointment
+
+Partial Public Class ClinicSearchControl
+    Inherits ViewBase
+
+End Class

@@ -1,0 +1,3 @@
+Public Partial Class EBTOverridePaymentDetailControl
+
+End Class

@@ -1,0 +1,3 @@
+Public Partial Class PcmdsControlView
+
+End Class

@@ -1,0 +1,3 @@
+Public Partial Class SanctionPaymentAdjustment
+
+End Class
