@@ -1,0 +1,22 @@
+Imports System.ComponentModel
+
+Namespace Tormevo.Clinic.ViewModel
+
+    ''' <summary>
+    ''' Base of the objects that views bind to.
+    ''' </summary>
+    Public MustInherit Class NotifyPropertyChangedBase
+        Implements INotifyPropertyChanged
+
+        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+        ''' <summary>
+        ''' Without a name, tells the bindings that every property changed.
+        ''' </summary>
+        Public Sub RaisePropertyChanged(Optional propertyName As String = "")
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+        End Sub
+
+    End Class
+
+End Namespace
