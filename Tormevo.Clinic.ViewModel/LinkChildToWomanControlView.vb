@@ -1,4 +1,3 @@
-Imports Tormevo.Clinic.View
 Namespace Global.Tormevo.Clinic.ViewModel
 Public Class LinkChildToWomanControlView
 
