@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class BreastPumpIssuanceQuestionContentControl
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class CarePlan
+
+End Class
+End Namespace

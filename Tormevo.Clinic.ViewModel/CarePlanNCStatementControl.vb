@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class CarePlanNCStatementControl
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class CarePlanStatementControl
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class ClinicStatisticsFoodCharts
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class FloatingWindowPageBase
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class GrowthGridView
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class IndividualCarePlan
+
+End Class
+End Namespace

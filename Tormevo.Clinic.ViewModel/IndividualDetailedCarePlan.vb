@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class IndividualDetailedCarePlan
+
+End Class
+End Namespace

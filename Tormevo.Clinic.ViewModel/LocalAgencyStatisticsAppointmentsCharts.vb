@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class LocalAgencyStatisticsAppointmentsCharts
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class SubTypeAppointment
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Global.Tormevo.Clinic.ViewModel
+Public Class SystemDefinedNutritionEducationAppointmentType
+
+End Class
+End Namespace

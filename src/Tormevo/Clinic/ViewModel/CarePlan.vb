@@ -1,6 +1,0 @@
-Imports Tormevo.Clinic.View
-Namespace Global.Tormevo.Clinic.ViewModel
-Public Class CarePlan
-
-End Class
-End Namespace

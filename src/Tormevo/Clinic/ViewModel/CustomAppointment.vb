@@ -1,6 +1,0 @@
-Imports Tormevo.Clinic.View
-Namespace Global.Tormevo.Clinic.ViewModel
-Public Class CustomAppointment
-
-End Class
-End Namespace

@@ -1,6 +1,0 @@
-Imports Tormevo.Clinic.View
-Namespace Global.Tormevo.Clinic.ViewModel
-Public Class FamilyEcoSocialSummaryControl
-
-End Class
-End Namespace

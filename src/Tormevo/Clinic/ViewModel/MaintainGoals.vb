@@ -1,7 +1,0 @@
-Imports Tormevo.Clinic.View
-Namespace Global.Tormevo.Clinic.ViewModel
-Public Class MaintainGoals
-  Inherits System.Windows.Controls.ViewBase
-
-End Class
-End Namespace

@@ -1,6 +1,0 @@
-Imports Tormevo.Clinic.View
-Namespace Global.Tormevo.Clinic.ViewModel
-Public Class ManageAppointmentTypes
-
-End Class
-End Namespace
