@@ -47,7 +47,7 @@ Namespace Tormevo.Clinic.ViewModel
         End Property
 
         ''' <summary>View model of the participant folder shell, given to it when the Shell first builds it.</summary>
-        Public Property ParticpantFolderShellVM As Object
+        Public Property ParticpantFolderShellVM As New ParticipantFolderShellVM()
 
         Public ReadOnly Property FloatingWindows As ObservableCollection(Of FloatingWindowWrapper)
             Get
