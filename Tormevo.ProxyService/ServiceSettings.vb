@@ -14,7 +14,7 @@ Namespace Tormevo.ProxyService
         ''' <summary>appSettings key of the offline help server address.</summary>
         Public Const OfflineHelpServerAddressKey As String = "OfflineHelpServerURL"
         ''' <summary>Address used when the setting is absent: the server stand-in on this machine.</summary>
-        Public Const DefaultServerAddress As String = "http://127.0.0.1:8790/"
+        Public Const DefaultServerAddress As String = "http://localhost:8790/"
 #End Region
 
 #Region "Methods"

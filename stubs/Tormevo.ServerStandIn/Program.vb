@@ -5,7 +5,7 @@ Imports System.Threading
 Module Program
 
     ''' <summary>
-    ''' Starts the server stand-in on 127.0.0.1 and serves until the process is stopped.
+    ''' Starts the server stand-in on localhost and serves until the process is stopped.
     ''' </summary>
     Sub Main(args As String())
         Dim port As Integer = 8790
@@ -16,7 +16,7 @@ Module Program
         Next
         Dim server As New StandInServer(dataFile)
         server.Start(port)
-        Console.WriteLine("Server stand-in on http://127.0.0.1:{0}/ with {1}. Ctrl+C stops it.", port, dataFile)
+        Console.WriteLine("Server stand-in on http://localhost:{0}/ with {1}. Ctrl+C stops it.", port, dataFile)
         Thread.Sleep(Timeout.Infinite)
     End Sub
 

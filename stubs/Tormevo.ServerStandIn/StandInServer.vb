@@ -1,5 +1,5 @@
 ' Stand-in for the data server behind Tormevo.ProxyService (which can't be had): serves the
-' proxies' operations over HTTP on 127.0.0.1, keeps saved records in memory, answers searches
+' proxies' operations over HTTP on this machine's loopback (localhost), keeps saved records in memory, answers searches
 ' from them, and reads reference lists, versions and sign-in users from a plain data file.
 Imports System.IO
 Imports System.Net
@@ -39,10 +39,11 @@ Public Class StandInServer
 
 #Region "Methods"
     ''' <summary>
-    ''' Starts answering on http://127.0.0.1:port/.
+    ''' Starts answering on http://localhost:port/ (loopback only; on Windows a localhost
+    ''' prefix needs no URL reservation, and HTTP.sys answers only the host names registered).
     ''' </summary>
     Public Sub Start(port As Integer)
-        m_Listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", port))
+        m_Listener.Prefixes.Add(String.Format("http://localhost:{0}/", port))
         m_Listener.Start()
         Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
         worker.Start()

@@ -23,7 +23,7 @@ Public Class StandInServerFixture
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = FreePort()
         m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://127.0.0.1:{0}/", port)))
+        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
 
     Public Shared Function FreePort() As Integer
