@@ -1,0 +1,142 @@
+' Stand-in for the Health o meter USB scale library (HealthOMeterV2Scales, over the USBXpress driver),
+' a device that can't be had here. The scale reports the weight last set on it (SetWeight) in the
+' units required, and with no weight set, or once that weight is older than KeepLatestReadingForSeconds,
+' it reports that no scale answered.
+
+Namespace HealthOMeterV2Scales
+
+  Public Enum ScaleUnits
+    Kilograms
+  End Enum
+
+  Public Enum ScaleErrors
+    None
+    NoScaleAtCOMPortMinusOne
+  End Enum
+
+  ''' <summary>One reading: a weight in its units, or an error with no weight.</summary>
+  Public Class ScaleReading
+
+    Private ReadOnly m_Weight As Decimal
+    Private ReadOnly m_Units As ScaleUnits
+    Private ReadOnly m_Error As ScaleErrors
+    Private ReadOnly m_TakenAt As DateTime = DateTime.Now
+
+    Public Sub New(ByVal scaleError As ScaleErrors)
+      m_Error = scaleError
+    End Sub
+
+    Public Sub New(ByVal weight As Decimal, ByVal units As ScaleUnits)
+      m_Weight = weight
+      m_Units = units
+    End Sub
+
+    Public ReadOnly Property Weight() As Decimal
+      Get
+        Return m_Weight
+      End Get
+    End Property
+
+    Public ReadOnly Property Units() As ScaleUnits
+      Get
+        Return m_Units
+      End Get
+    End Property
+
+    Public ReadOnly Property ScaleError() As ScaleErrors
+      Get
+        Return m_Error
+      End Get
+    End Property
+
+    Public ReadOnly Property TakenAt() As DateTime
+      Get
+        Return m_TakenAt
+      End Get
+    End Property
+
+  End Class
+
+  Public Class ReadingChangedArgs
+    Inherits EventArgs
+
+    Public ReadOnly Property Reading As ScaleReading
+
+    Public Sub New(ByVal reading As ScaleReading)
+      Me.Reading = reading
+    End Sub
+  End Class
+
+  Public Class ScaleStatusArgs
+    Inherits EventArgs
+
+    Public ReadOnly Property ExceptionThrown As Exception
+
+    Public Sub New(ByVal exceptionThrown As Exception)
+      Me.ExceptionThrown = exceptionThrown
+    End Sub
+  End Class
+
+  Public Delegate Sub ReadingChangedHandler(ByVal o As Object, ByVal e As ReadingChangedArgs)
+  Public Delegate Sub StatusChangedHandler(ByVal o As Object, ByVal e As ScaleStatusArgs)
+
+  ''' <summary>
+  ''' The scale. Each weight set on it becomes the current reading and is raised as ReadingChanged.
+  ''' </summary>
+  Public Class HealthOMeterScale
+    Implements IDisposable
+
+#Region "Variables"
+
+    Private m_Latest As ScaleReading
+    Private m_Disposed As Boolean
+
+#End Region
+
+#Region "Events"
+
+    Public Event ReadingChanged As ReadingChangedHandler
+    Public Event StatusChanged As StatusChangedHandler
+
+#End Region
+
+#Region "Properties"
+
+    Public Property KeepLatestReadingForSeconds As Integer
+    Public Property MaximumReadingsToKeep As Integer
+    Public Property MaximumSecondsToKeepReadings As Integer
+    Public Property UnitsRequired As ScaleUnits
+
+#End Region
+
+#Region "Methods"
+
+    ''' <summary>A weight read off the scale, in UnitsRequired. After Dispose it is refused with a StatusChanged.</summary>
+    Public Sub SetWeight(ByVal weight As Decimal)
+      If m_Disposed Then
+        RaiseEvent StatusChanged(Me, New ScaleStatusArgs(New ObjectDisposedException("HealthOMeterScale")))
+        Return
+      End If
+      m_Latest = New ScaleReading(weight, UnitsRequired)
+      RaiseEvent ReadingChanged(Me, New ReadingChangedArgs(m_Latest))
+    End Sub
+
+    ''' <summary>The weight last set while it is fresh; otherwise a no-scale reading.</summary>
+    Public Function CurrentReading() As ScaleReading
+      If m_Latest Is Nothing OrElse m_Disposed OrElse
+         (KeepLatestReadingForSeconds > 0 AndAlso DateTime.Now - m_Latest.TakenAt > TimeSpan.FromSeconds(KeepLatestReadingForSeconds)) Then
+        Return New ScaleReading(ScaleErrors.NoScaleAtCOMPortMinusOne)
+      End If
+      Return m_Latest
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+      m_Disposed = True
+      m_Latest = Nothing
+    End Sub
+
+#End Region
+
+  End Class
+
+End Namespace

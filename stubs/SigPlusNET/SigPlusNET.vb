@@ -1,0 +1,176 @@
+' Stand-in for the Topaz signature pad control (Topaz SigPlusNET.dll), a serial tablet that can't
+' be had here. It keeps the pen points it is given, draws them when asked for the signature image,
+' and finds the pad only when the COM port it was told to use exists on this machine.
+Imports System.Drawing
+Imports System.Drawing.Drawing2D
+Imports System.IO.Ports
+
+Namespace Topaz
+
+  ''' <summary>
+  ''' Signature pad control. Points come in through AddPoint and LiftPen (the pad's serial data);
+  ''' the host reads them back as one image with GetSigImage.
+  ''' </summary>
+  Public Class SigPlusNET
+    Inherits System.Windows.Forms.Control
+
+#Region "Variables"
+
+    Private m_XStart As Integer
+    Private m_XStop As Integer
+    Private m_YStart As Integer
+    Private m_YStop As Integer
+    Private m_ComPort As Integer
+    Private m_TabletState As Integer
+    Private m_ImageXSize As Integer = 1
+    Private m_ImageYSize As Integer = 1
+    Private m_ImagePenWidth As Integer = 1
+    ''' <summary>Strokes in tablet coordinates; the last one is open while the pen is down.</summary>
+    Private ReadOnly m_Strokes As New List(Of List(Of Point))
+    Private m_PenDown As Boolean
+
+#End Region
+
+#Region "Events"
+
+    ''' <summary>Raised when the pen leaves the pad after a stroke.</summary>
+    Public Event PenUp As EventHandler
+
+#End Region
+
+#Region "Tablet settings"
+
+    Public Sub SetTabletXStart(ByVal value As Integer)
+      m_XStart = value
+    End Sub
+
+    Public Sub SetTabletXStop(ByVal value As Integer)
+      m_XStop = value
+    End Sub
+
+    Public Sub SetTabletYStart(ByVal value As Integer)
+      m_YStart = value
+    End Sub
+
+    Public Sub SetTabletYStop(ByVal value As Integer)
+      m_YStop = value
+    End Sub
+
+    Public Sub SetTabletComPort(ByVal value As Integer)
+      m_ComPort = value
+    End Sub
+
+    ' The serial link and pad format settings below have no pad to go to here, so they change nothing.
+    Public Sub SetTabletLogicalXSize(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletLogicalYSize(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletFilterPoints(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletTimingAdvance(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletBaudRate(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletResolution(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetEncryptionMode(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetSigCompressionMode(ByVal value As Integer)
+    End Sub
+
+    Public Sub SetTabletType(ByVal value As Integer)
+    End Sub
+
+    ''' <summary>1 turns capture on, 0 turns it off; points are taken only while it is on.</summary>
+    Public Sub SetTabletState(ByVal value As Integer)
+      m_TabletState = value
+    End Sub
+
+    ''' <summary>True when the COM port set by SetTabletComPort exists on this machine.</summary>
+    Public Function TabletConnectQuery() As Boolean
+      Return SerialPort.GetPortNames().Contains("COM" & m_ComPort.ToString(), StringComparer.OrdinalIgnoreCase)
+    End Function
+
+#End Region
+
+#Region "Pen data"
+
+    ''' <summary>A pen point from the pad, in tablet coordinates; kept only while capture is on.</summary>
+    Public Sub AddPoint(ByVal x As Integer, ByVal y As Integer)
+      If m_TabletState <> 1 Then Return
+      If Not m_PenDown Then
+        m_Strokes.Add(New List(Of Point))
+        m_PenDown = True
+      End If
+      m_Strokes(m_Strokes.Count - 1).Add(New Point(x, y))
+    End Sub
+
+    ''' <summary>The pen left the pad: closes the stroke and raises PenUp.</summary>
+    Public Sub LiftPen()
+      If Not m_PenDown Then Return
+      m_PenDown = False
+      RaiseEvent PenUp(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Number of points kept since the last ClearTablet.</summary>
+    Public Function NumberOfTabletPoints() As Integer
+      Return m_Strokes.Sum(Function(s) s.Count)
+    End Function
+
+    Public Sub ClearTablet()
+      m_Strokes.Clear()
+      m_PenDown = False
+    End Sub
+
+#End Region
+
+#Region "Image"
+
+    Public Sub SetImageXSize(ByVal value As Integer)
+      m_ImageXSize = Math.Max(1, value)
+    End Sub
+
+    Public Sub SetImageYSize(ByVal value As Integer)
+      m_ImageYSize = Math.Max(1, value)
+    End Sub
+
+    Public Sub SetImagePenWidth(ByVal value As Integer)
+      m_ImagePenWidth = Math.Max(1, value)
+    End Sub
+
+    ''' <summary>
+    ''' The kept strokes drawn black on white at the image size, the tablet window
+    ''' (X/Y start to stop) stretched over the whole image.
+    ''' </summary>
+    Public Function GetSigImage() As Image
+      Dim bmp As New Bitmap(m_ImageXSize, m_ImageYSize)
+      Dim xRange = Math.Max(1, m_XStop - m_XStart)
+      Dim yRange = Math.Max(1, m_YStop - m_YStart)
+      Using g = Graphics.FromImage(bmp), pen As New Pen(Color.Black, m_ImagePenWidth)
+        g.Clear(Color.White)
+        g.SmoothingMode = SmoothingMode.HighQuality
+        For Each stroke In m_Strokes
+          Dim pts = stroke.Select(Function(p) New Point(CInt(CLng(p.X - m_XStart) * m_ImageXSize / xRange),
+                                                        CInt(CLng(p.Y - m_YStart) * m_ImageYSize / yRange))).ToArray()
+          If pts.Length = 1 Then
+            g.FillRectangle(Brushes.Black, pts(0).X, pts(0).Y, m_ImagePenWidth, m_ImagePenWidth)
+          Else
+            g.DrawLines(pen, pts)
+          End If
+        Next
+      End Using
+      Return bmp
+    End Function
+
+#End Region
+
+  End Class
+
+End Namespace
