@@ -33,10 +33,14 @@ Namespace Tormevo.Clinic.ViewModel
         Public Shared Sub DisplayException(message As String, logId As String, ex As Exception)
             Dim errorVM As New ErrorVM With {.Message = If(message, ex?.Message), .LogId = logId, .Exception = ex}
             If Shell.UIDispatcher Is Nothing Then
-                MessageBox.Show(String.Format("{0}{1}Log entry: {2}", errorVM.Message, Environment.NewLine, logId), "Tormevo Error", MessageBoxButton.OK, MessageBoxImage.Error)
+                ShowInMessageBox(errorVM)
             Else
                 EventAggregatorservice.EventService.GetEvent(Of UnhandledExceptionEvent)().Publish(errorVM)
             End If
+        End Sub
+
+        Private Shared Sub ShowInMessageBox(errorVM As ErrorVM)
+            MessageBox.Show(String.Format("{0}{1}Log entry: {2}", errorVM.Message, Environment.NewLine, errorVM.LogId), "Tormevo Error", MessageBoxButton.OK, MessageBoxImage.Error)
         End Sub
 #End Region
 
