@@ -6,3 +6,7 @@ Imports System.Windows.Controls
 Partial Public Class BreastfeedingInformationUserControl
    Inherits UserControl
 End Class
+
+Public Class BreastfeedingInformationControl
+
+End Class

@@ -6,3 +6,7 @@ Imports System.Windows.Controls
 Partial Public Class CaseFileCloseView
    Inherits ViewBase
 End Class
+
+Public Class CaseFileClose
+
+End Class

@@ -9,3 +9,7 @@ Public Class CommunicationPopupControl
         InitializeComponent()
     End Sub
 End Class
+
+Public Class CommunicationPopup
+
+End Class

@@ -4,3 +4,7 @@ Partial Public Class ComplianceBuyAddItemsPopupView
     Inherits UserControl
 
 End Class
+
+Public Class ComplianceBuyAddItemsPopup
+
+End Class

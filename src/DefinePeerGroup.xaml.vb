@@ -1,4 +1,10 @@
 Imports Tormevo.Clinic.ViewModel
+Imports Tormevo.ProxyService.FacadeProxy
+Imports Tormevo.Framework.Base
+Imports Tormevo.Framework
+Imports System.Windows
+Imports System.Windows.Markup
+Imports Microsoft.Practices.Prism.Regions
 
 Partial Public Class DefinePeerGroupView
     Inherits ViewBase
@@ -13,5 +19,12 @@ Partial Public Class DefinePeerGroupView
     End Sub
 
 #End Region
+
+End Class
+
+''' <summary>
+''' Only this declaration may omit Partial; other parts must include it.
+''' </summary>
+Public Class DefinePeerGroup
 
 End Class

@@ -4,3 +4,7 @@ Partial Public Class DocumentPrintView
     Inherits UserControl
 
 End Class
+
+Public Class DocumentPrint
+
+End Class

@@ -6,3 +6,10 @@ Imports System.Windows.Controls
 ''' </summary>
 Public Class EditReferenceTable
 End Class
+
+''' <summary>
+''' Declaring a different base here would conflict with the one generated from the XAML root.
+''' </summary>
+Public Class EditReferenceTableControl
+
+End Class

@@ -1,4 +1,5 @@
 Imports Tormevo.Clinic.ViewModel
+Imports System.Windows
 
 Partial Public Class ExistingVendor
     Inherits UserControl

@@ -1,6 +1,8 @@
 Imports Tormevo.Clinic.Model
 Imports Tormevo.Framework.View.Common
 Imports Tormevo.Clinic.ViewModel
+Imports Tormevo.Framework.Base
+Imports Tormevo.Framework
 
 Partial Public Class FiftyPercentAnalysisPopup
   Inherits ViewBase

@@ -15,3 +15,9 @@ Partial Public Class VendorFoodBasketAnalysisConfirmation
 
 #End Region
 End Class
+
+''' <summary>
+''' Other parts of this class must keep Public or omit access.
+''' </summary>
+Public Class FoodBasketAnalysisConfirmation
+End Class

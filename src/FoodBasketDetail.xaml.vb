@@ -16,3 +16,6 @@ Partial Public Class FoodBasketDetailView
 #End Region
 
 End Class
+
+Partial Class FoodBasketDetail
+End Class

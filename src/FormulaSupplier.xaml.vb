@@ -16,3 +16,11 @@ Partial Public Class FormulaSupplierView
 #End Region
 
 End Class
+
+''' <summary>
+''' Declared in the root namespace; the name must not repeat in the project.
+''' </summary>
+Public Class FormulaSupplier
+
+
+End Class

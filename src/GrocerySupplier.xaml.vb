@@ -16,3 +16,11 @@ Partial Public Class GrocerySupplierView
 #End Region
 
 End Class
+
+''' <summary>
+''' Only one declaration of this class may omit Partial.
+''' </summary>
+Public Class GrocerySupplier
+
+
+End Class

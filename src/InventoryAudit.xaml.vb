@@ -1,3 +1,7 @@
 Partial Public Class InventoryAuditView
 
 End Class
+
+Partial Class InventoryAudit
+
+End Class

@@ -1,3 +1,6 @@
 Partial Public Class InventoryAuditInvoiceView
 
 End Class
+
+Partial Class InventoryAuditInvoice
+End Class

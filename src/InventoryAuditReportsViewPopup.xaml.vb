@@ -4,3 +4,7 @@ Partial Public Class InventoryAuditReportsPopupView
     Inherits UserControl
 
 End Class
+
+Public Class InventoryAuditReportsViewPopup
+
+End Class

@@ -6,3 +6,7 @@ Imports System.Windows.Controls
 Partial Public Class IssuedFormulaView
    Inherits ViewBase
 End Class
+
+Public Class IssuedFormula
+
+End Class

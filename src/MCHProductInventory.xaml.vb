@@ -6,3 +6,7 @@ Imports System.Windows.Controls
 Partial Public Class MchProductInventoryView
    Inherits ViewBase
 End Class
+
+Public Class MCHProductInventory
+
+End Class

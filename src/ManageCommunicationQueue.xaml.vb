@@ -2,3 +2,7 @@ Partial Public Class ManageCommunicationQueueView
     Inherits View.ViewBase
 
 End Class
+
+Friend Class ManageCommunicationQueue
+
+End Class

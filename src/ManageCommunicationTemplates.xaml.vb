@@ -2,3 +2,7 @@ Partial Public Class ManageCommunicationTemplatesView
     Inherits View.ViewBase
 
 End Class
+
+Friend Class ManageCommunicationTemplates
+
+End Class

@@ -2,3 +2,7 @@ Partial Public Class ManageVendorFormsDetailView
     Inherits ViewBase
 
 End Class
+
+Public Class ManageVendorFormsDetail
+
+End Class

@@ -8,4 +8,11 @@ Public Partial Class RedemptionProcessFlow
     Public Sub New()
         InitializeComponent()
     End Sub
+
+    ''' <summary>
+    ''' Wired only by name, so renaming or changing the parameters breaks that wiring.
+    ''' </summary>
+    Private Sub ProcessConnector_MouseDown(sender As Object, e As MouseButtonEventArgs)
+
+    End Sub
 End Class

@@ -2,3 +2,7 @@ Partial Public Class ReportsMaintenanceView
     Inherits ViewBase
 
 End Class
+
+Friend Class ReportsMaintenance
+
+End Class

@@ -1,4 +1,9 @@
 Imports System.Windows.Controls
+Imports System.Windows.Markup
+Imports System.ComponentModel.Composition
+Imports Microsoft.Practices.Prism.Regions
+Imports Tormevo.Framework
+Imports Microsoft.Practices.Composite.Presentation.Regions
 
 Partial Public Class VendorCommunicationAttachmentView
     Inherits UserControl
@@ -12,5 +17,12 @@ Partial Public Class VendorCommunicationAttachmentView
         InitializeComponent()
 
     End Sub
+
+End Class
+
+''' <summary>
+''' Declared in the root namespace; the name must stay unique in the project.
+''' </summary>
+Public Class VendorCommunicationAttachment
 
 End Class

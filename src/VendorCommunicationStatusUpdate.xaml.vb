@@ -4,3 +4,7 @@ Partial Public Class VendorCommunicationStatusUpdateView
     Inherits UserControl
 
 End Class
+
+Public Class VendorCommunicationStatusUpdate
+
+End Class

@@ -1,4 +1,8 @@
 Imports System.Windows.Controls
+Imports Tormevo.ProxyService
+Imports Microsoft.Practices.Prism.Regions
+Imports Tormevo.Framework.Base
+Imports Tormevo.Framework
 
 Public Class VendorInvestigationView
     Inherits ViewBase
@@ -10,4 +14,10 @@ Public Class VendorInvestigationView
         InitializeComponent()
     End Sub
 
+End Class
+
+''' <summary>
+''' Only one declaration of this class may omit Partial.
+''' </summary>
+Public Class VendorInvestigation
 End Class

@@ -1,3 +1,6 @@
+Imports System.Windows.Controls
+Imports System.Windows
+
 Partial Public Class VendorOwnerDuplicateFound
     Inherits System.Windows.Controls.UserControl
 

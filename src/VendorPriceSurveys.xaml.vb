@@ -1,3 +1,9 @@
+Imports System.Windows.Markup
+Imports System.ComponentModel.Composition
+Imports Microsoft.Practices.Prism.Regions
+Imports Tormevo.Framework
+Imports Microsoft.Practices.Composite.Presentation.Regions
+
 ''' <summary>
 ''' Grid rows bind to Results on the DataContext, and users may delete rows.
 ''' </summary>
@@ -13,4 +19,10 @@ Public Class VendorPriceSurveysView
     End Sub
 
 
+End Class
+
+''' <summary>
+''' Only this declaration may omit Partial; other parts must include it.
+''' </summary>
+Public Class VendorPriceSurveys
 End Class

@@ -4,3 +4,9 @@ Partial Public Class VendorPrintVerificationView
     Inherits System.Windows.Controls.UserControl
 
 End Class
+
+''' <summary>
+''' Shares the root namespace with every view here; keep the name unique.
+''' </summary>
+Public Class VendorPrintVerification
+End Class

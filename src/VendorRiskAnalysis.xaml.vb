@@ -1,3 +1,10 @@
+Imports System.ServiceModel
+Imports Tormevo.Clinic.ViewModel
+Imports Tormevo.Clinic.ViewModel.VendorDashBoard
+Imports Tormevo.ProxyService.FacadeProxy
+Imports Tormevo.Clinic.Common
+Imports System.Windows
+
 ''' <summary>
 ''' Shows only the Risk Result Page label and declares no bindings.
 ''' </summary>
@@ -10,5 +17,12 @@ Public Class VendorRiskAnalysisView
         InitializeComponent()
 
     End Sub
+
+End Class
+
+''' <summary>
+''' Markup and other parts must match this class name exactly.
+''' </summary>
+Public Class VendorRiskAnalysis
 
 End Class

@@ -1,3 +1,7 @@
 Public Partial Class AddAttendeesToVendorTrainingPopupControl
 
 End Class
+
+Friend Class AddAttendeesToVendorTrainingPopup
+
+End Class

@@ -1,3 +1,7 @@
 Public Partial Class AddCommunicationTypePopupControl
 
 End Class
+
+Friend Class AddCommunicationTypePopup
+
+End Class

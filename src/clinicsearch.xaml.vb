@@ -4,3 +4,7 @@ Partial Public Class ClinicSearchControl
     Inherits ViewBase
 
 End Class
+
+Friend Class ClinicSearch
+
+End Class

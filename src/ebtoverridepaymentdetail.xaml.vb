@@ -1,3 +1,7 @@
 Public Partial Class EBTOverridePaymentDetailControl
 
 End Class
+
+Friend Class EBTOverridePaymentDetail
+
+End Class

@@ -1,3 +1,7 @@
 Public Partial Class EditPrintPreviewTemplateControl
 
 End Class
+
+Public Class EditPrintPreviewTemplate
+
+End Class

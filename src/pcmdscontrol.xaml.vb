@@ -1,3 +1,7 @@
 Public Partial Class PcmdsControlView
 
 End Class
+
+Friend Class PCMDSControl
+
+End Class

@@ -1,3 +1,0 @@
-Friend Class AddAttendeesToVendorTrainingPopup
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class AddCommunicationTypePopup
-
-End Class

@@ -1,3 +1,0 @@
-Public Class AlternateUnitOfMeasure
-
-End Class

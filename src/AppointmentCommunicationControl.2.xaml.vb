@@ -1,3 +1,0 @@
-Friend Class AppointmentCommunicationControl
-
-End Class

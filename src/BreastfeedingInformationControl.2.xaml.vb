@@ -1,3 +1,0 @@
-Public Class BreastfeedingInformationControl
-
-End Class

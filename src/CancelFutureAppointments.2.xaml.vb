@@ -1,3 +1,0 @@
-Public Class CancelFutureAppointments
-
-End Class

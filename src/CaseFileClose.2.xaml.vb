@@ -1,3 +1,0 @@
-Public Class CaseFileClose
-
-End Class

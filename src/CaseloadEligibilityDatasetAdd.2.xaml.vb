@@ -1,3 +1,0 @@
-Public Class CaseloadEligibilityDatasetAdd
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class ClinicSearch
-
-End Class

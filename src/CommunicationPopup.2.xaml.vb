@@ -1,3 +1,0 @@
-Public Class CommunicationPopup
-
-End Class

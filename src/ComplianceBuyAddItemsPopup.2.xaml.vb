@@ -1,3 +1,0 @@
-Public Class ComplianceBuyAddItemsPopup
-
-End Class

@@ -1,3 +1,0 @@
-Public Class DocumentPrint
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class EBTACHPaymentRequest
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class EBTFoodOverrideTool
-
-End Class

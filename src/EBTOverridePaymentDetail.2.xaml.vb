@@ -1,3 +1,0 @@
-Friend Class EBTOverridePaymentDetail
-
-End Class

@@ -1,3 +1,0 @@
-Public Class EBTOverridePaymentReview
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class EBTPaymentOverrideConfirmation
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class EBTTransactionCardDeactivationDetail
-
-End Class

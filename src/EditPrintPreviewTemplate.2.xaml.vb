@@ -1,3 +1,0 @@
-Public Class EditPrintPreviewTemplate
-
-End Class

@@ -1,5 +1,0 @@
-Imports System.Windows
-
-Partial Class ExistingVendor
-
-End Class

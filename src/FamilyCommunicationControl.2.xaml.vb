@@ -1,3 +1,0 @@
-Friend Class FamilyCommunicationControl
-
-End Class

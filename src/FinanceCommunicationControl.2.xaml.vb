@@ -1,3 +1,0 @@
-Friend Class FinanceCommunicationControl
-
-End Class

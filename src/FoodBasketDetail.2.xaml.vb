@@ -1,2 +1,0 @@
-Partial Class FoodBasketDetail
-End Class

@@ -1,3 +1,0 @@
-Friend Class FoodCommunicationControl
-
-End Class

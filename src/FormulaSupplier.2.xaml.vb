@@ -1,7 +1,0 @@
-''' <summary>
-''' Declared in the root namespace; the name must not repeat in the project.
-''' </summary>
-Public Class FormulaSupplier
-
-
-End Class

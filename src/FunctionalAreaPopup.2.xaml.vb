@@ -1,3 +1,0 @@
-Friend Class FunctionalAreaPopup
-
-End Class

@@ -1,3 +1,0 @@
-Public Class FutureBenefitsTransferConfirm
-
-End Class

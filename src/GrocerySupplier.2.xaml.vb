@@ -1,7 +1,0 @@
-''' <summary>
-''' Only one declaration of this class may omit Partial.
-''' </summary>
-Public Class GrocerySupplier
-
-
-End Class

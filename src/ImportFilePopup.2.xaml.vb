@@ -1,3 +1,0 @@
-Public Class ImportFilePopup
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class InsertTable
-
-End Class

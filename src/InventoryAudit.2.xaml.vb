@@ -1,3 +1,0 @@
-Partial Class InventoryAudit
-
-End Class

@@ -1,2 +1,0 @@
-Partial Class InventoryAuditInvoice
-End Class

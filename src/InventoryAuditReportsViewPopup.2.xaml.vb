@@ -1,3 +1,0 @@
-Public Class InventoryAuditReportsViewPopup
-
-End Class

@@ -1,3 +1,0 @@
-Public Class InventoryAuditSupplierEditor
-
-End Class

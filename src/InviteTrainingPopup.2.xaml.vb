@@ -1,3 +1,0 @@
-Public Class InviteTrainingPopup
-
-End Class

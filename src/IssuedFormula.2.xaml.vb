@@ -1,3 +1,0 @@
-Public Class IssuedFormula
-
-End Class

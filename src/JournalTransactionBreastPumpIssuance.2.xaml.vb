@@ -1,3 +1,0 @@
-Public Class JournalTransactionBreastPumpIssuance
-
-End Class

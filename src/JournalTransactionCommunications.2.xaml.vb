@@ -1,3 +1,0 @@
-Friend Class JournalTransactionCommunications
-
-End Class

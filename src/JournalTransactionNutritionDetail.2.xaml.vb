@@ -1,3 +1,0 @@
-Public Class JournalTransactionNutritionDetail
-
-End Class

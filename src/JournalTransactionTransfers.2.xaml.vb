@@ -1,3 +1,0 @@
-Public Class JournalTransactionTransfers
-
-End Class

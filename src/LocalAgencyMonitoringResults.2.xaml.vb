@@ -1,3 +1,0 @@
-Friend Class LocalAgencyMonitoringResults
-
-End Class

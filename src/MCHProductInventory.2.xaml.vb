@@ -1,3 +1,0 @@
-Public Class MCHProductInventory
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class ManageCommunicationQueue
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class ManageCommunicationTemplates
-
-End Class

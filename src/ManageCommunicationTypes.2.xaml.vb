@@ -1,3 +1,0 @@
-Friend Class ManageCommunicationTypes
-
-End Class

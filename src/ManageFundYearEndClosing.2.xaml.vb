@@ -1,3 +1,0 @@
-Friend Class ManageFundYearEndClosing
-
-End Class

@@ -1,3 +1,0 @@
-Public Class ManageVendorFormsDetail
-
-End Class

@@ -1,3 +1,0 @@
-Public Class MidMonthInvoiceConfirmation
-
-End Class

@@ -1,6 +1,0 @@
-''' <summary>
-''' Markup naming this class in x:Class must match this name exactly.
-''' </summary>
-Public Class MonitoringVisitClosure
-
-End Class

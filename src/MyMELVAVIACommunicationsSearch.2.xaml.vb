@@ -1,3 +1,0 @@
-Public Class MyMELVAVIACommunicationsSearch
-
-End Class

@@ -1,3 +1,0 @@
-Public Class NavPageByAppointmentType
-
-End Class

@@ -1,3 +1,0 @@
-Public Class NavPageByClinicRoom
-
-End Class

@@ -1,3 +1,0 @@
-Public Class NsaAllocation
-
-End Class

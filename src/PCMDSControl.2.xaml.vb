@@ -1,3 +1,0 @@
-Friend Class PCMDSControl
-
-End Class

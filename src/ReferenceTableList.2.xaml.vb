@@ -1,3 +1,0 @@
-Public Class ReferenceTableList
-
-End Class

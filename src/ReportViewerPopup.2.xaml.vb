@@ -1,3 +1,0 @@
-Friend Class ReportViewerPopup
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class ReportsMaintenance
-
-End Class

@@ -1,3 +1,0 @@
-Public Class RiskCodeMaintenance
-
-End Class

@@ -1,3 +1,0 @@
-Public Class SanctionPayment
-
-End Class

@@ -1,3 +1,0 @@
-Public Class SanctionPaymentAdjustment
-
-End Class

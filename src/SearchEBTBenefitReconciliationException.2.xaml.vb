@@ -1,3 +1,0 @@
-Friend Class SearchEBTBenefitReconciliationException
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class SearchEBTBenefitReconciliationExceptionDetail
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class SearchEBTTransactionsByVendor
-
-End Class

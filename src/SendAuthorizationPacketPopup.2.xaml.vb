@@ -1,7 +1,0 @@
-''' <summary>
-''' Declared in the root namespace; keep this name unique there.
-''' </summary>
-Public Class SendAuthorizationPacketPopup
-
-
-End Class

@@ -1,9 +1,0 @@
-Imports Tormevo.Framework.Base
-Imports Tormevo.Framework
-
-''' <summary>
-''' Other parts must be Partial and keep Public or omit access.
-''' </summary>
-Public Class UploadFilePopup
-
-End Class

@@ -1,4 +1,0 @@
-Public Partial Class VendorCMP
-    Inherits System.Windows.Controls.ViewBase
-
-End Class

@@ -1,3 +1,0 @@
-Friend Class VendorCommunicationControl
-
-End Class

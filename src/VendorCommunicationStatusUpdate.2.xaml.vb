@@ -1,3 +1,0 @@
-Public Class VendorCommunicationStatusUpdate
-
-End Class

@@ -1,3 +1,0 @@
-Public Class VendorTrainingMasterCalendar
-
-End Class
