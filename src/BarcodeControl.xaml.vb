@@ -6,7 +6,7 @@ Partial Public Class BarcodeControl
 #Region "Private Fields"
     Private m_Explorer As PosExplorer
     Private m_ScannerList As DeviceCollection
-    Private m_ActiveScanner As Scanner
+    Private m_ActiveScanner As Global.Microsoft.PointOfService.Scanner
 #End Region
 
     ''' <summary>
@@ -45,7 +45,7 @@ Partial Public Class BarcodeControl
 
         Try
             ' Create and open the scanner.
-            m_ActiveScanner = TryCast(m_Explorer.CreateInstance(selectedScanner), Scanner)
+            m_ActiveScanner = TryCast(m_Explorer.CreateInstance(selectedScanner), Global.Microsoft.PointOfService.Scanner)
 
             ' Claim it for exclusive use. Handle a failure condition.
             m_ActiveScanner.Open()

@@ -37,7 +37,7 @@ Public Class CustomSpellCheckDictionaryBehaviour
 
             Dim allowCustomSpellCheckDictionaries As Boolean = CBool(e.NewValue)
             If allowCustomSpellCheckDictionaries Then
-                If Not String.IsNullOrEmpty(ConfigurationSettings.GetCustomSpellCheckDictionaryPaths) Then
+                If Not String.IsNullOrEmpty(Global.Tormevo.Clinic.ViewModel.ConfigurationSettings.GetCustomSpellCheckDictionaryPaths) Then
                     AddDictionaryPaths(editor)
                 End If
             Else
@@ -67,7 +67,7 @@ Public Class CustomSpellCheckDictionaryBehaviour
         If _CustomDictionaryPaths Is Nothing OrElse _CustomDictionaryPaths.Count = 0 Then
 
             ' Configuration holds one address per line, separated by line feeds.
-            Dim dictionaryPaths = ConfigurationSettings.GetCustomSpellCheckDictionaryPaths.Split(New Char() {ControlChars.Lf})
+            Dim dictionaryPaths = Global.Tormevo.Clinic.ViewModel.ConfigurationSettings.GetCustomSpellCheckDictionaryPaths.Split(New Char() {ControlChars.Lf})
 
             If dictionaryPaths IsNot Nothing AndAlso dictionaryPaths.Length > 0 Then
                 _CustomDictionaryPaths = New List(Of Uri)

@@ -1,3 +1,3 @@
-Public Class EBTFarmersMarketCardIssuanceView
+Partial Public Class EBTFarmersMarketCardIssuanceView
 
 End Class

@@ -1,3 +1,3 @@
-Public Class EBTFarmersMarketDeactivationView
+Partial Public Class EBTFarmersMarketDeactivationView
 
 End Class

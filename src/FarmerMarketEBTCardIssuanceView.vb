@@ -1,3 +1,3 @@
-Public Class FarmerMarketEBTCardIssuanceView
+Partial Public Class FarmerMarketEBTCardIssuanceView
 
 End Class

@@ -63,7 +63,7 @@ Public Class FixedThreadedComments
     Private m_ItemsPanel As System.Windows.Controls.Panel
     Private m_ViewBase As ViewBase
     Private m_ViewBaseViewModel As ViewModel.ViewModelBase
-    Private m_ThreadedCommentVM As ThreadedComments
+    Private m_ThreadedCommentVM As Global.Tormevo.Clinic.ViewModel.ThreadedComments
 
 #End Region
 
@@ -101,13 +101,13 @@ Public Class FixedThreadedComments
         m_ContentScrollViewer = DirectCast(CommentItemsControl.Template.FindName("PART_ContentScrollViewer", CommentItemsControl), System.Windows.Controls.ScrollViewer)
         m_ItemsPanel = DirectCast(CommentItemsControl.Template.FindName("PART_ItemsPanel", CommentItemsControl), System.Windows.Controls.Panel)
 
-        m_ThreadedCommentVM = TryCast(Me.DataContext, ThreadedComments)
+        m_ThreadedCommentVM = TryCast(Me.DataContext, Global.Tormevo.Clinic.ViewModel.ThreadedComments)
 
         ScrollToTop()
     End Sub
 
     Private Sub ThreadedComments_DataContextChanged(ByVal sender As Object, ByVal e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
-        m_ThreadedCommentVM = TryCast(Me.DataContext, ThreadedComments)
+        m_ThreadedCommentVM = TryCast(Me.DataContext, Global.Tormevo.Clinic.ViewModel.ThreadedComments)
 
         If m_ThreadedCommentVM Is Nothing Then
             Return

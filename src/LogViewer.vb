@@ -1,3 +1,3 @@
-Public Class LogViewer
+Partial Public Class LogViewer
 
 End Class

@@ -1,3 +1,3 @@
-Public Class ReplaceEBTCardControl
+Partial Public Class ReplaceEBTCardControl
 
 End Class

@@ -1,3 +1,3 @@
-Public Class SearchOtherIncome
+Partial Public Class SearchOtherIncome
 
 End Class

@@ -1,3 +1,3 @@
-Public Class TwoWayFileProcessDetail
+Partial Public Class TwoWayFileProcessDetail
 
 End Class

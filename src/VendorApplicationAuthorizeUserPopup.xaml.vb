@@ -4,6 +4,6 @@ Imports Tormevo.Framework
 ''' <summary>
 ''' Markup must use this class name, not the file name.
 ''' </summary>
-Public Class VendorApplicationAuthorizationPopup
+Partial Public Class VendorApplicationAuthorizationPopup
 
 End Class

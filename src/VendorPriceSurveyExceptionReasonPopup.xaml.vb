@@ -5,6 +5,6 @@ Imports Tormevo.Framework
 ''' <summary>
 ''' Markup must name this class as spelled here, not as the file is named.
 ''' </summary>
-Public Class VendorPriceSurveyExeptionReasonPopup
+Partial Public Class VendorPriceSurveyExeptionReasonPopup
 
 End Class
