@@ -5,7 +5,7 @@ Namespace Tormevo.Clinic.ViewModel
     ''' <summary>
     ''' Base of the view models that the Shell shows: dirty state, page loading and validation errors.
     ''' </summary>
-    Public MustInherit Class ViewModelBase
+    Partial Public MustInherit Class ViewModelBase
         Inherits NotifyPropertyChangedBase
 
 #Region "Fields"
