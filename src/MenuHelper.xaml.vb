@@ -68,7 +68,7 @@ Partial Public Class MenuHelper
         If parentMenu Is Nothing Then
             Return
         End If
-        For Each item In parentMenu.Items
+        For Each item As Object In parentMenu.Items
             Dim headerItem = CType(item, MenuItem)
 
             If headerItem.Role = MenuItemRole.TopLevelHeader Then

@@ -345,7 +345,7 @@ Public Class ShellPage
         End If
 
         'Add binding so that our shell floating windows property is in sync with FloatingWindow property on the ViewModel
-        Me.AddBindingINotify(Of ShellPage, Tormevo.Clinic.ViewModel.Shell)(DirectCast(DataContext, Tormevo.Clinic.ViewModel.Shell), "FloatingWindows", FloatingWindowWrappersProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.Default)
+        Me.AddBindingINotify(Of Tormevo.Clinic.ViewModel.Shell)(DirectCast(DataContext, Tormevo.Clinic.ViewModel.Shell), "FloatingWindows", FloatingWindowWrappersProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.Default)
 
 
     End Sub

@@ -74,6 +74,16 @@ Partial Public Class TypeAheadComboBox
     End Property
 
     ''' <summary>
+    ''' A combo box with nothing chosen starts on the item at the new DefaultIndex.
+    ''' </summary>
+    Private Shared Sub DefaultIndex_PropertyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+        Dim comboBox = TryCast(d, TypeAheadComboBox)
+        Dim index = DirectCast(e.NewValue, Integer?)
+        If comboBox Is Nothing OrElse Not index.HasValue OrElse comboBox.SelectedIndex >= 0 OrElse index.Value >= comboBox.Items.Count Then Return
+        comboBox.SelectedIndex = index.Value
+    End Sub
+
+    ''' <summary>
     ''' Identifies the <see cref="LegacyItem" /> dependency property
     ''' </summary>
     Public Shared ReadOnly LegacyItemProperty As DependencyProperty = DependencyProperty.Register("LegacyItem",

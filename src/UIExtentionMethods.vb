@@ -60,6 +60,7 @@ Module UIExtentionMethods
     ''' <summary>
     ''' The element itself counts as a match.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetVisualParent(Of T As Visual)(element As Visual) As T
         While element IsNot Nothing
             Dim obj As T = TryCast(element, T)
