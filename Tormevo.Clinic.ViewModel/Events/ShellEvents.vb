@@ -67,3 +67,12 @@ Namespace Tormevo.Clinic.ViewModel.Events
     End Class
 
 End Namespace
+
+Namespace Tormevo.Clinic.ViewModel.Events
+
+    ''' <summary>The hot-key hints shown over the view are to be removed.</summary>
+    Public Class RemoveHotkeys
+        Inherits CompositePresentationEvent(Of Boolean)
+    End Class
+
+End Namespace
