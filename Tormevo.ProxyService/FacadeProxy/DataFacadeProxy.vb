@@ -34,6 +34,15 @@ Namespace Tormevo.ProxyService.FacadeProxy
         End Function
 
         ''' <summary>
+        ''' Gives the user a new password; False when the current password is not the user's.
+        ''' </summary>
+        Public Function ChangePassword(userName As String, currentPassword As String, newPassword As String) As Boolean
+            Dim record As New DataRecord()
+            record("NewPassword") = newPassword
+            Return Invoke("ChangePassword", New ServiceRequest With {.Name = userName, .Password = currentPassword, .Record = record}).Records.Any()
+        End Function
+
+        ''' <summary>
         ''' The entries of a reference list (State, County, Clinic, Agency, AppointmentType, Language...).
         ''' </summary>
         Public Function GetReferenceList(listName As String) As List(Of ReferenceItem)

@@ -91,6 +91,8 @@ Public Class StandInServer
         Select Case operation
             Case "SignIn"
                 response.Records = SignIn(request.Name, request.Password)
+            Case "ChangePassword"
+                response.Records = ChangePassword(request.Name, request.Password, request.Record("NewPassword"))
             Case "GetReferenceList"
                 If String.Equals(request.Name, UserList, StringComparison.OrdinalIgnoreCase) Then Throw New InvalidOperationException("The user list is not a reference list.")
                 response.Items = GetList(request.Name).Select(Function(row) New ReferenceItem With {.Code = row(0), .Description = If(row.Length > 1, row(1), "")}).ToList()
@@ -123,6 +125,15 @@ Public Class StandInServer
                        user("Roles") = If(row.Length > 3, row(3), "")
                        Return user
                    End Function).Take(1).ToList()
+    End Function
+
+    ''' <summary>
+    ''' Gives the user the new password when the current one is right; the user's record, else none.
+    ''' </summary>
+    Private Function ChangePassword(userName As String, password As String, newPassword As String) As List(Of DataRecord)
+        Dim user As List(Of DataRecord) = SignIn(userName, password)
+        If user.Count > 0 Then GetList(UserList).First(Function(row) String.Equals(row(0), userName, StringComparison.OrdinalIgnoreCase) AndAlso row(1) = password)(1) = newPassword
+        Return user
     End Function
 
     ''' <summary>
