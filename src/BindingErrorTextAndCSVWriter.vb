@@ -112,7 +112,7 @@ Public Class BindingErrorTextAndCSVWriter
     ''' </summary>
     Public Shared Sub WriteCS(ByVal ParamArray Values() As Object)
         Dim Sb As New StringBuilder
-        For Each Val In Values
+        For Each Val As Object In Values
             Sb.Append(Val.ToString)
             Sb.Append(",")
         Next

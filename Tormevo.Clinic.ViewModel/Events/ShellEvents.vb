@@ -76,3 +76,12 @@ Namespace Tormevo.Clinic.ViewModel.Events
     End Class
 
 End Namespace
+
+Namespace Tormevo.Clinic.ViewModel.Events.ParticipantServices
+
+    ''' <summary>The locations of the referral map changed (payload: a description of the change).</summary>
+    Public Class ReferralMapChangedEvent
+        Inherits CompositePresentationEvent(Of String)
+    End Class
+
+End Namespace
