@@ -11,7 +11,6 @@ Imports System.Text
 Public Class CalendarTimePresenterDateTimeToStringConverter
     Implements IValueConverter
 
-    Private _ConfigSettings As New Global.Tormevo.Clinic.ViewModel.ConfigurationSettings
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         ' Nothing, non-DateTime values and Date.MinValue all yield an empty string, so unset slots

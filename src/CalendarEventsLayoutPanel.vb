@@ -43,7 +43,7 @@ Public Class CalendarEventsLayoutPanel
         Public ReadOnly Property ColumnCount As Integer
             Get
                 Dim Result As Integer = 0
-                For Each Column In (From Item In Events Select Item.Column Distinct)
+                For Each ColumnNumber In (From Item In Events Select Item.Column Distinct)
                     Result += 1
                 Next
                 Return Result

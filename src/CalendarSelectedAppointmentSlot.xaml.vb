@@ -222,7 +222,7 @@ Public Class CalendarSelectedAppointmentSlot
 
         ' WidthRatio is passed by value, so its value at load time is used; later changes to
         ' WidthRatio do not resize the slot.
-        AddBindingDP(Me, Me, ParentWidthProperty, WidthProperty, UpdateSourceTrigger.Default, New ConvertAsRatio, WidthRatio, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(Me, Me, ParentWidthProperty, WidthProperty, UpdateSourceTrigger.Default, New ConvertAsRatio, WidthRatio, Data.BindingMode.OneWay, Nothing)
 
         ' Z-index 98 keeps the gripper above panel children with a lower Z-index.
         GripperControl.SetValue(Panel.ZIndexProperty, 98)
@@ -231,13 +231,13 @@ Public Class CalendarSelectedAppointmentSlot
         ' The gripper is added to the enclosing CalendarSelectedTimeSlotsPanel so it is
         ' positioned on the same canvas as the slot. EventItem bindings are set first so
         ' StartTime and EndTime are current before the final layout.
-        GetVisualParent(Of CalendarSelectedTimeSlotsPanel)(Me).Children.Add(GripperControl)
+        UIExtentionMethods.GetVisualParent(Of CalendarSelectedTimeSlotsPanel)(Me).Children.Add(GripperControl)
         SetGripperBindings()
 
         ' Drag handlers are attached only once the gripper itself has loaded, because
         ' AddGripperEventHandlers reads its GripperTop, GripperBottom and GripperDrag members.
         AddHandler GripperControl.Loaded, AddressOf OnGripperControlLoaded
-        AddBindingDP(Me, GripperControl, CalendarSelectedTimeSlotGripper.IsDraggingProperty, IsDraggingProperty, UpdateSourceTrigger.Default, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(Me, GripperControl, CalendarSelectedTimeSlotGripper.IsDraggingProperty, IsDraggingProperty, UpdateSourceTrigger.Default, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
 
         GripperControl.ResetLayout()
         RefreshLayout()
@@ -254,21 +254,21 @@ Public Class CalendarSelectedAppointmentSlot
     Public Sub RefreshEventItemBindings()
         ' TwoWay bindings push the StartTime and EndTime set by UpdateTimes back into
         ' EventItem. This runs again from OnEventItemChanged.
-        AddBinding(Me, Me, "EventItem.StartTime", StartTimeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
-        AddBinding(Me, Me, "EventItem.EndTime", EndTimeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
-        AddBinding(Me, Me, "EventItem.EventSubType", EventSubTypeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
+        UIExtentionMethods.AddBinding(Me, Me, "EventItem.StartTime", StartTimeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
+        UIExtentionMethods.AddBinding(Me, Me, "EventItem.EndTime", EndTimeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
+        UIExtentionMethods.AddBinding(Me, Me, "EventItem.EventSubType", EventSubTypeProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.TwoWay)
     End Sub
 
     Public Sub SetGripperBindings()
 
-        AddBindingDP(GripperControl, Me, Canvas.TopProperty, CalendarSelectedTimeSlotGripper.CurrentTopPositionProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
-        AddBindingDP(GripperControl, Me, FrameworkElement.ActualHeightProperty, CalendarSelectedTimeSlotGripper.CurrentHeightProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
-        AddBindingDP(GripperControl, Me, FrameworkElement.WidthProperty, FrameworkElement.WidthProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
-        AddBindingDP(GripperControl, Me, ParentHeightProperty, CalendarSelectedTimeSlotGripper.ParentHeightProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
-        AddBindingDP(GripperControl, Me, ParentWidthProperty, CalendarSelectedTimeSlotGripper.ParentWidthProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, Canvas.TopProperty, CalendarSelectedTimeSlotGripper.CurrentTopPositionProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, FrameworkElement.ActualHeightProperty, CalendarSelectedTimeSlotGripper.CurrentHeightProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, FrameworkElement.WidthProperty, FrameworkElement.WidthProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, ParentHeightProperty, CalendarSelectedTimeSlotGripper.ParentHeightProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, ParentWidthProperty, CalendarSelectedTimeSlotGripper.ParentWidthProperty, UpdateSourceTrigger.PropertyChanged, Nothing, Nothing, Data.BindingMode.OneWay, Nothing)
         ' SlotsActivated is handed to the gripper as GripperActivated, so activating from
         ' either runs the same command.
-        AddBindingDP(GripperControl, Me, SlotsActivatedProperty, CalendarSelectedTimeSlotGripper.GripperActivatedProperty, UpdateSourceTrigger.Default, Nothing, Nothing, Data.BindingMode.Default, Nothing)
+        UIExtentionMethods.AddBindingDP(GripperControl, Me, SlotsActivatedProperty, CalendarSelectedTimeSlotGripper.GripperActivatedProperty, UpdateSourceTrigger.Default, Nothing, Nothing, Data.BindingMode.Default, Nothing)
         GripperControl.ResetLayout()
     End Sub
     Public Sub AddGripperEventHandlers()

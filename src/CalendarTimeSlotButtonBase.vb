@@ -205,7 +205,7 @@ Public Class CalendarTimeSlotButtonBase
             SetValue(LogicalIntervalProperty, value)
         End Set
     End Property
-    Public Overridable Property StartTime() As Date
+    Public Overridable Property StartTime() As Date Implements IDuration.StartTime
         Get
             Return GetValue(StartTimeProperty)
         End Get
@@ -213,7 +213,7 @@ Public Class CalendarTimeSlotButtonBase
             SetValue(StartTimeProperty, value)
         End Set
     End Property
-    Public Overridable Property EndTime() As Date
+    Public Overridable Property EndTime() As Date Implements IDuration.EndTime
         Get
             Return GetValue(EndTimeProperty)
         End Get

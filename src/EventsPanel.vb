@@ -374,7 +374,7 @@ Public Class EventsPanel : Inherits DayGridBase
     Protected Overridable Sub OnEventActivated(e As ICalendarEvent)
 
         ' Close the Adorning Panel.
-        ShellPage.CurrentPage.RemoveAdornerFromElementThatCastsTo(Of AdorningPanel)()
+        RemoveAdornerFromElementThatCastsTo(Of AdorningPanel)(ShellPage.CurrentPage)
 
         ' The command runs only when one is set. Its parameter is the activated event.
         If EventButtonActivatedCommand IsNot Nothing Then
@@ -469,8 +469,8 @@ Public Class ContentItemsControl : Inherits ItemsControl
         Dim ContrainerToReturn As New ContentControl()
         ' Each generated container takes its ContentTemplate and ContentTemplateSelector from
         ' this control's ItemTemplate and ItemTemplateSelector through AddBindingDP.
-        ContrainerToReturn.AddBindingDP(Of ContentControl, ContentItemsControl)(Me, ItemTemplateProperty, ContentControl.ContentTemplateProperty)
-        ContrainerToReturn.AddBindingDP(Of ContentControl, ContentItemsControl)(Me, ItemTemplateSelectorProperty, ContentControl.ContentTemplateSelectorProperty)
+        ContrainerToReturn.AddBindingDP(Of ContentItemsControl)(Me, ItemTemplateProperty, ContentControl.ContentTemplateProperty)
+        ContrainerToReturn.AddBindingDP(Of ContentItemsControl)(Me, ItemTemplateSelectorProperty, ContentControl.ContentTemplateSelectorProperty)
 
         Return ContrainerToReturn
 

@@ -65,9 +65,9 @@ Public Class TimeSlotData : Implements IDuration, INotifyPropertyChanged
 
 #Region " IDuration "
 
-    Public ReadOnly Property Duration As TimeSpan Implements IDuration.Duration
+    Public ReadOnly Property Duration As TimeSpan
         Get
-            Return Length(Me)
+            Return UIExtentionMethods.Length(Me)
         End Get
     End Property
 

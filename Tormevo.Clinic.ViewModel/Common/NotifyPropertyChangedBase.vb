@@ -17,6 +17,13 @@ Namespace Tormevo.Clinic.ViewModel
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
         End Sub
 
+        ''' <summary>Tells the bindings that each of the named properties changed.</summary>
+        Public Sub RaisePropertyChanged(ParamArray propertyNames() As String)
+            For Each name In propertyNames
+                RaisePropertyChanged(name)
+            Next
+        End Sub
+
     End Class
 
 End Namespace
