@@ -9,7 +9,7 @@ Namespace Tormevo.Framework
 
         Public Shared ReadOnly SourceCollectionProperty As DependencyProperty = DependencyProperty.Register("SourceCollection",
             GetType(ThreadSafeObservableCollection(Of T)), GetType(ThreadSafeObservableCollectionContainer(Of T)),
-            New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnSourceCollectionChanged))
+            New PropertyMetadata(Nothing, AddressOf OnSourceCollectionChanged))
 
         ''' <summary>Raised when the held collection is replaced.</summary>
         Public Event SourceCollectionChanged As EventHandler

@@ -61,7 +61,7 @@ Namespace Tormevo.Framework
 
         Private Sub OnDispatcher(change As Action)
             SyncLock Items
-                If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(change)
+                If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(DispatcherPriority.Normal, change)
             End SyncLock
         End Sub
 #End Region
