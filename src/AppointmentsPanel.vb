@@ -306,6 +306,7 @@ Public Class AppointmentsPanel
         ' Before Loaded there are no elements to update.
         If Not IsLoaded Then Exit Sub
         MyBase.Refresh()
+        If CalendarDayData Is Nothing Then Exit Sub
 
         ' Blocked times are applied first, before any availability pass.
         UpdateSlotedItems(CalendarDayData.BlockedTimes, Sub(Element, Item) Element.SlotType = Item.SlotType)

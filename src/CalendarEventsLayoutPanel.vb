@@ -14,7 +14,7 @@ Public Class CalendarEventsLayoutPanel
 
     Protected m_ColumnPosition As IList(Of Double) = New List(Of Double)
     Public Shared ReadOnly EventButtonStyeProperty As DependencyProperty = DependencyProperty.Register("EventButtonStye", GetType(Style), GetType(CalendarEventsLayoutPanel), New PropertyMetadata(Nothing))
-    Public Shared ReadOnly CalendarEventsProperty As DependencyProperty = DependencyProperty.Register("CalendarEvents", GetType(IList(Of ICalendarEvent)), GetType(CalendarEventsLayoutPanel), New PropertyMetadata(Nothing))
+    Public Shared ReadOnly CalendarEventsProperty As DependencyProperty = DependencyProperty.Register("CalendarEvents", GetType(IList(Of ICalendarEvent)), GetType(CalendarEventsLayoutPanel), New PropertyMetadata(Nothing, AddressOf OnCalendarEventsChanged))
     Public Shared ReadOnly EventItemCollectionProperty As DependencyProperty = DependencyProperty.Register("EventItemCollection", GetType(IList(Of EventLayoutWrapper)), GetType(CalendarEventsLayoutPanel), New PropertyMetadata(Nothing))
     ''' <summary>
     ''' The RoutedCommand in the metadata is a default value, so one instance is shared by every

@@ -175,7 +175,7 @@ Public Class CalendarWeekControl
     DependencyProperty.Register("FirstDayOfWeek", _
     GetType(DayOfWeek), GetType(CalendarWeekControl), _
     New PropertyMetadata( _
-        System.Windows.Controls.Calendar.FirstDayOfWeekProperty.DefaultMetadata.DefaultValue))
+        System.Windows.Controls.Calendar.FirstDayOfWeekProperty.DefaultMetadata.DefaultValue, AddressOf OFirstDayOfWeekChanged))
 
     Public Property FirstDayOfWeek() As DayOfWeek
         Get
@@ -192,7 +192,7 @@ Public Class CalendarWeekControl
         If aCalendarWeek Is Nothing Then
             Return
         End If
-        aCalendarWeek.OnDisplayDateChanged(e)
+        aCalendarWeek.OnFirstDayOfWeekChanged(e)
     End Sub
 
     Public Shared ReadOnly IsReloadingProperty As DependencyProperty = _

@@ -52,7 +52,7 @@ Public Class ClockItem
     <DefaultValue(False), Browsable(False)>
     Public Property IsFocused As Boolean
         Get
-            Return CBool(GetValue(UIElement.IsFocusedProperty))
+            Return CBool(GetValue(IsFocusedPropertyKey.DependencyProperty))
         End Get
         Friend Set(ByVal value As Boolean)
             ' Only code in this assembly can set it. A change runs OnIsFocusedChanged, which

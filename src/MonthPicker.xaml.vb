@@ -52,6 +52,9 @@ Partial Public Class MonthPickerControl
         ' MonthBtn is not bound to HeaderMonth. Every path that changes HeaderDate must copy the
         ' name onto the button, or the day buttons report the old month.
         MonthBtn.Content = HeaderMonth
+        For day As Integer = 1 To 31
+            CType(FindName("btn" & day), Button).Content = day.ToString()
+        Next
     End Sub
 
 
@@ -69,7 +72,9 @@ Partial Public Class MonthPickerControl
     End Sub
 
     Private Sub NextBtn_Click(sender As Object, e As RoutedEventArgs)
-
+        HeaderDate = DateAdd(DateInterval.Month, 1, HeaderDate)
+        HeaderMonth = HeaderDate.ToString("MMMM")
+        MonthBtn.Content = HeaderMonth
     End Sub
 
     ''' <summary>

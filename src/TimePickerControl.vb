@@ -331,7 +331,7 @@ Public Class TimePickerControl
         Dim senderBox As TextBox = TryCast(sender, TextBox)
         Dim displatText As String = senderBox.Text
         If displatText.Contains(":") AndAlso isInvariantCulture Then
-            displatText.Replace(":", "").Trim()
+            displatText = displatText.Replace(":", "").Trim()
         End If
 
         ' Any "a" or "p" anywhere in the text counts, not only a full "AM" or "PM".
