@@ -281,7 +281,7 @@ Module UIExtentionMethods
                             ' here, so every candidate met after the first, and the first itself,
                             ' must be a Control.
                             If CType(Child, Controls.Control).TabIndex < CType(MinimumTabIndexedControl, Controls.Control).TabIndex AndAlso _
-                            (TypeOf Child Is Controls.TextBox OrElse TypeOf Child Is Controls.ComboBox OrElse TypeOf Child Is Controls.ListBox OrElse TypeOf Child Is Controls.ListView) Then
+                            (TypeOf Child Is System.Windows.Controls.TextBox OrElse TypeOf Child Is Controls.ComboBox OrElse TypeOf Child Is Controls.ListBox OrElse TypeOf Child Is Controls.ListView) Then
                                 MinimumTabIndexedControl = CType(Child, T)
                             End If
                         End If
