@@ -21,7 +21,8 @@ Public Class CommunicationServerFixture
             "CommunicationTemplate|REMIND|Appointment Reminder", "SentByLevel|CLINIC|Clinic",
             "CommunicationType|LETTER|Letter", "CommunicationType|TEXT|Text Message",
             "ReferenceTables|AppointmentType|Appointment types", "ReferenceTables|AuditReason|Audit reasons",
-            "NewsLink|https://news.example.org/wic|News", "NewsLink|notalink|Broken"})
+            "NewsLink|https://news.example.org/wic|News", "NewsLink|notalink|Broken",
+            "OutreachType|SCHOOL|School", "Agency|100|North Agency", "Agency|200|South Agency", "Clinic|101|North Clinic"})
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = StandInServerFixture.FreePort()
         m_Server.Start(port)
@@ -153,6 +154,20 @@ Public Class CommunicationScreensTests
 
         Assert.Equal("In-Progress", vm.Status)
         Assert.Empty(vm.Details)
+    End Sub
+
+    <Fact>
+    Public Sub OutreachListsComeFromTheServerAndSelectionKeepsTheOtherList()
+        Dim vm As New AddEditViewOutreachOrganizationVM(m_Facade)
+        Assert.Equal({"School"}, vm.OutreachTypeList.Select(Function(t) t.ItemValue))
+        vm.SelectionChangedCommand.Execute(New List(Of Object) From {vm.ClinicList(0)})
+
+        vm.SelectionChangedCommand.Execute(New List(Of Object) From {vm.LocalAgencyList(1)})
+        vm.DeselectCommand.Execute(New List(Of Object))
+
+        Assert.Equal({False, True}, vm.LocalAgencyList.Select(Function(a) a.IsSelected))
+        Assert.True(vm.ClinicList(0).IsSelected)
+        Assert.True(vm.PageIsDirty)
     End Sub
 
     <Fact>
