@@ -93,15 +93,15 @@ Public NotInheritable Class AllowableCharTextBoxBehavior
     End Function
 
     ''' <summary>
-    ''' Each character is stored as AscW minus 21. Example: "A" (65) becomes key 44. Duplicates are
+    ''' Each character is stored as the Key of its virtual-key code. Example: "A" (65) becomes key 44, "0" key 34. Duplicates are
     ''' skipped.
     ''' </summary>
     Public Shared Function CommaDelimittedDictionary(ByVal chararray As Char()) As Dictionary(Of Integer, Boolean)
 
         For Each inputchar As Char In chararray
             If Not Object.Equals(","c, inputchar) Then
-                If Not _Dictionary.ContainsKey(AscW(inputchar) - 21) Then
-                    _Dictionary.Add(AscW(inputchar) - 21, True)
+                If Not _Dictionary.ContainsKey(CInt(KeyInterop.KeyFromVirtualKey(AscW(inputchar)))) Then
+                    _Dictionary.Add(CInt(KeyInterop.KeyFromVirtualKey(AscW(inputchar))), True)
                 End If
             End If
         Next
@@ -109,14 +109,14 @@ Public NotInheritable Class AllowableCharTextBoxBehavior
     End Function
 
     ''' <summary>
-    ''' Adds every key from before to after inclusive, using the same minus-21 offset. If before is
+    ''' Adds every key from before to after inclusive, mapped the same way. If before is
     ''' greater than after, nothing is added.
     ''' </summary>
     Public Shared Function InitializeDictionary(ByVal before As Char, ByVal after As Char) As Dictionary(Of Integer, Boolean)
 
-        Dim FirstPosition As Integer = AscW(before) - 21
+        Dim FirstPosition As Integer = CInt(KeyInterop.KeyFromVirtualKey(AscW(before)))
 
-        Dim LastPosition As Integer = AscW(after) - 21
+        Dim LastPosition As Integer = CInt(KeyInterop.KeyFromVirtualKey(AscW(after)))
 
         For Count As Integer = FirstPosition To LastPosition
             If Not _Dictionary.ContainsKey(Count) Then

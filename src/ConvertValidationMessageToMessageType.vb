@@ -20,6 +20,6 @@ Public Class ConvertValidationMessageToMessageType
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-		Return New NotImplementedException
+		Throw New NotImplementedException
     End Function
 End Class

@@ -94,9 +94,11 @@ DependencyProperty.Register("DeleteCommand", GetType(ICallbackCommand), _
 
     Protected Overrides Sub OnAttached()
         MyBase.OnAttached()
+        AssociatedObject.AddHandler(DataGridDeleteButton.DeleteRowEvent, New RoutedEventHandler(AddressOf OnDeleteRowEvent))
     End Sub
 
     Protected Overrides Sub OnDetaching()
+        AssociatedObject.RemoveHandler(DataGridDeleteButton.DeleteRowEvent, New RoutedEventHandler(AddressOf OnDeleteRowEvent))
         MyBase.OnDetaching()
     End Sub
 End Class
@@ -171,7 +173,7 @@ Public Class ConfirmDeleteCommand
     ''' When both the stored and the given parameter are Nothing, a new Object is substituted so
     ''' Delete is never executed with Nothing.
     ''' </summary>
-    Public Sub ConfirmationCallback(ByVal value As Object)
+    Public Sub ConfirmationCallback(ByVal value As Object) Implements ICallbackCommand.ConfirmationCallback
         If Parameter Is Nothing Then
             If value Is Nothing Then
                 Parameter = New Object

@@ -71,13 +71,13 @@ Public Class FocusHelper
     'Dependency Property for Topmost Elment
     Public Shared ReadOnly TopMostWhenInKeyboardFocusProperty As DependencyProperty =
             DependencyProperty.RegisterAttached("TopMostWhenInKeyboardFocus",
-                                                GetType(Boolean), GetType(FrameworkElement),
+                                                GetType(Boolean), GetType(FocusHelper),
                                                 New UIPropertyMetadata(False, AddressOf OnTopMostWhenInKeyboardFocusChanged))
 
     'Dependency Property for topmostelement
     Public Shared ReadOnly TopmostElementProperty As DependencyProperty =
             DependencyProperty.RegisterAttached("TopmostElement",
-                                                GetType(Boolean), GetType(FrameworkElement),
+                                                GetType(Boolean), GetType(FocusHelper),
                                                 New UIPropertyMetadata(False, AddressOf OnTopmostElementChanged))
 
     ''' <summary>
@@ -85,7 +85,7 @@ Public Class FocusHelper
     ''' </summary>
     Public Shared ReadOnly DefaultZIndexProperty As DependencyProperty =
             DependencyProperty.RegisterAttached("DefaultZIndex",
-                                                GetType(Integer?), GetType(FrameworkElement),
+                                                GetType(Integer?), GetType(FocusHelper),
                                                 New UIPropertyMetadata(Nothing, AddressOf OnDefaultZIndexChanged))
 
 
@@ -363,14 +363,17 @@ Public Class FocusHelper
         Dim element As UIElement = TryCast(sender, UIElement)
         If element Is Nothing Then Return
 
-        ' The access key handler is registered only if a command is set, the group is not
+        ' The access key and Enter handlers are registered only if a command is set, the group is not
         ' read-only and CanExecute passes at the moment the property changes. These conditions are
         ' not checked again until the property changes.
         If command IsNot Nothing AndAlso Not CBool(sender.GetValue(SecurityBehaviors.GroupReadOnlyProperty)) AndAlso command.CanExecute(Nothing) Then
             AccessKeyManager.RemoveAccessKeyPressedHandler(sender, AddressOf OnDefaultAccessKeyPressed)
             AccessKeyManager.AddAccessKeyPressedHandler(sender, AddressOf OnDefaultAccessKeyPressed)
+            element.RemoveHandler(UIElement.PreviewKeyDownEvent, m_DefaultCommandPreviewKeyDown)
+            element.AddHandler(UIElement.PreviewKeyDownEvent, m_DefaultCommandPreviewKeyDown)
         Else
             AccessKeyManager.RemoveAccessKeyPressedHandler(sender, AddressOf OnDefaultAccessKeyPressed)
+            element.RemoveHandler(UIElement.PreviewKeyDownEvent, m_DefaultCommandPreviewKeyDown)
         End If
     End Sub
 
@@ -568,7 +571,7 @@ Public Class FocusHelper
             Return
         End If
         If CBool(_txtBox.GetValue(TrimSpacesInTextboxProperty)) Then
-            _txtBox.Text.Trim()
+            _txtBox.Text = _txtBox.Text.Trim()
         End If
         ' A length at or above MaxLength counts as full. Focus moves only if this box still holds
         ' keyboard focus.

@@ -246,11 +246,11 @@ Public NotInheritable Class KeyBindingHelper
     End Sub
 
     Public Shared Function GetKeysDown(ByVal element As DependencyObject) As String
-        Return TryCast(element.GetValue(DisplayKeysProperty), String)
+        Return TryCast(element.GetValue(KeysDownProperty), String)
     End Function
 
     Public Shared Sub SetKeysDown(ByVal element As DependencyObject, ByVal value As String)
-        element.SetValue(DisplayKeysProperty, value)
+        element.SetValue(KeysDownProperty, value)
     End Sub
 
 
@@ -438,11 +438,11 @@ Public NotInheritable Class KeyBindingHelper
 
     End Sub
 
-    Public Shared Function GetKeyBindingDisplayed(ByVal element As DependencyObject) As String
-        Return TryCast(element.GetValue(KeyBindingDisplayedProperty), String)
+    Public Shared Function GetKeyBindingDisplayed(ByVal element As DependencyObject) As Boolean
+        Return CBool(element.GetValue(KeyBindingDisplayedProperty))
     End Function
 
-    Public Shared Sub SetKeyBindingDisplayed(ByVal element As DependencyObject, ByVal value As String)
+    Public Shared Sub SetKeyBindingDisplayed(ByVal element As DependencyObject, ByVal value As Boolean)
         element.SetValue(KeyBindingDisplayedProperty, value)
     End Sub
 
@@ -463,7 +463,7 @@ Public NotInheritable Class KeyBindingHelper
         keyBinding.CommandTarget = frameworkElement
         ' Writes the key first and then the modifiers, the order that
         ' OnDependentDisplayKeysChanged splits and matches.
-        frameworkElement.SetValue(DisplayKeysProperty, KeysDownListHelper.ConvertKeyToStringWithUniqueModifiers(keyBinding.Key) & "+" & keyBinding.Modifiers.ToString().Replace(","c, "+"c).Remove(" "))
+        frameworkElement.SetValue(DisplayKeysProperty, KeysDownListHelper.ConvertKeyToStringWithUniqueModifiers(keyBinding.Key) & "+" & keyBinding.Modifiers.ToString().Replace(","c, "+"c).Replace(" ", ""))
         ' Binds KeysDown to Instance.LocalKeysDown so every key press or release reaches
         ' OnKeysDownChanged for this element.
         frameworkElement.AddBindingDP(Instance, LocalKeysDownProperty, KeysDownProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.Default, Nothing)

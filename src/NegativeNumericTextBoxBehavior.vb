@@ -20,7 +20,7 @@ Public NotInheritable Class NegativeNumericTextBoxBehavior
         DependencyProperty.RegisterAttached( _
             "IsEnabled", _
             GetType(Boolean), _
-            GetType(NumericTextBoxBehavior), _
+            GetType(NegativeNumericTextBoxBehavior), _
             New UIPropertyMetadata(False, AddressOf OnEnabledStateChanged))
 
     Private Shared Sub OnEnabledStateChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)

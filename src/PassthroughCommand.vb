@@ -70,7 +70,7 @@ Public Class PassthroughCommand
     ''' <summary>
     ''' Same field the constructors fill; must be set before the first Execute.
     ''' </summary>
-    Public Property ExecutionCallback As Action(Of Object)
+    Public Property ExecutionCallback As Action(Of Object) Implements ICallbackCommand.ExecutionCallback
         Get
             Return m_Execute
         End Get

@@ -53,7 +53,7 @@ Public Class SearchTextBox
 
         If e.Key = Key.Return OrElse e.Key = Key.Return Then
             '' Force the source data and run our command
-            Me.GetBindingExpression(TextProperty).UpdateSource()
+            Me.GetBindingExpression(TextProperty)?.UpdateSource()
 
             ' No parameter is passed; the command reads the search text from the bound source
             ' that was just updated.

@@ -57,7 +57,7 @@ Partial Public Class TypeAheadComboBox
     ''' </summary>
     Public Shared ReadOnly DefaultIndexProperty As DependencyProperty = DependencyProperty.Register("DefaultIndex",
                                                                                                     GetType(Integer?),
-                                                                                                    GetType(PopupContentControl),
+                                                                                                    GetType(TypeAheadComboBox),
                                                                                                     New FrameworkPropertyMetadata(New PropertyChangedCallback(AddressOf DefaultIndex_PropertyChanged)))
 
     ''' <summary>

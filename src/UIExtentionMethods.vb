@@ -407,6 +407,7 @@ Module UIExtentionMethods
     ''' <summary>
     ''' Direct children only, filtered to T.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetVisualChildren(Of T As DependencyObject)(ByVal Source As DependencyObject) As IList(Of T)
         Dim Counter As Integer = Nothing
         Dim VisualChildren As IList = New List(Of DependencyObject)

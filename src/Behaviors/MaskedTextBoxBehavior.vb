@@ -353,7 +353,7 @@ Namespace Behaviors
             _ProcessingKeystrokes = True
             ' A key whose character is not a control character is handled entirely here and marked
             ' handled so the TextBox never inserts it. Other keys keep their default handling.
-            If Not Char.IsControl(e.ToChar()) Then
+            If Not Char.IsControl(KeyEventArgsExtensions.ToChar(e)) Then
                 ProcessInputKeystrokes(e)
                 'we've handled the key.   It does not need to be processed by the
                 'Keydown
@@ -498,10 +498,10 @@ Namespace Behaviors
             Dim startpos As Integer = CaretIndex
             'make sure the character matches the position.  We aren't going to move
             'characters around
-            If isCharGoodAtPosition(e.ToChar(), startpos) Then
+            If isCharGoodAtPosition(KeyEventArgsExtensions.ToChar(e), startpos) Then
                 CaretIndex = startpos
                 ' Case rules apply only after the character has been accepted for the position.
-                Dim newchr As Char = EnforceCaseConstraints(e.ToChar(), startpos)
+                Dim newchr As Char = EnforceCaseConstraints(KeyEventArgsExtensions.ToChar(e), startpos)
                 ReplaceCharacter(newchr)
                 MoveForward()
                 'Start at next editable point, wrap off the end if necessary
@@ -522,7 +522,7 @@ Namespace Behaviors
                 ' backslash.
                 If nextmask.Chars(0) = "\" Then nextmask = nextmask.Chars(1).ToString
 
-                If nextmask.Chars(0) = e.ToChar() Then
+                If nextmask.Chars(0) = KeyEventArgsExtensions.ToChar(e) Then
                     'this is a special case, and we will move the next character in, shift all the text to
                     'the right up to the cursor over one character, and insured formatting
                     'so...if mask is (##:##), and current text is (12:__), and you are at position (2)

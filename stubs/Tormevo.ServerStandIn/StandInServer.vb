@@ -1,6 +1,6 @@
 ' Stand-in for the data server behind Tormevo.ProxyService (which can't be had): serves the
 ' proxies' operations over HTTP on this machine's loopback (localhost), keeps saved records in memory, answers searches
-' from them, and reads reference lists, versions and sign-in users from a plain data file.
+' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries).
 Imports System.IO
 Imports System.Net
 Imports System.Runtime.Serialization
@@ -21,6 +21,7 @@ Public Class StandInServer
     Private ReadOnly m_Lists As New Dictionary(Of String, List(Of String()))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly m_Records As New Dictionary(Of String, List(Of DataRecord))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly m_Listener As New HttpListener()
+    Private ReadOnly m_FilesFolder As String
     Private m_LastId As Integer
 #End Region
 
@@ -29,6 +30,7 @@ Public Class StandInServer
     ''' Reads the data file.
     ''' </summary>
     Public Sub New(dataFile As String)
+        m_FilesFolder = Path.GetDirectoryName(Path.GetFullPath(dataFile))
         For Each line As String In File.ReadAllLines(dataFile)
             If line.Trim().Length = 0 OrElse line.TrimStart().StartsWith("#") Then Continue For
             Dim parts As String() = line.Split("|"c).Select(Function(p) p.Trim()).ToArray()
@@ -69,6 +71,10 @@ Public Class StandInServer
     End Sub
 
     Private Sub Answer(context As HttpListenerContext)
+        If context.Request.HttpMethod = "GET" Then
+            ServeFile(context)
+            Return
+        End If
         Dim response As New ServiceResponse()
         Try
             Dim reader As New DataContractSerializer(GetType(ServiceRequest))
@@ -83,6 +89,23 @@ Public Class StandInServer
         context.Response.ContentType = "text/xml; charset=utf-8"
         context.Response.ContentLength64 = body.Length
         context.Response.OutputStream.Write(body.ToArray(), 0, CInt(body.Length))
+        context.Response.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Answers a GET with the file of that path beside the data file (e.g. the spelling
+    ''' dictionaries in dictionaries/) and its Last-Modified date; 404 when there is none.
+    ''' </summary>
+    Private Sub ServeFile(context As HttpListenerContext)
+        Dim filePath As String = Path.Combine(m_FilesFolder, Uri.UnescapeDataString(context.Request.Url.AbsolutePath.TrimStart("/"c)))
+        If File.Exists(filePath) Then
+            Dim body As Byte() = File.ReadAllBytes(filePath)
+            context.Response.AddHeader("Last-Modified", File.GetLastWriteTimeUtc(filePath).ToString("R"))
+            context.Response.ContentLength64 = body.Length
+            context.Response.OutputStream.Write(body, 0, body.Length)
+        Else
+            context.Response.StatusCode = 404
+        End If
         context.Response.Close()
     End Sub
 

@@ -7,13 +7,14 @@ Namespace AttachedBehaviors.Extentions
 Friend Module AttachedBehaviorExtentionMethods
 
     ''' <summary>
-    ''' Shows Value as a HotkeyHint at the element's top-left corner. The label and adorner are
+    ''' Shows Value as a HotkeyInputControl at the element's top-left corner. The label and adorner are
     ''' built first, so they are thrown away when no adorner layer is found.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub AttachHotkeyDispayAdorner(ByVal Element As UIElement, ByVal Value As String)
         'Create the Adorner Label
 
-        Dim HotkeyHelpLabel = New HotkeyHint
+        Dim HotkeyHelpLabel = New HotkeyInputControl
         HotkeyHelpLabel.Text = Value
 
         'Create the Adorner
@@ -30,6 +31,7 @@ Friend Module AttachedBehaviorExtentionMethods
     End Sub
 
     'Removes the adorners whose content is of type T from the Element
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub RemoveAdornerFromElementWithContentType(Of T)(ByVal Element As UIElement)
         'Get the Adorner Layer
         Dim AdornerLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(Element)

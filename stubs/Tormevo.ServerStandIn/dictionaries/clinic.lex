@@ -1,0 +1,10 @@
+#LID 1033
+anthropometric
+breastfeeding
+certification
+recertification
+hemoglobin
+hematocrit
+formula
+participant
+proxy
