@@ -348,7 +348,7 @@ Sub New(ByVal adornedElement As UIElement)
 
             Dim obj As DependencyObject = TryCast(Content, DependencyObject)
 
-            If VisualTreeHelper.GetChildrenCount(obj) = 0 Then
+            If VisualTreeHelper.GetChildrenCount(obj) > 0 Then
                 For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(obj) - 1
                     Dim child As UIElement = TryCast(VisualTreeHelper.GetChild(obj, i), UIElement)
                     child.Measure(infiniteSize)

@@ -645,8 +645,8 @@ Public Class AdorningPanel
         ' An unset maximum (NaN) leaves the size unchanged.
         If Not Double.IsNaN(Me.HeightMaximum) And DesiredSize.Height > Me.HeightMaximum Then DesiredSize.Height = HeightMaximum
         If Not Double.IsNaN(Me.WidthMaximum) And DesiredSize.Width > Me.WidthMaximum Then DesiredSize.Width = WidthMaximum
-        If Not Double.IsNaN(Me.HeightMinimum) And DesiredSize.Height > Me.HeightMinimum Then DesiredSize.Height = HeightMinimum
-        If Not Double.IsNaN(Me.WidthMinimum) And DesiredSize.Width > Me.WidthMinimum Then DesiredSize.Width = WidthMinimum
+        If Not Double.IsNaN(Me.HeightMinimum) And DesiredSize.Height < Me.HeightMinimum Then DesiredSize.Height = HeightMinimum
+        If Not Double.IsNaN(Me.WidthMinimum) And DesiredSize.Width < Me.WidthMinimum Then DesiredSize.Width = WidthMinimum
 
     End Sub
     Private Function DetermineX() As Double

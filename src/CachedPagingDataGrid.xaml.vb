@@ -38,11 +38,13 @@ Public Class CachedPagingDataGrid
         If oldValue IsNot Nothing Then
             RemoveHandler oldValue.PageNumberChanged, AddressOf OnPageNumberChanged
             RemoveHandler oldValue.PageCountChanged, AddressOf OnPageCountChanged
+            RemoveHandler oldValue.PagePreviewsChanged, AddressOf OnPagePreviewsChanged
         End If
 
         If newValue IsNot Nothing Then
             AddHandler newValue.PageNumberChanged, AddressOf OnPageNumberChanged
             AddHandler newValue.PageCountChanged, AddressOf OnPageCountChanged
+            AddHandler newValue.PagePreviewsChanged, AddressOf OnPagePreviewsChanged
             ' The change events only fire on later changes, so the current page and count are
             ' copied over now.
             Me.PageNumber = newValue.PageNumber

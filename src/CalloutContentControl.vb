@@ -201,7 +201,7 @@ Public Class CalloutContentControl
 			If TypeOf Content Is FrameworkElement Then
 				Dim e As FrameworkElement = Content
 				e.InvalidateMeasure()
-				e.Measure(New Size(ShellPage.CurrentPage.ActualHeight, ShellPage.CurrentPage.ActualWidth))
+				e.Measure(New Size(ShellPage.CurrentPage.ActualWidth, ShellPage.CurrentPage.ActualHeight))
 				constraint = e.DesiredSize
 
 				Me.Height = constraint.Height

@@ -83,6 +83,7 @@ Module UIExtentionMethods
     ''' <param name="element"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetLogicalParent(Of T As Visual)(element As Visual) As T
         While element IsNot Nothing
             Dim obj As T = TryCast(element, T)
@@ -407,6 +408,7 @@ Module UIExtentionMethods
     ''' <summary>
     ''' Direct children only, filtered to T.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetVisualChildren(Of T As DependencyObject)(ByVal Source As DependencyObject) As IList(Of T)
         Dim Counter As Integer = Nothing
         Dim VisualChildren As IList = New List(Of DependencyObject)

@@ -134,7 +134,7 @@ Public Class UniformConstrainingStackPanel
                     ' Slots are laid end to end: index 2 with 300-wide slots starts at X = 600.
                     slotPosition.X = (index * arrangeSize.Width)
                 Case Controls.Orientation.Vertical
-                    slotPosition.Y = -(index * arrangeSize.Height)
+                    slotPosition.Y = (index * arrangeSize.Height)
             End Select
 
             ' perform the arrange using a Rect for the new child element

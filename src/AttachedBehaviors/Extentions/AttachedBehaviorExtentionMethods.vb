@@ -10,6 +10,7 @@ Friend Module AttachedBehaviorExtentionMethods
     ''' Shows Value as a HotkeyHint at the element's top-left corner. The label and adorner are
     ''' built first, so they are thrown away when no adorner layer is found.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub AttachHotkeyDispayAdorner(ByVal Element As UIElement, ByVal Value As String)
         'Create the Adorner Label
 
@@ -30,6 +31,7 @@ Friend Module AttachedBehaviorExtentionMethods
     End Sub
 
     'Removes the adorners whose content is of type T from the Element
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub RemoveAdornerFromElementWithContentType(Of T)(ByVal Element As UIElement)
         'Get the Adorner Layer
         Dim AdornerLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(Element)
@@ -61,6 +63,7 @@ Friend Module AttachedBehaviorExtentionMethods
     ''' This matches on the adorner's own type, not its content. Matching adorners that do not
     ''' implement IDisposable are skipped.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub RemoveAdornerFromElementThatCastsTo(Of T)(ByVal Element As UIElement)
         'Get the Adorner Layer
         Dim AdornerLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(Element)
