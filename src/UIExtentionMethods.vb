@@ -83,6 +83,7 @@ Module UIExtentionMethods
     ''' <param name="element"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetLogicalParent(Of T As Visual)(element As Visual) As T
         While element IsNot Nothing
             Dim obj As T = TryCast(element, T)

@@ -63,6 +63,7 @@ Friend Module AttachedBehaviorExtentionMethods
     ''' This matches on the adorner's own type, not its content. Matching adorners that do not
     ''' implement IDisposable are skipped.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub RemoveAdornerFromElementThatCastsTo(Of T)(ByVal Element As UIElement)
         'Get the Adorner Layer
         Dim AdornerLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(Element)
