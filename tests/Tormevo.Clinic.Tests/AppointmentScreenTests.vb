@@ -1,0 +1,102 @@
+Imports System.IO
+Imports Tormevo.Clinic.ViewModel
+Imports Tormevo.ProxyService
+Imports Tormevo.ProxyService.FacadeProxy
+Imports Tormevo.ServerStandIn
+Imports Xunit
+
+''' <summary>
+''' Starts the server stand-in with the reference lists of the appointment screens.
+''' </summary>
+Public Class AppointmentServerFixture
+    Implements IDisposable
+
+    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
+    Private ReadOnly m_Server As StandInServer
+
+    Public ReadOnly Property Facade As DataFacadeProxy
+
+    Public Sub New()
+        File.WriteAllLines(m_DataFile, {"User|admin|pw|Administrator|Administrator", "User|clerk|pw|Clerk|Clerk",
+                           "Clinic|101|North Clinic", "Staff|S1|Ann Berg", "StaffRole|R1|Nutritionist", "StaffRole|R2|Clerk",
+                           "SlotInterval|15|15 minutes", "AppointmentType|CERT|Certification",
+                           "NutritionEducationSubType|GRP|Group class", "NutritionEducationSubType|ONL|Online lesson"})
+        m_Server = New StandInServer(m_DataFile)
+        Dim port As Integer = StandInServerFixture.FreePort()
+        m_Server.Start(port)
+        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Server.Dispose()
+        File.Delete(m_DataFile)
+    End Sub
+
+End Class
+
+Public Class AppointmentScreenTests
+    Implements IClassFixture(Of AppointmentServerFixture)
+
+    Private ReadOnly m_Facade As DataFacadeProxy
+
+    Public Sub New(fixture As AppointmentServerFixture)
+        m_Facade = fixture.Facade
+    End Sub
+
+    Private Function Record(ParamArray pairs As String()) As DataRecord
+        Return New DataRecord With {.Fields = AppointmentScreens.Criteria(pairs)}
+    End Function
+
+    <Fact>
+    Public Sub SlotTemplateShowsTheStoredDayAndDropsAStaffMemberWhenSlotsGoToARole()
+        m_Facade.Save("SlotTemplate", Record("WeekDay", "Tuesday", "AssignedBy", "Staff", "LaborCategory", "S1", "LunchFrom", "12:00", "Clinic.101.Start", "08:00"))
+        m_Facade.Save("SlotTemplate", Record("WeekDay", "Friday", "AssignedBy", "Role", "LaborCategory", "R1"))
+        Dim vm As New AppointmentSlotTemplateViewModel(m_Facade, "Tuesday")
+
+        Assert.True(vm.OP_DATA.Wics_staff_assignedByWICStaffRole)
+        Assert.Equal("12:00", vm.OP_DATA.LUNCH_FROM)
+        Assert.Equal("08:00", Assert.Single(vm.OP_DATA.CLINICS).CLINIC_START_TIME)
+        Assert.Equal(1, vm.OP_DATA.Rank_list.Single(Function(r) r.CATEGORY_DESCRIPTION = "Nutritionist").COUNT)
+
+        vm.rolesCollectionChanged.Execute(Nothing)
+
+        Assert.Null(vm.OP_DATA.Labor_category_nbr)
+    End Sub
+
+    <Fact>
+    Public Sub AddingAnAppointmentTypeSavesItAndRefusesADuplicate()
+        Dim vm As New ManageAppointmentTypes(m_Facade)
+        Assert.Equal("Certification", Assert.Single(vm.AppointmentTypes).AppointmentTypeValue)
+
+        vm.NewAppointmentTypeValue = "Breastfeeding Peer Visit"
+        vm.AddAppointmentTypeCommand.Execute(Nothing)
+        Assert.Contains("Breastfeeding Peer Visit", New ManageAppointmentTypes(m_Facade).AppointmentTypes.Select(Function(t) t.AppointmentTypeValue))
+
+        vm.NewAppointmentTypeValue = "certification"
+        vm.AddAppointmentTypeCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+        Assert.Single(m_Facade.Search("AppointmentType", New Dictionary(Of String, String)))
+    End Sub
+
+    <Fact>
+    Public Sub AppointmentProfileShowsTheStoredProfileEditableOnlyByAnAdministrator()
+        Dim saved As DataRecord = m_Facade.Save("AppointmentProfile", Record("Kind", "Custom"))
+        LoginVM.CurrentUser = m_Facade.SignIn("clerk", "pw")
+        Dim clerkView As New CustomAppointment(m_Facade)
+        LoginVM.CurrentUser = m_Facade.SignIn("admin", "pw")
+
+        Assert.Equal(saved.Id, clerkView.ProfileId)
+        Assert.False(clerkView.HasChangePrivileges)
+        Assert.True(New CustomAppointment(m_Facade).HasChangePrivileges)
+        Assert.Null(New SubTypeAppointment(m_Facade).ProfileId)
+    End Sub
+
+    <Fact>
+    Public Sub NutritionEducationTypeChecksTheSubTypesItsProfileOffers()
+        m_Facade.Save("AppointmentProfile", Record("Kind", "SystemDefinedNutritionEducation", "SubTypes", "ONL"))
+        Dim vm As New SystemDefinedNutritionEducationAppointmentType(m_Facade)
+
+        Assert.Equal({"GRP:False", "ONL:True"}, vm.NutritionEducationAppointmentTypeSubTypesList.Select(Function(s) s.AppointmentTypeSubTypeId & ":" & s.AddSubType))
+    End Sub
+
+End Class
