@@ -100,3 +100,27 @@ Public Class AppointmentScreenTests
     End Sub
 
 End Class
+
+Public Class DuplicateAppointmentsTests
+    Implements IClassFixture(Of AppointmentServerFixture)
+
+    Private ReadOnly m_Facade As DataFacadeProxy
+
+    Public Sub New(fixture As AppointmentServerFixture)
+        m_Facade = fixture.Facade
+    End Sub
+
+    <Fact>
+    Public Sub OnlyAClientBookedTwiceOnOneDayIsListed()
+        For Each booking As String() In {({"C1", "Mia", "2026-03-02"}), ({"C1", "Mia", "2026-03-02"}), ({"C2", "Ben", "2026-03-02"}), ({"C1", "Mia", "2026-03-03"})}
+            m_Facade.Save("Appointment", New DataRecord With {.Fields = AppointmentScreens.Criteria("ClinicId", "101", "ClientId", booking(0), "ClientFirstName", booking(1), "Date", booking(2))})
+        Next
+        m_Facade.Save("ClinicSetting", New DataRecord With {.Fields = AppointmentScreens.Criteria("ClinicId", "101", "CategoryId", "SAT")})
+
+        Dim vm As New DuplicateAppointmentsViewModel(m_Facade, "101")
+
+        Assert.Equal({"Mia", "Mia"}, vm.DuplicateAppointments.Select(Function(a) a.CLIENT_FIRST_NAME))
+        Assert.Equal("SAT", vm._currentClinic.clinic_category_id)
+    End Sub
+
+End Class
