@@ -20,7 +20,7 @@ Public Class AppointmentServerFixture
         File.WriteAllLines(m_DataFile, {"User|admin|pw|Administrator|Administrator", "User|clerk|pw|Clerk|Clerk",
                            "Clinic|101|North Clinic", "Staff|S1|Ann Berg", "StaffRole|R1|Nutritionist", "StaffRole|R2|Clerk",
                            "SlotInterval|15|15 minutes", "AppointmentType|CERT|Certification",
-                           "NutritionEducationSubType|GRP|Group class", "NutritionEducationSubType|ONL|Online lesson"})
+                           "NutritionEducationSubType|GRP|Group class", "NutritionEducationSubType|ONL|Online lesson", "AssetGroup|SCALE|Scales"})
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = StandInServerFixture.FreePort()
         m_Server.Start(port)
@@ -121,6 +121,29 @@ Public Class DuplicateAppointmentsTests
 
         Assert.Equal({"Mia", "Mia"}, vm.DuplicateAppointments.Select(Function(a) a.CLIENT_FIRST_NAME))
         Assert.Equal("SAT", vm._currentClinic.clinic_category_id)
+    End Sub
+
+End Class
+
+Public Class AssetTemplateTests
+    Implements IClassFixture(Of AppointmentServerFixture)
+
+    Private ReadOnly m_Facade As DataFacadeProxy
+
+    Public Sub New(fixture As AppointmentServerFixture)
+        m_Facade = fixture.Facade
+    End Sub
+
+    <Fact>
+    Public Sub EachAssetGroupIsATabWithItsStoredTemplatesAndTheScreenIsNotLeftBusy()
+        m_Facade.Save("AssetTemplate", New DataRecord With {.Fields = AppointmentScreens.Criteria("GroupCode", "SCALE", "Name", "Infant scale")})
+
+        Dim vm As New AssetTemplateManagementViewModel(m_Facade)
+
+        Dim group As AssetGroup = Assert.Single(vm.AssetGroups)
+        Assert.Equal("Scales", group.GroupLabel)
+        Assert.Equal("Infant scale", Assert.Single(group.Templates)("Name"))
+        Assert.False(vm.IsBusy)
     End Sub
 
 End Class
