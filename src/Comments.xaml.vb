@@ -66,8 +66,15 @@ Public Class Comments
         CType(o, Comments).OnCommentTextPropertyChanged(e)
     End Sub
 
+    ''' <summary>
+    ''' Shows the text in the box, unless it came from the box.
+    ''' </summary>
     Protected Overridable Sub OnCommentTextPropertyChanged(ByVal e As DependencyPropertyChangedEventArgs)
+        If RichTextEditor.GetPlainText(CommentsRichTextBox) <> If(CStr(e.NewValue), String.Empty) Then RichTextEditor.SetPlainText(CommentsRichTextBox, CStr(e.NewValue))
+    End Sub
 
+    Private Sub CommentsRichTextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
+        CommentText = RichTextEditor.GetPlainText(CommentsRichTextBox)
     End Sub
 
     Public Shared ReadOnly CommentIsReadOnlyProperty As DependencyProperty = _
@@ -268,8 +275,8 @@ Public Class Comments
             HideButton_Click(Nothing, Nothing)
             e.Handled = True
         ElseIf e.Key = Key.M And KeyBoard.Modifiers = (ModifierKeys.Control Or ModifierKeys.Alt) Then
-            Dim minMaxButtonStackPanel As StackPanel = GetNamedChild(Of StackPanel)(Me, "PART_MinMaxButtonStackPanel")
-            Dim maxRestoreButton As Button = GetNamedChild(Of Button)(minMaxButtonStackPanel, "PART_MaxRestoreButton")
+            Dim minMaxButtonStackPanel As StackPanel = UIExtentionMethods.GetNamedChild(Of StackPanel)(Me, "PART_MinMaxButtonStackPanel")
+            Dim maxRestoreButton As Button = UIExtentionMethods.GetNamedChild(Of Button)(minMaxButtonStackPanel, "PART_MaxRestoreButton")
 
             If maxRestoreButton IsNot Nothing Then
                 MaxRestoreButton_Click(maxRestoreButton, Nothing)

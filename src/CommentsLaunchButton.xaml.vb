@@ -234,7 +234,7 @@ Public Class CommentsLaunchButton
                 m_CommentControl = New Comments
 
                 'Set values for the comment control's properties
-                m_CommentControl.PopupParent = Me.GetVisualParent(Of PopupContainer)()
+                m_CommentControl.PopupParent = UIExtentionMethods.GetVisualParent(Of PopupContainer)(Me)
 
                 ' Title and read-only state are bound to this button, so later changes reach an
                 ' open panel.
@@ -272,7 +272,7 @@ Public Class CommentsLaunchButton
             Me.m_ThreadedCommentsControl = New ThreadedComments
 
             ' The popup parent is looked up from the visual tree at the moment of the first click.
-            m_ThreadedCommentsControl.PopupParent = Me.GetVisualParent(Of PopupContainer)()
+            m_ThreadedCommentsControl.PopupParent = UIExtentionMethods.GetVisualParent(Of PopupContainer)(Me)
 
             'Set dataContext for ThreadedComments
             m_ThreadedCommentsControl.DataContext = Me.ThreadedCommentsViewModel

@@ -1074,7 +1074,7 @@ Partial Public Class PopupContainer
         Else
             If m_CommentControl Is Nothing Then
                 m_CommentControl = New Comments()
-                m_CommentControl.PopupParent = Me.GetVisualParent(Of PopupContainer)()
+                m_CommentControl.PopupParent = UIExtentionMethods.GetVisualParent(Of PopupContainer)(Me)
                 m_CommentControl.TitleText = GetCommentTitle()
 
                 ' The binding is TwoWay, so text typed in the panel flows back into CommentText.
@@ -1117,7 +1117,7 @@ Partial Public Class PopupContainer
     Private Sub HandleThreadedComments()
         If m_ThreadedCommentsControl Is Nothing Then
             m_ThreadedCommentsControl = New ThreadedComments()
-            m_ThreadedCommentsControl.PopupParent = Me.GetVisualParent(Of PopupContainer)()
+            m_ThreadedCommentsControl.PopupParent = UIExtentionMethods.GetVisualParent(Of PopupContainer)(Me)
             ' The DataContext is fixed at creation. When ThreadedCommentsViewModel changes, the
             ' existing control is dropped so that the next click builds one bound to the new view
             ' model.
@@ -1263,7 +1263,6 @@ Partial Public Class PopupContainer
         If m_HelpButton Is Nothing Then
             m_HelpButton = TryCast(Me.Template.FindName("Part_HelpButton", Me), Button)
             If m_HelpButton IsNot Nothing Then
-                AddHandler m_HelpButton.Click, AddressOf HelpButton_Click
                 ' An empty ContextHelpLink always hides the help button, whatever ShowHelpButton
                 ' says.
                 If String.IsNullOrEmpty(CStr(Me.GetValue(AttachedProperties.ContextHelpLinkProperty))) Then

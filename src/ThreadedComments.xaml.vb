@@ -33,6 +33,7 @@ Public Partial Class ThreadedComments
 
     m_BehaviorCollection.Add(m_MouseDragElememtBehavior)
 
+    MessageBoxPresenter.Attach()
   End Sub
 #Region "Class Members"
   Private m_MainGrid As Grid
@@ -133,7 +134,7 @@ Public Partial Class ThreadedComments
   ''' <summary>
   ''' Defines the AddButtonVisible dependency property.
   ''' </summary>
-  Public Shared ReadOnly AddButtonVisibleProperty As DependencyProperty = DependencyProperty.Register("AddButtonVisible", GetType(Boolean), GetType(DataInputForm), New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.AffectsRender))
+  Public Shared ReadOnly AddButtonVisibleProperty As DependencyProperty = DependencyProperty.Register("AddButtonVisible", GetType(Boolean), GetType(ThreadedComments), New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.AffectsRender))
   ''' <summary>
   ''' Gets or sets whether or not the Add comment button is visible or not.
   ''' </summary>
@@ -219,7 +220,7 @@ New FrameworkPropertyMetadata(False))
       If m_ViewBaseViewModel Is Nothing Then
         If m_ViewBase Is Nothing Then
           'Find the parent ViewBase instance in the visual tree.
-          m_ViewBase = Me.GetVisualParent(Of ViewBase)()
+          m_ViewBase = UIExtentionMethods.GetVisualParent(Of ViewBase)(Me)
         End If
 
         If m_ViewBase IsNot Nothing Then
@@ -522,7 +523,7 @@ New FrameworkPropertyMetadata(False))
     Dim button As Button = CType(e.Source, Button)
     If button IsNot Nothing Then
       'Get the parent grid of the CommentItem.
-      Dim grid As Grid = button.GetLogicalParent(Of Grid)()
+      Dim grid As Grid = UIExtentionMethods.GetLogicalParent(Of Grid)(button)
       If grid IsNot Nothing Then
         Dim richTextEditor As RichTextEditor = grid.GetVisualChild(Of RichTextEditor)
         GiveFocusToRichTextBox(richTextEditor.RichTextBox)
@@ -582,11 +583,11 @@ New FrameworkPropertyMetadata(False))
 
           'HACKS because the Deletion delegate relies on which command to execute is get from y Clicked Event when using EventToCommand 
           If selectedCommentItem.IsNew AndAlso String.IsNullOrWhiteSpace(selectedCommentItem.PreviousCommentText) Then
-            OnDeleteMessageBoxClosed(New Clinic.ViewModel.MessageBoxButtonPressedEventArgs(Clinic.ViewModel.MessageBoxResult.Yes, itemTuple))
+            OnDeleteMessageBoxClosed(New Clinic.ViewModel.MessageBoxButtonPressedEventArgs(MessageBoxResult.Yes, itemTuple))
             Return
           End If
 
-          m_ViewBaseViewModel.ShowMessageBox(CType(String.Format(StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessage, commentDate), String), StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessageTitle, Clinic.ViewModel.MessageBoxButton.YesNo, Clinic.ViewModel.MessageBoxImage.Question, itemTuple,
+          m_ViewBaseViewModel.ShowMessageBox(CType(String.Format(StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessage, commentDate), String), StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessageTitle, MessageBoxButton.YesNo, MessageBoxImage.Question, itemTuple,
                               AddressOf OnDeleteMessageBoxClosed, False, False)
 
           ' Comment buttons stay disabled until OnDeleteMessageBoxClosed clears the flag again.
@@ -610,7 +611,7 @@ New FrameworkPropertyMetadata(False))
         ' The command must be restored before the Yes branch below, because that branch executes
         ' button.Command.
         button.Command = passedTuple.Item2
-        Dim buttonVisualParentAsPanel As Grid = button.GetVisualParent(Of Grid)()
+        Dim buttonVisualParentAsPanel As Grid = UIExtentionMethods.GetVisualParent(Of Grid)(button)
         buttonVisualParentAsPanel.IsEnabled = True
       End If
 
@@ -620,7 +621,7 @@ New FrameworkPropertyMetadata(False))
 
     ' On Yes, the delete command runs with the item that was stored as the button's
     ' CommandParameter.
-    If e.Result = Clinic.ViewModel.MessageBoxResult.Yes Then ' yes button pressed
+    If e.Result = MessageBoxResult.Yes Then ' yes button pressed
       If button IsNot Nothing AndAlso button.Command IsNot Nothing Then
         button.Command.Execute(button.CommandParameter)
       End If

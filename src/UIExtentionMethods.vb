@@ -457,27 +457,17 @@ Module UIExtentionMethods
     End Sub
     <Runtime.CompilerServices.Extension()>
     Public Function GetNamedChild(Of T As FrameworkElement)(parent As Visual, Name As String) As T
-        Dim child As T = Nothing
+        If parent Is Nothing Then Return Nothing
 
-        Dim numVisuals As Integer = VisualTreeHelper.GetChildrenCount(parent)
-
-        For i As Integer = 0 To numVisuals - 1
-            Dim v As Visual = CType(VisualTreeHelper.GetChild(parent, i), Visual)
-            child = TryCast(v, T)
-            If child Is Nothing Then
-                child = GetVisualChild(Of T)(v)
-            End If
-            Dim Control As FrameworkElement = TryCast(child, FrameworkElement)
-            If child IsNot Nothing Then
-                If Control.Name = Name Then
-                    Exit For
-                End If
-            End If
-
-
+        For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
+            Dim v As Visual = TryCast(VisualTreeHelper.GetChild(parent, i), Visual)
+            Dim child As T = TryCast(v, T)
+            If child IsNot Nothing AndAlso child.Name = Name Then Return child
+            child = GetNamedChild(Of T)(v, Name)
+            If child IsNot Nothing Then Return child
         Next
 
-        Return child
+        Return Nothing
     End Function
     <Runtime.CompilerServices.Extension()> _
     Public Function GetVisibleArea(ByVal visualElement As FrameworkElement) As Rect
