@@ -77,7 +77,7 @@ Public Class FixedThreadedComments
         Get
             If m_ViewBaseViewModel Is Nothing Then
                 If m_ViewBase Is Nothing Then
-                    m_ViewBase = Me.GetVisualParent(Of ViewBase)
+                    m_ViewBase = UIExtentionMethods.GetVisualParent(Of ViewBase)(Me)
                 End If
                 If Not m_ViewBase Is Nothing Then
                     m_ViewBaseViewModel = DirectCast(m_ViewBase.DataContext, ViewModelBase)
@@ -91,6 +91,7 @@ Public Class FixedThreadedComments
 
     Public Sub New()
         InitializeComponent()
+        MessageBoxPresenter.Attach()
     End Sub
 
 #Region "Event Handlers"
@@ -185,7 +186,7 @@ Public Class FixedThreadedComments
         ' DirectCast throws if the routed source is not a Button.
         Dim editButton As Button = DirectCast(e.Source, Button)
         If Not editButton Is Nothing Then
-            Dim detailPanel As Grid = editButton.GetLogicalParent(Of Grid)
+            Dim detailPanel As Grid = UIExtentionMethods.GetLogicalParent(Of Grid)(editButton)
             If Not detailPanel Is Nothing Then
                 Dim richTextEditor As RichTextEditor = detailPanel.GetVisualChild(Of RichTextEditor)()
                 GiveFocusToRichTextBox(richTextEditor.RichTextBox)
@@ -239,12 +240,12 @@ Public Class FixedThreadedComments
                     If commentItemBeingDeleted.IsNew AndAlso String.IsNullOrWhiteSpace(commentItemBeingDeleted.PreviousCommentText) Then
                         ' The callback is called directly with Yes, so the button's command is
                         ' restored here too.
-                        OnDeleteMessageBoxClosed(New ViewModel.MessageBoxButtonPressedEventArgs(ViewModel.MessageBoxResult.Yes, passedParameter))
+                        OnDeleteMessageBoxClosed(New ViewModel.MessageBoxButtonPressedEventArgs(MessageBoxResult.Yes, passedParameter))
                         Return
                     Else
                         ' Uses the field filled by the ViewBaseViewModel check above.
                         m_ViewBaseViewModel.ShowMessageBox(String.Format(StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessage, messageBoxCommentDetail),
-                                                            StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessageTitle, ViewModel.MessageBoxButton.YesNo, ViewModel.MessageBoxImage.Question, passedParameter,
+                                                            StringTable.ThreadedComments.MessageBoxPrompt.DeleteMessageTitle, MessageBoxButton.YesNo, MessageBoxImage.Question, passedParameter,
                                                             AddressOf OnDeleteMessageBoxClosed, False, False)
                     End If
                 End If
@@ -269,7 +270,7 @@ Public Class FixedThreadedComments
                 ' can't pass the button command through a message box (as it will conflict with the binding to display the message box), re-instantiate it here.
                 deleteButton.Command = passedParameter.Item2
 
-                Dim deleteButtonParentDiv As Grid = deleteButton.GetVisualParent(Of Grid)
+                Dim deleteButtonParentDiv As Grid = UIExtentionMethods.GetVisualParent(Of Grid)(deleteButton)
 
                 'because of the dirty cascade behavior, the parent div needs to be re-enabled, which is done here
                 deleteButtonParentDiv.IsEnabled = True
@@ -282,7 +283,7 @@ Public Class FixedThreadedComments
 
         ' Yes runs the restored command with the button's own parameter. No puts the earlier
         ' edited item back into edit mode and focuses its editor.
-        If e.Result = ViewModel.MessageBoxResult.Yes Then
+        If e.Result = MessageBoxResult.Yes Then
             If Not deleteButton Is Nothing AndAlso Not deleteButton.Command Is Nothing Then
                 deleteButton.Command.Execute(deleteButton.CommandParameter)
             End If
