@@ -24,10 +24,6 @@ Namespace Tormevo.Clinic.ViewModel
             Return result
         End Function
 
-        ''' <summary>Shows a message in the Shell's status bar.</summary>
-        Public Sub ShowStatus(message As String, Optional type As StatusMessageTypeEnum = StatusMessageTypeEnum.Information)
-            EventAggregatorservice.EventService.GetEvent(Of StatusMessageEvent)().Publish(New StatusMessageEventArgs With {.StatusMessageType = type, .Message = message})
-        End Sub
 
     End Module
 
