@@ -1,0 +1,53 @@
+Imports Tormevo.Clinic.ViewModel.Events
+Imports Tormevo.ProxyService
+Imports Tormevo.ProxyService.FacadeProxy
+
+Namespace Tormevo.Clinic.ViewModel
+
+    ''' <summary>
+    ''' Base of the vendor screens' view models: the data facade they load and save through,
+    ''' status messages, the signed-in user's vendor permissions and going back from a popup.
+    ''' </summary>
+    Public MustInherit Class VendorViewModelBase
+        Inherits ViewModelBase
+
+#Region "Fields"
+        Protected ReadOnly m_Facade As DataFacadeProxy
+#End Region
+
+        ''' <summary>Uses the given facade, or the program's when it is Nothing.</summary>
+        Protected Sub New(facade As DataFacadeProxy)
+            m_Facade = If(facade, DataServicesFactory.GetDataFacade())
+        End Sub
+
+#Region "Methods"
+        ''' <summary>Shows a message in the Shell's status area.</summary>
+        Protected Shared Sub ShowStatus(messageType As StatusMessageTypeEnum, message As String)
+            EventAggregatorservice.EventService.GetEvent(Of StatusMessageEvent)().Publish(New StatusMessageEventArgs With {.StatusMessageType = messageType, .Message = message})
+        End Sub
+
+        ''' <summary>Closes a popup shown in the vendor shell by going back to the view before it.</summary>
+        Protected Shared Sub NavigateBack()
+            EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent)().Publish(Nothing)
+        End Sub
+
+        ''' <summary>True when the signed-in user may change vendor data (Administrator or VendorManager).</summary>
+        Protected Shared Function UserCanEditVendors() As Boolean
+            If LoginVM.CurrentUser Is Nothing Then Return False
+            Dim roles As String() = If(LoginVM.CurrentUser("Roles"), "").Split(";"c)
+            Return roles.Contains("Administrator") OrElse roles.Contains("VendorManager")
+        End Function
+
+        ''' <summary>The first record of the entity matching the criteria (name/value pairs), or Nothing.</summary>
+        Protected Function FindFirst(entity As String, ParamArray criteria As String()) As DataRecord
+            Dim filter As New Dictionary(Of String, String)
+            For i As Integer = 0 To criteria.Length - 2 Step 2
+                filter(criteria(i)) = criteria(i + 1)
+            Next
+            Return m_Facade.Search(entity, filter).FirstOrDefault()
+        End Function
+#End Region
+
+    End Class
+
+End Namespace
