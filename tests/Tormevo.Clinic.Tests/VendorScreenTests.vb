@@ -93,13 +93,17 @@ Public Class FoodBasketAnalysisTests
 End Class
 
 Public Class VendorApplicationTests
-    Implements IClassFixture(Of VendorServerFixture)
+    Implements IDisposable
 
-    Private ReadOnly m_Fixture As VendorServerFixture
+    ' A server of each test's own: the view model takes the first waiting application.
+    Private ReadOnly m_Fixture As New VendorServerFixture()
 
-    Public Sub New(fixture As VendorServerFixture)
-        m_Fixture = fixture
-        LoginVM.CurrentUser = fixture.Facade.SignIn("vendor", "vendor")
+    Public Sub New()
+        LoginVM.CurrentUser = m_Fixture.Facade.SignIn("vendor", "vendor")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Fixture.Dispose()
     End Sub
 
     <Fact>
@@ -124,7 +128,6 @@ Public Class VendorApplicationTests
     Public Sub ThePacketIsSentOnlyAfterApproval()
         Dim application As DataRecord = m_Fixture.Add("VendorApplication", "Status", "Pending", "StoreName", "Lakeside Market")
         Dim vm As New VendorApplicationViewModel(m_Fixture.Facade)
-        vm.RejectionReason = Nothing
 
         vm.SendAuthorizationPacketCommand.Execute(Nothing)
         Assert.Null(m_Fixture.Facade.GetRecord("VendorApplication", vm.Application.Id)("AuthorizationPacketSent"))
