@@ -18,7 +18,7 @@ Public Class VendorServerFixture
     Public ReadOnly Property Facade As DataFacadeProxy
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "User|vendor|vendor|Vendor Manager|VendorManager"})
+        File.WriteAllLines(m_DataFile, {"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "ProgramLevel|STATE|State office", "ProgramLevel|CLINIC|Clinic", "User|vendor|vendor|Vendor Manager|VendorManager"})
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = StandInServerFixture.FreePort()
         m_Server.Start(port)
@@ -173,6 +173,31 @@ Public Class VendorCMPTests
 
         LoginVM.CurrentUser = Nothing
         Assert.True(New VendorCMPViewModel(m_Fixture.Facade).Permissions.ReadOnly)
+    End Sub
+
+End Class
+
+Public Class VendorCommunicationIndividualTests
+    Implements IClassFixture(Of VendorServerFixture)
+
+    Private ReadOnly m_Fixture As VendorServerFixture
+
+    Public Sub New(fixture As VendorServerFixture)
+        m_Fixture = fixture
+    End Sub
+
+    <Fact>
+    Public Sub PickingALevelSavesItAndAnUnknownLevelIsRefused()
+        Dim vm As New VendorCommunicationIndividualViewModel(m_Fixture.Facade)
+        Assert.Equal({"STATE", "CLINIC"}, vm.MaintenanceVendor.ProgramLevels.Select(Function(l) l.MaintenanceListId))
+
+        vm.UserDistributionListId = "REGION"
+        Assert.Single(vm.ValidationErrors)
+        Assert.Null(vm.Communication.Id)
+
+        vm.UserDistributionListId = "CLINIC"
+        Assert.Empty(vm.ValidationErrors)
+        Assert.Equal("CLINIC", m_Fixture.Facade.GetRecord("VendorCommunication", vm.Communication.Id)("SentByLevel"))
     End Sub
 
 End Class
