@@ -18,6 +18,13 @@ Namespace Tormevo.Framework
             End Using
         End Sub
 
+        ''' <summary>
+        ''' The user store for this assembly: the store the views write signatures to and open documents from.
+        ''' </summary>
+        Public Shared Function GetIsolatedStorageFile() As IsolatedStorageFile
+            Return IsolatedStorageFile.GetUserStoreForAssembly()
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,18 @@
+Namespace Tormevo.Clinic.ViewModel.Lookup
+
+    ''' <summary>
+    ''' A proof-of-identity document type (reference list IdentityDocument); shown by its description.
+    ''' </summary>
+    Public Class IdentityDocument
+        Inherits LookupBase
+
+        Public Property Code As String
+        Public Property Description As String
+
+        Public Overrides Function ToString() As String
+            Return Description
+        End Function
+
+    End Class
+
+End Namespace
