@@ -1,5 +1,6 @@
 Imports System.Text
 Imports Microsoft.PointOfService
+Imports Tormevo.Clinic.ViewModel
 
 Partial Public Class BarcodeControl
 
@@ -111,6 +112,7 @@ Partial Public Class BarcodeControl
             ' Get the data label and data type of the scan.
             dataString = asciiEncoding.GetString(m_ActiveScanner.ScanDataLabel)
             scanDataType = m_ActiveScanner.ScanDataType.ToString()
+            EventAggregatorservice.EventService.GetEvent(Of BarcodeScannedEvent)().Publish(New BarcodeScanEventArgs With {.Label = dataString, .Symbology = scanDataType})
 
             ' Reenable the data event.
             m_ActiveScanner.DataEventEnabled = True
@@ -141,6 +143,13 @@ Partial Public Class BarcodeControl
             ' Update the UI with the new event.
             UpdateEventHistory("ErrorEvent Operation Failed")
         End Try
+    End Sub
+    Private Sub BarcodeControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        If m_Explorer Is Nothing Then InitializeScanner()
+    End Sub
+    Private Sub BarcodeControl_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
+        DeactivateScanner()
+        m_Explorer = Nothing
     End Sub
     Private Sub UpdateEventHistory(newEvent As String)
     End Sub

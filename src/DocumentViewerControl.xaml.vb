@@ -127,8 +127,11 @@ Partial Public Class DocumentViewerControl
             Set(ByVal value As Byte())
 
 				SetValue(StreamSourceProperty, value)
-				' A Nothing array makes MemoryStream throw ArgumentNullException, so clearing the
-				' property does not blank the browser.
+				' Clearing the property blanks the browser.
+				If value Is Nothing Then
+					WebFileBrowser.Navigate(New Uri(m_BlankUri))
+					Return
+				End If
 				Dim stream As Stream = New MemoryStream(CType(GetValue(StreamSourceProperty), Byte()))
                 NavigateToStream(stream)
             End Set

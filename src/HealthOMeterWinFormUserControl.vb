@@ -87,9 +87,14 @@ Public Class HealthOMeterWinFormUserControl
         End Try
     End Sub
 
+    ''' <summary>The scale is not in components, so it is released here with the control.</summary>
+    Private Sub HealthOMeterWinFormUserControl_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        If HealthOMeter IsNot Nothing Then HealthOMeter.Dispose()
+    End Sub
+
     Private Sub HandleExceptions(ByVal ex As Exception)
-        ' Any failure while wiring up or publishing disposes the scale.
-        HealthOMeter.Dispose()
+        ' Any failure while wiring up or publishing disposes the scale, if it was created.
+        If HealthOMeter IsNot Nothing Then HealthOMeter.Dispose()
         Try
 
         Catch

@@ -173,6 +173,7 @@ Public Partial Class SignaturePadView
                     ' On the failure branches and on an exception, the second value of the
                     ' response carries an error message instead of a file path.
                     SavedStatus = m_SignaturePadAxCtrl.SaveSignatureToFile(e.ParamString, FilePath)
+                    If SavedStatus Then FilePath = e.ParamString
                 Else
                     FilePath = StringTable.Signature.ErrorMessages.EmptyFileNameError
                 End If

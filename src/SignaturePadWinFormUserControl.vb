@@ -275,7 +275,7 @@ Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
 
         Dim storageFile As IsolatedStorageFile = FileStorage.GetIsolatedStorageFile()
 
-        If storageFile.AvailableFreeSpace < msImage.GetBuffer().Length Then
+        If storageFile.AvailableFreeSpace < msImage.Length Then
           Throw New Exception("Not enough disk space to save signature")
         Else
           If Not storageFile.DirectoryExists("Tormevo\Temp") Then
@@ -283,7 +283,7 @@ Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
           End If
 
           Using fs = storageFile.CreateFile(filePath)
-            Dim ba As Byte() = msImage.GetBuffer()
+            Dim ba As Byte() = msImage.ToArray()
             fs.Write(ba, 0, ba.Length)
           End Using
         End If
