@@ -86,7 +86,7 @@ Namespace Tormevo.Clinic.ViewModel
 
         ''' <summary>Asks the pad view to write the signature to a temporary file in isolated storage.</summary>
         Public Sub Save(parameter As Object)
-            Dim filePath As String = Path.Combine("Tormevo\Temp", "Signature" & Guid.NewGuid().ToString("N") & ".jpg")
+            Dim filePath As String = "Tormevo\Temp\Signature" & Guid.NewGuid().ToString("N") & ".jpg"
             EventAggregatorservice.EventService.GetEvent(Of SignaturePadSaveToFileEvent)().Publish(
                 New SignaturePadRequestEventArgs With {.ParamString = filePath, .Callback = AddressOf OnSignatureSaved})
         End Sub
