@@ -398,7 +398,7 @@ Public Class CalendarSelectedAppointmentSlot
         ' Validation is delegated to the enclosing panel only once this control has a Parent;
         ' before that every range is accepted.
         If Parent IsNot Nothing Then
-            Return GetLogicalParent(Of CalendarSelectedTimeSlotsPanel)(Me).ValidateTimeSlot(NewStartTime, NewEndTime)
+            Return UIExtentionMethods.GetLogicalParent(Of CalendarSelectedTimeSlotsPanel)(Me).ValidateTimeSlot(NewStartTime, NewEndTime)
         End If
         Return True
     End Function
@@ -407,7 +407,7 @@ Public Class CalendarSelectedAppointmentSlot
         ' AndAlso binds tighter than OrElse, so this reads (A AndAlso B) OrElse (C AndAlso D).
         ' The first pair compares against NewStartTime and the committed StartTime. The second
         ' uses only the committed EndTime, so NewEndTime is not consulted.
-        Return From _Slot In GetLogicalParent(Of CalendarSelectedTimeSlotsPanel)(Me).TimeSlots Where _Slot.SlotType.IsAvailable Where _Slot.StartTime >= NewStartTime AndAlso _Slot.EndTime <= StartTime OrElse _Slot.StartTime <= EndTime AndAlso _Slot.EndTime >= EndTime
+        Return From _Slot In UIExtentionMethods.GetLogicalParent(Of CalendarSelectedTimeSlotsPanel)(Me).TimeSlots Where _Slot.SlotType.IsAvailable Where _Slot.StartTime >= NewStartTime AndAlso _Slot.EndTime <= StartTime OrElse _Slot.StartTime <= EndTime AndAlso _Slot.EndTime >= EndTime
     End Function
 
     ''' <summary>

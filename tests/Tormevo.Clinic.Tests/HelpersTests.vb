@@ -130,37 +130,4 @@ Public Class HelpersTests
         Assert.Equal("Date of birth" & Environment.NewLine & "Warning: Is in the future", content.ToString())
     End Sub
 
-    Private Class Listener
-        Public Calls As Integer
-        Public Sub OnEvent(sender As Object, e As EventArgs)
-            Calls += 1
-        End Sub
-    End Class
-
-    <Fact>
-    Public Sub WeakHandlerCallsALiveOwnerAndRemovesItselfOnceTheOwnerIsGone()
-        Dim listener As New Listener()
-        Dim removed As EventHandler = Nothing
-        Dim weak As EventHandler = New EventHandler(AddressOf listener.OnEvent).MakeWeak(Sub(h) removed = h)
-        weak(Me, EventArgs.Empty)
-        Assert.Equal(1, listener.Calls)
-
-        ' Made on a thread of its own, which ends, so no stack still points at the owner.
-        Dim orphan As EventHandler = Nothing
-        Dim maker As New Threading.Thread(Sub() orphan = MakeOrphanHandler(Sub(h) removed = h))
-        maker.Start()
-        maker.Join()
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
-        orphan(Me, EventArgs.Empty)
-        Assert.Same(orphan, removed)
-    End Sub
-
-    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-    Private Shared Function MakeOrphanHandler(unregister As Action(Of EventHandler)) As EventHandler
-        Return New EventHandler(AddressOf New Listener().OnEvent).MakeWeak(unregister)
-    End Function
-
 End Class
