@@ -374,7 +374,7 @@ Public Class EventsPanel : Inherits DayGridBase
     Protected Overridable Sub OnEventActivated(e As ICalendarEvent)
 
         ' Close the Adorning Panel.
-        RemoveAdornerFromElementThatCastsTo(Of AdorningPanel)(ShellPage.CurrentPage)
+        AttachedBehaviorExtentionMethods.RemoveAdornerFromElementThatCastsTo(Of AdorningPanel)(ShellPage.CurrentPage)
 
         ' The command runs only when one is set. Its parameter is the activated event.
         If EventButtonActivatedCommand IsNot Nothing Then

@@ -26,6 +26,12 @@ Namespace Tormevo.Clinic.ViewModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' True while the validation error summary shows as a popup over the view; False while the
+        ''' Shell lists the errors in its footer instead.
+        ''' </summary>
+        Public Property ShowValidationErrorSummaryPopup As Boolean = True
+
         ''' <summary>True while the validation error summary shows.</summary>
         Public Property IsValidationErrorSummaryVisible As Boolean
             Get

@@ -25,6 +25,7 @@ Namespace Tormevo.Clinic.ViewModel
 #Region "Fields"
         Private m_ShellNavigationPayload As ShellNavigationPayload
         Private ReadOnly m_FloatingWindows As New ObservableCollection(Of FloatingWindowWrapper)
+        Private m_ShowValidationsInFooter As Boolean
 #End Region
 
         Public Sub New()
@@ -54,6 +55,20 @@ Namespace Tormevo.Clinic.ViewModel
                 Return m_FloatingWindows
             End Get
         End Property
+
+        ''' <summary>True while the Shell lists validation errors in its footer.</summary>
+        Public Property ShowValidationsInFooter As Boolean
+            Get
+                Return m_ShowValidationsInFooter
+            End Get
+            Set(value As Boolean)
+                m_ShowValidationsInFooter = value
+                RaisePropertyChanged("ShowValidationsInFooter")
+            End Set
+        End Property
+
+        ''' <summary>Stops listing validation errors in the footer (Ctrl+Alt+E with no summary open).</summary>
+        Public ReadOnly Property HideValidationsInFooterCommand As New RelayCommand(Sub(parameter) ShowValidationsInFooter = False)
 
         ''' <summary>The view asked for by the address the program was opened with, shown after sign-in.</summary>
         Public Shared Property RequestedDestination As String
