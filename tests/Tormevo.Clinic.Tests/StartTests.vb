@@ -48,6 +48,28 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub EveryMenuEntryNamesAViewOfSrcAndACreatableViewModel()
+        Dim srcDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "src")
+        Dim declared As New HashSet(Of String)(StringComparer.Ordinal)
+        For Each file As String In Directory.GetFiles(srcDir, "*.*", SearchOption.AllDirectories).Where(Function(f) f.EndsWith(".xaml") OrElse f.EndsWith(".vb"))
+            For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(IO.File.ReadAllText(file), "x:Class=""(\w+)""|\bClass\s+(\w+)")
+                declared.Add(m.Groups(1).Value & m.Groups(2).Value)
+            Next
+        Next
+
+        ' The view models load their data in their constructors from the server at the default address.
+        Dim dataFile As String = Path.GetTempFileName()
+        Using server As New Tormevo.ServerStandIn.StandInServer(dataFile)
+            server.Start(8790)
+            For Each entry As MenuEntry In New Menu().Items.SelectMany(Function(g) g.Children)
+                Assert.True(declared.Contains(entry.Destination), entry.Destination & " is no class of src")
+                If entry.ViewModel.Length > 0 Then Assert.NotNull(Activator.CreateInstance(GetType(Menu).Assembly.GetType(entry.ViewModel, True)))
+            Next
+        End Using
+        File.Delete(dataFile)
+    End Sub
+
+    <Fact>
     Public Sub UnreachableServerIsLoggedAndShownInTheShell()
         Dim thrown = Assert.Throws(Of EndpointNotFoundException)(Sub() SystemConfigurationVM.LoadSystemConfigurations())
         Dim logId As String = Tormevo.Logging.Logs.TormevoConnectionException.Log(thrown, Tormevo.Logging.NavModules.NoModule)
