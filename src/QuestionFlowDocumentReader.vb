@@ -168,7 +168,7 @@ Public Class QuestionFlowDocumentReader
 
         ' SetupQuestion recurses before returning, so blocks are added depth-first and each
         ' child follows its parent in document order.
-        Dim ChildQuestions As IList(Of QuestionVM) = m_Questions.Where(Function(_Question) _Question.QuestionParentID = Question.ID).ToList
+        Dim ChildQuestions As IList(Of QuestionVM) = m_Questions.Where(Function(_Question) _Question.QuestionParentID.Equals(Question.ID)).ToList
 
         If ChildQuestions IsNot Nothing AndAlso ChildQuestions.Count > 0 Then
             Dim parentQuestionNumber As String
@@ -453,7 +453,7 @@ Public Class QuestionFlowDocumentReader
                 ' 8-character "Question" prefix and the Replace restores the sign, so ID -12
                 ' is stored as "Question_12" and read back as "-12".
                 Dim Parent As Block = m_FlowDocument.Blocks.Where(Function(_Question) CType(_Question.Name.Substring(8).Replace("_", "-"), Integer) = Question.ID).SingleOrDefault
-                Dim ChildQuestions As List(Of Integer) = m_Questions.Where(Function(_Question) _Question.QuestionParentID = Question.ID).Select(Function(_Question) _Question.ID).ToList
+                Dim ChildQuestions As List(Of Integer) = m_Questions.Where(Function(_Question) _Question.QuestionParentID.Equals(Question.ID)).Select(Function(_Question) _Question.ID).ToList
                 'Add in any blocks found in Document Elements
                 Dim toRemove As Integer = m_DocumentElements.Count
                 ' m_DocumentElements is walked from its end and each match is inserted
@@ -513,7 +513,7 @@ Public Class QuestionFlowDocumentReader
     ''' descendants.
     ''' </summary>
     Private Sub GetAllChildQuestions(ByVal QuestionID As Integer)
-        Dim children As List(Of Integer) = m_Questions.Where(Function(_Question) _Question.QuestionParentID = QuestionID).Select(Function(_Question) _Question.ID).ToList
+        Dim children As List(Of Integer) = m_Questions.Where(Function(_Question) _Question.QuestionParentID.Equals(QuestionID)).Select(Function(_Question) _Question.ID).ToList
         For Each childID As Integer In children
             GetAllChildQuestions(childID)
         Next
