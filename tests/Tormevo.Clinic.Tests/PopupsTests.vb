@@ -33,6 +33,26 @@ Public Class PopupsTests
     End Sub
 
     <Fact>
+    Public Sub EditedCommentIsSavedAndCancelledEditPutsBackTheSavedText()
+        Dim comments As New ThreadedComments("Participant", "P-9", m_Fixture.Facade)
+        comments.AddCommand.Execute(Nothing)
+        Dim comment As CommentItem = comments.CommentItems(0)
+        comment.CommentText = "First"
+        comments.MoveCurrentCommentItemOutOfEditMode()
+
+        comments.EditCommand.Execute(comment)
+        comment.CommentText = "Changed"
+        comments.MoveCommentItemOutOfEditModeWithoutSave(comment)
+        Assert.Equal("First", comment.CommentText)
+
+        comments.EditCommand.Execute(comment)
+        comment.CommentText = "Second"
+        comments.AddCommand.Execute(Nothing)
+        Assert.False(comment.IsInEditMode)
+        Assert.Equal("Second", Assert.Single(New ThreadedComments("Participant", "P-9", m_Fixture.Facade).CommentItems).CommentText)
+    End Sub
+
+    <Fact>
     Public Sub EmptyNewCommentIsDroppedAndDeletedCommentIsNotLoaded()
         Dim comments As New ThreadedComments("Participant", "P-8", m_Fixture.Facade)
         comments.AddCommand.Execute(Nothing)
