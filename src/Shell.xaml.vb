@@ -152,7 +152,7 @@ Public Class ShellPage
             Dim odBehaviors As System.ServiceModel.Description.ClientCredentials
             ' Exit For right after Remove is required. Continuing to enumerate a collection after
             ' changing it throws.
-            For Each behavior In Factory.Endpoint.Behaviors
+            For Each behavior As System.ServiceModel.Description.IEndpointBehavior In Factory.Endpoint.Behaviors
                 Try
                     'Does not work, but tried it.
                     odBehaviors = DirectCast(behavior, System.ServiceModel.Description.ClientCredentials)

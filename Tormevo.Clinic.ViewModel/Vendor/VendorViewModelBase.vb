@@ -46,8 +46,24 @@ Namespace Tormevo.Clinic.ViewModel
             Next
             Return m_Facade.Search(entity, filter).FirstOrDefault()
         End Function
+
+        ''' <summary>The named reference list as ListItemID/ListItem pairs for the vendor combo boxes.</summary>
+        Protected Function ToListItems(listName As String) As List(Of VendorListItem)
+            Return m_Facade.GetReferenceList(listName).Select(Function(r) New VendorListItem With {.ListItemID = r.Code, .ListItem = r.Description}).ToList()
+        End Function
+
+        ''' <summary>Shows the view in the vendor shell with this view model as its data context.</summary>
+        Protected Sub ShowView(viewName As String)
+            NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = viewName, .DataContext = Me, .IsDataContextNewObject = True, .Shell = Shells.Vendor})
+        End Sub
 #End Region
 
+    End Class
+
+    ''' <summary>An entry of a reference list as the vendor combo boxes show it (ValueMemberPath ListItemID, DisplayMemberPath ListItem).</summary>
+    Public Class VendorListItem
+        Public Property ListItemID As String
+        Public Property ListItem As String
     End Class
 
 End Namespace
