@@ -18,7 +18,8 @@ Public Class VendorServerFixture
     Public ReadOnly Property Facade As DataFacadeProxy
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "ProgramLevel|STATE|State office", "ProgramLevel|CLINIC|Clinic", "User|vendor|vendor|Vendor Manager|VendorManager"})
+        File.WriteAllLines(m_DataFile, {"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "ProgramLevel|STATE|State office", "ProgramLevel|CLINIC|Clinic", "User|vendor|vendor|Vendor Manager|VendorManager",
+            "VendorMonitoringVisitType|ROUT|Routine", "Salutation|MR|Mr.", "PriceSurveyExceptionReason|OOS|Out of stock", "Region|R1|North region"})
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = StandInServerFixture.FreePort()
         m_Server.Start(port)
