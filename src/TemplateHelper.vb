@@ -1,0 +1,18 @@
+''' <summary>
+''' Swaps the colour scheme of the program: one colour-scheme dictionary at a time stands in the
+''' application's resources.
+''' </summary>
+Public NotInheritable Class TemplateHelper
+
+    Private Shared m_CurrentScheme As ResourceDictionary
+
+    ''' <summary>Replaces the colour scheme applied last (if any) by the dictionary at the pack URI.</summary>
+    Public Shared Sub ApplyTemplate(packUri As String)
+        Dim scheme As New ResourceDictionary With {.Source = New Uri(packUri, UriKind.Relative)}
+        Dim dictionaries = Application.Current.Resources.MergedDictionaries
+        If m_CurrentScheme IsNot Nothing Then dictionaries.Remove(m_CurrentScheme)
+        dictionaries.Add(scheme)
+        m_CurrentScheme = scheme
+    End Sub
+
+End Class
