@@ -9,29 +9,14 @@ Imports Xunit
 ''' Starts the server stand-in with the reference lists of the appointment screens.
 ''' </summary>
 Public Class AppointmentServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"User|admin|pw|Administrator|Administrator", "User|clerk|pw|Clerk|Clerk",
+        MyBase.New({"User|admin|pw|Administrator|Administrator", "User|clerk|pw|Clerk|Clerk",
                            "Clinic|101|North Clinic", "Staff|S1|Ann Berg", "StaffRole|R1|Nutritionist", "StaffRole|R2|Clerk",
                            "SlotInterval|15|15 minutes", "AppointmentType|CERT|Certification",
                            "NutritionEducationSubType|GRP|Group class", "NutritionEducationSubType|ONL|Online lesson", "AssetGroup|SCALE|Scales"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 Public Class AppointmentScreenTests

@@ -10,26 +10,11 @@ Imports Xunit
 ''' A server stand-in whose data file holds the clinics and appointment types of the calendars.
 ''' </summary>
 Public Class CalendarServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"Clinic|101|North Clinic", "Clinic|201|South Clinic", "AppointmentType|CERT|Certification", "AppointmentType|NE|Nutrition Education"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
+        MyBase.New({"Clinic|101|North Clinic", "Clinic|201|South Clinic", "AppointmentType|CERT|Certification", "AppointmentType|NE|Nutrition Education"})
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 Public Class CalendarTests

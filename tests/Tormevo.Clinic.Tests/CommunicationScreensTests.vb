@@ -9,31 +9,16 @@ Imports Xunit
 ''' The server stand-in with the reference lists of the communication, reference-table, process and news screens.
 ''' </summary>
 Public Class CommunicationServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"AppointmentType|CERT|Certification", "AppointmentType|NE|Nutrition Education",
+        MyBase.New({"AppointmentType|CERT|Certification", "AppointmentType|NE|Nutrition Education",
             "CommunicationTemplate|REMIND|Appointment Reminder", "SentByLevel|CLINIC|Clinic",
             "CommunicationType|LETTER|Letter", "CommunicationType|TEXT|Text Message",
             "ReferenceTables|AppointmentType|Appointment types", "ReferenceTables|AuditReason|Audit reasons",
             "NewsLink|https://news.example.org/wic|News", "NewsLink|notalink|Broken",
             "OutreachType|SCHOOL|School", "Agency|100|North Agency", "Agency|200|South Agency", "Clinic|101|North Clinic"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 Public Class CommunicationScreensTests

@@ -9,28 +9,13 @@ Imports Xunit
 ''' Starts the server stand-in with the reference table lists of the input controls.
 ''' </summary>
 Public Class ReferenceTableServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"ReferenceTableForeignKey|FoodSubcategory.FoodCategoryID|FoodCategory",
+        MyBase.New({"ReferenceTableForeignKey|FoodSubcategory.FoodCategoryID|FoodCategory",
                                         "ReferenceTableDisplayColumn|FoodType|Description",
                                         "FoodCategory|1|02", "FoodType|1|Milk", "FoodType|2|Cereal"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 ''' <summary>

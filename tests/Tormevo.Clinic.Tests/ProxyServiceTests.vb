@@ -19,7 +19,12 @@ Public Class StandInServerFixture
     Public ReadOnly Property Facade As DataFacadeProxy
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"# test data", "State|MN|Minnesota", "State|WI|Wisconsin", "User|clerk|secret|Clinic Clerk|Clerk"})
+        Me.New({"# test data", "State|MN|Minnesota", "State|WI|Wisconsin", "User|clerk|secret|Clinic Clerk|Clerk"})
+    End Sub
+
+    ''' <summary>A server whose data file holds the given lines (list|code|description).</summary>
+    Protected Sub New(dataLines As String())
+        File.WriteAllLines(m_DataFile, dataLines)
         m_Server = New StandInServer(m_DataFile)
         Dim port As Integer = FreePort()
         m_Server.Start(port)

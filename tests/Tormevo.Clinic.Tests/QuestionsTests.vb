@@ -11,15 +11,10 @@ Imports Xunit
 ''' and a chart's list.
 ''' </summary>
 Public Class QuestionServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {
+        MyBase.New({
             "Question|1|Eats breakfast?", "Question|2|What?", "Question|3|Which fruit?", "Question|4|Notes",
             "QuestionParent|2|1", "QuestionParent|3|2",
             "QuestionType|1|1", "QuestionType|2|5", "QuestionType|3|6", "QuestionType|4|6",
@@ -28,17 +23,7 @@ Public Class QuestionServerFixture
             "SimpleQuestion|BooleanQuestion|Takes vitamins", "SimpleQuestion|MultiSelectionQuestion|Meals",
             "SimpleQuestionAnswer|Meals|Lunch", "SimpleQuestionAnswer|Meals|Dinner",
             "CaseloadToStaffRatio|CPA|300", "CaseloadToStaffRatio|Clerk|400.5"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 ''' <summary>

@@ -10,28 +10,13 @@ Imports Xunit
 ''' The server stand-in with the reference lists of the risk code, data item correction, news item and outreach campaign screens.
 ''' </summary>
 Public Class RiskCodeAndOutreachServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"RiskCode|101|Underweight", "RiskCode|211|Elevated blood lead levels",
+        MyBase.New({"RiskCode|101|Underweight", "RiskCode|211|Elevated blood lead levels",
             "UpdateDataItem|200044|Gender", "UpdateDataItem|200047|Date of Birth", "Gender|F|Female", "Gender|M|Male",
             "NewsLink|https://news.example.org/wic|News"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 Public Class RiskCodeAndOutreachScreensTests

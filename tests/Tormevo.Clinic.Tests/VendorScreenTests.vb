@@ -10,20 +10,11 @@ Imports Xunit
 ''' A server stand-in of its own for the vendor screens: geographic areas and a vendor manager.
 ''' </summary>
 Public Class VendorServerFixture
-    Implements IDisposable
-
-    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
-    Private ReadOnly m_Server As StandInServer
-
-    Public ReadOnly Property Facade As DataFacadeProxy
+    Inherits StandInServerFixture
 
     Public Sub New()
-        File.WriteAllLines(m_DataFile, {"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "ProgramLevel|STATE|State office", "ProgramLevel|CLINIC|Clinic", "User|vendor|vendor|Vendor Manager|VendorManager",
+        MyBase.New({"GeographicArea|METRO|Metro area", "GeographicArea|RURAL|Rural counties", "ProgramLevel|STATE|State office", "ProgramLevel|CLINIC|Clinic", "User|vendor|vendor|Vendor Manager|VendorManager",
             "VendorMonitoringVisitType|ROUT|Routine", "Salutation|MR|Mr.", "PriceSurveyExceptionReason|OOS|Out of stock", "Region|R1|North region"})
-        m_Server = New StandInServer(m_DataFile)
-        Dim port As Integer = StandInServerFixture.FreePort()
-        m_Server.Start(port)
-        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
     End Sub
 
     ''' <summary>Saves a record of the entity with the given name/value pairs.</summary>
@@ -34,12 +25,6 @@ Public Class VendorServerFixture
         Next
         Return Facade.Save(entity, record)
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Server.Dispose()
-        File.Delete(m_DataFile)
-    End Sub
-
 End Class
 
 Public Class DefinePeerGroupTests
