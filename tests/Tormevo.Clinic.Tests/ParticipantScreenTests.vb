@@ -1,0 +1,73 @@
+Imports System.IO
+Imports Tormevo.Clinic.ViewModel
+Imports Tormevo.ProxyService
+Imports Tormevo.ProxyService.FacadeProxy
+Imports Tormevo.ServerStandIn
+Imports Xunit
+
+''' <summary>
+''' Starts the server stand-in with the reference lists of the participant and clinic screens.
+''' </summary>
+Public Class ParticipantServerFixture
+    Implements IDisposable
+
+    Private ReadOnly m_DataFile As String = Path.GetTempFileName()
+    Private ReadOnly m_Server As StandInServer
+
+    Public ReadOnly Property Facade As DataFacadeProxy
+
+    Public Sub New()
+        File.WriteAllLines(m_DataFile, {"User|clerk|pw|Clerk|Clerk", "State|MN|Minnesota", "County|053|Hennepin",
+                           "Clinic|101|North Clinic", "Clinic|201|South Clinic", "StaffRole|R1|Nutritionist", "StaffRole|R2|Clerk",
+                           "ServiceContent|FOOD|Food benefits", "LocalAgency|LA1|North Agency",
+                           "CommunicationDirection|IN|Incoming", "CommunicationType|LETTER|Letter", "AuditReason|COR|Correction"})
+        m_Server = New StandInServer(m_DataFile)
+        Dim port As Integer = StandInServerFixture.FreePort()
+        m_Server.Start(port)
+        Facade = New DataFacadeProxy(New Uri(String.Format("http://localhost:{0}/", port)))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Server.Dispose()
+        File.Delete(m_DataFile)
+    End Sub
+
+End Class
+
+Public Class ParticipantScreenTests
+    Implements IClassFixture(Of ParticipantServerFixture)
+
+    Private ReadOnly m_Facade As DataFacadeProxy
+
+    Public Sub New(fixture As ParticipantServerFixture)
+        m_Facade = fixture.Facade
+    End Sub
+
+    Private Function Save(entity As String, ParamArray pairs As String()) As DataRecord
+        Return m_Facade.Save(entity, New DataRecord With {.Fields = AppointmentScreens.Criteria(pairs)})
+    End Function
+
+    <Fact>
+    Public Sub AttendanceShowsTheDaySavesArrivalAndWantsAWicIdToSearch()
+        Save("Appointment", "AppointmentDate", "2024-03-05", "AppointmentTime", "09:30", "WicId", "W77", "LastName", "Berg", "FeeAdjustments", "9")
+        Dim vm As New AttendanceAndIssuanceViewModel(m_Facade) With {.currentDate = New Date(2024, 3, 5)}
+        Dim row As AttendanceAppointment = Assert.Single(vm.APPOINTMENTS)
+        Assert.Equal("Berg", row.LAST_NAME)
+
+        vm.addAppointmentsCommandR.Execute(row)
+        Assert.Equal(9, row.SERVICE_FEE_ADJUSTMENTS)
+        row.MARKED_ARRIVED = True
+        row.APPOINTMENT_ISSUE_SERVICE_CONTENT.SERVICE_CONTENT_NBR = "FOOD"
+        vm.saveAttendacneAndIssuanceChangesCommand.Execute(Nothing)
+        Dim stored As DataRecord = Assert.Single(m_Facade.Search("Appointment", AppointmentScreens.Criteria("WicId", "W77")))
+        Assert.Equal("True", stored("MarkedArrived"))
+        Assert.Equal("FOOD", stored("IssueCode"))
+
+        vm.searchAppointmentsCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+        vm.SearchWicId = "w77"
+        vm.searchAppointmentsCommand.Execute(Nothing)
+        Assert.Same(row, vm.SelectedClinicSlot.ACTION_TARGET_CLINIC_SLOT.SELECTED_APPOINTMENT)
+    End Sub
+
+End Class
