@@ -70,4 +70,21 @@ Public Class ParticipantScreenTests
         Assert.Same(row, vm.SelectedClinicSlot.ACTION_TARGET_CLINIC_SLOT.SELECTED_APPOINTMENT)
     End Sub
 
+    <Fact>
+    Public Sub StaffTrainingShowsTheClinicsRatingsStoresAChoiceAndRefusesAnUnknownId()
+        Save("StaffTraining", "ClinicId", "101", "AgeGroup", "Adult", "LaborCategory", "R1", "Rating", "IN_ADEQUATE")
+        Dim vm As New ManageStaffTrainingViewModel(m_Facade)
+        vm.ClinicAgencySearchText = "north"
+        vm.SearchClinicsByNameORAgency.Execute(Nothing)
+        vm.ClinicNameAgencySelectionChangedCommand.Execute(Assert.Single(vm.ClinicsSearchView))
+        Assert.True(vm.RolesList.Single(Function(r) r.DisplayName = "Nutritionist").IS_INADEQUATE)
+
+        vm.RolesList.Single(Function(r) r.DisplayName = "Clerk").IS_ADEQUATE = True
+        Assert.Equal("ADEQUATE", Assert.Single(m_Facade.Search("StaffTraining", AppointmentScreens.Criteria("LaborCategory", "R2")))("Rating"))
+
+        vm.SearchClinicsById.Execute("999")
+        Assert.Single(vm.ValidationErrors)
+        Assert.Empty(vm.RolesList)
+    End Sub
+
 End Class
