@@ -87,4 +87,24 @@ Public Class ParticipantScreenTests
         Assert.Empty(vm.RolesList)
     End Sub
 
+    <Fact>
+    Public Sub AddressOffersTheStoredStatesChecksInEveryoneThereAndWantsAnAddress()
+        Save("Participant", "Address1", "12 Elm St", "Zip", "55401", "LastName", "Ortega")
+        Save("Participant", "Address1", "12 Elm St", "Zip", "55401", "LastName", "Ortega")
+        Dim vm As New NewFamilyViewModel(m_Facade)
+        Assert.Equal("Minnesota", Assert.Single(vm.States).Association)
+
+        vm.CheckInbyAddressCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+
+        vm.Current.Address1 = "12 elm st"
+        vm.Current.Zip = "55401"
+        vm.CheckInbyAddressCommand.Execute(vm.Current)
+        Assert.Empty(vm.ValidationErrors)
+        Assert.Equal(2, m_Facade.Search("CheckIn", New Dictionary(Of String, String)).Count)
+
+        vm.ClearAddressCommand.Execute(vm)
+        Assert.Null(vm.Current.Address1)
+    End Sub
+
 End Class
