@@ -107,4 +107,20 @@ Public Class ParticipantScreenTests
         Assert.Null(vm.Current.Address1)
     End Sub
 
+    <Fact>
+    Public Sub NewVisitShowsTheFamilysIncomeAndStoresAnIneligibilityWithItsReasonOnly()
+        Dim visit As DataRecord = Save("Visit", "Status", "Open", "FamilyId", "F9")
+        Save("Income", "FamilyId", "F9", "Amount", "1000", "TimesAYear", "12")
+        Dim vm As New NewVisitWizardViewModel(m_Facade)
+        Assert.Equal(12000D, vm.TotalAnnualIncome)
+
+        vm.DetermineIneligibilityCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+        Assert.Empty(m_Facade.Search("EligibilityDetermination", New Dictionary(Of String, String)))
+
+        vm.IneligibilityReason = "Over income"
+        vm.DetermineIneligibilityCommand.Execute(Nothing)
+        Assert.Equal(visit.Id, Assert.Single(m_Facade.Search("EligibilityDetermination", New Dictionary(Of String, String)))("VisitId"))
+    End Sub
+
 End Class
