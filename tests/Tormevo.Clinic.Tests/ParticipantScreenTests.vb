@@ -123,4 +123,61 @@ Public Class ParticipantScreenTests
         Assert.Equal(visit.Id, Assert.Single(m_Facade.Search("EligibilityDetermination", New Dictionary(Of String, String)))("VisitId"))
     End Sub
 
+    <Fact>
+    Public Sub FamilyAssessmentContactShowsItsParticipantAndSavesOnlyWithAName()
+        Save("FamilyAssessmentContact", "Status", "Open", "ParticipantName", "Ann Berg")
+        Dim vm As New FamilyAssessmentContactViewModel(m_Facade)
+        Assert.Equal("Ann Berg", vm.DemographicsInstance.ParticipantName)
+
+        vm.DemographicsInstance.ParticipantName = ""
+        vm.SaveContactCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+
+        vm.DemographicsInstance.ParticipantName = "Ann Berg-Ortega"
+        vm.SaveContactCommand.Execute(Nothing)
+        Assert.Equal("Ann Berg-Ortega", Assert.Single(m_Facade.Search("FamilyAssessmentContact", New Dictionary(Of String, String)))("ParticipantName"))
+        Assert.Equal("North Agency", Assert.Single(New FamilyWorkFlowViewModel(m_Facade).LocalAgencyStatictics).Name)
+    End Sub
+
+    <Fact>
+    Public Sub FiftyPercentAnalysisStoresEachChoiceAndRefusesACostThatIsNoAmount()
+        Dim vm As New FiftyPercentAnalysisViewModel(m_Facade)
+        vm.AlternatePossibleInstancesChosen(True)
+        vm.AlternatePossibleInstancesChosen(True)
+        vm.FiftyPercentAnalysisOverrideChanged(False)
+        vm.CostsChanged("120.50")
+        vm.CostsChanged("lots")
+
+        Assert.Single(vm.ValidationErrors)
+        Dim stored As DataRecord = m_Facade.GetRecord("FiftyPercentAnalysis", vm.Analysis.Id)
+        Assert.Equal("2", stored("AlternateInstancesChosen"))
+        Assert.Equal("0", stored("Override"))
+        Assert.Equal("120.50", stored("Costs"))
+    End Sub
+
+    <Fact>
+    Public Sub JournalDetailShowsTheStoredAuditAndNoneForAnUnknownId()
+        Dim stored As DataRecord = Save("JournalTransaction", "AuditReasonCode", "COR", "IpAddress", "10.0.0.7")
+        Dim vm As New JournalTransactionNutritionDetailViewModel(m_Facade)
+        vm.ShowTransactionCommand.Execute(stored.Id)
+        Assert.Equal("10.0.0.7", vm.EditableJournalTransactionDetail.IpAddress)
+
+        vm.ShowTransactionCommand.Execute("no-such-id")
+        Assert.Null(vm.EditableJournalTransactionDetail)
+        Assert.Single(vm.ValidationErrors)
+    End Sub
+
+    <Fact>
+    Public Sub CommunicationsSearchFindsByDirectionAndWantsACriterion()
+        Save("Communication", "Direction", "IN", "CommunicationType", "LETTER")
+        Save("Communication", "Direction", "OUT", "CommunicationType", "LETTER")
+        Dim vm As New MyCommunicationsSearchViewModel(m_Facade)
+        vm.SearchCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+
+        vm.DirectionCode = "IN"
+        vm.SearchCommand.Execute(Nothing)
+        Assert.Equal("IN", Assert.Single(vm.Results)("Direction"))
+    End Sub
+
 End Class

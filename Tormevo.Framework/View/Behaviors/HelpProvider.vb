@@ -1,0 +1,46 @@
+Imports System.Configuration
+Imports System.Windows.Input
+
+Namespace Tormevo.Framework.View.Behaviors
+
+    ''' <summary>
+    ''' Names the help page of a part of a view: F1 pressed inside the part opens the page HelpKey
+    ''' (HelpKey.htm) of the offline help server (appSettings OfflineHelpServerURL).
+    ''' </summary>
+    Public NotInheritable Class HelpProvider
+
+        Public Shared ReadOnly HelpKeyProperty As DependencyProperty = DependencyProperty.RegisterAttached("HelpKey", GetType(String), GetType(HelpProvider), New PropertyMetadata(Nothing, AddressOf OnHelpKeyChanged))
+
+        Public Shared Function GetHelpKey(target As DependencyObject) As String
+            Return CStr(target.GetValue(HelpKeyProperty))
+        End Function
+
+        Public Shared Sub SetHelpKey(target As DependencyObject, value As String)
+            target.SetValue(HelpKeyProperty, value)
+        End Sub
+
+        Private Shared Sub OnHelpKeyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+            Dim part As UIElement = TryCast(d, UIElement)
+            If part Is Nothing Then Return
+            RemoveHandler part.KeyDown, AddressOf OnKeyDown
+            If e.NewValue IsNot Nothing Then AddHandler part.KeyDown, AddressOf OnKeyDown
+        End Sub
+
+        Private Shared Sub OnKeyDown(sender As Object, e As KeyEventArgs)
+            If e.Key <> Key.F1 Then Return
+            Dim page As Uri = HelpPage(GetHelpKey(DirectCast(sender, DependencyObject)))
+            If page Is Nothing Then Return
+            Process.Start(page.ToString())
+            e.Handled = True
+        End Sub
+
+        ''' <summary>The address of the help page of the key; Nothing when no help server is set.</summary>
+        Public Shared Function HelpPage(helpKey As String) As Uri
+            Dim server As String = ConfigurationManager.AppSettings("OfflineHelpServerURL")
+            If String.IsNullOrEmpty(server) OrElse String.IsNullOrEmpty(helpKey) Then Return Nothing
+            Return New Uri(New Uri(server.TrimEnd("/"c) & "/"), helpKey & ".htm")
+        End Function
+
+    End Class
+
+End Namespace
