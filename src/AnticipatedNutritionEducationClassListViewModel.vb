@@ -26,7 +26,7 @@ Public Class AnticipatedNutritionEducationClassList
     End Property
 
     Private Sub OnCancel(ByVal obj As Object)
-
+        EventAggregatorservice.EventService.GetEvent(Of Events.NavigationManagerNavigateBackEvent)().Publish(Nothing)
 
     End Sub
 

@@ -180,4 +180,18 @@ Public Class ParticipantScreenTests
         Assert.Equal("IN", Assert.Single(vm.Results)("Direction"))
     End Sub
 
+    <Fact>
+    Public Sub ConfigurationSettingsShowsTheStoredSettingsStoresAChangeAndRefusesABadLength()
+        Save("ConfigurationSetting", "UtilizeFarmersMarket", "True", "EbtNumberLength", "9")
+        Dim vm As New ConfigurationSettings(m_Facade)
+        Assert.True(vm.UtilizeFarmersMarket)
+
+        vm.VoidFIAfterForcePay = True
+        vm.EbtNumberLength = "ten"
+        Assert.Single(vm.ValidationErrors)
+        Dim stored As DataRecord = Assert.Single(m_Facade.Search("ConfigurationSetting", New Dictionary(Of String, String)))
+        Assert.Equal("True", stored("VoidFIAfterForcePay"))
+        Assert.Equal("9", stored("EbtNumberLength"))
+    End Sub
+
 End Class
