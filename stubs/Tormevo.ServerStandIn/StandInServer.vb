@@ -1,6 +1,6 @@
 ' Stand-in for the data server behind Tormevo.ProxyService (which can't be had): serves the
 ' proxies' operations over HTTP on this machine's loopback (localhost), keeps saved records in memory, answers searches
-' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries).
+' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries, the help pages).
 Imports System.IO
 Imports System.Net
 Imports System.Runtime.Serialization
@@ -94,13 +94,14 @@ Public Class StandInServer
 
     ''' <summary>
     ''' Answers a GET with the file of that path beside the data file (e.g. the spelling
-    ''' dictionaries in dictionaries/) and its Last-Modified date; 404 when there is none.
+    ''' dictionaries in dictionaries/, the help pages in help/) and its Last-Modified date; 404 when there is none.
     ''' </summary>
     Private Sub ServeFile(context As HttpListenerContext)
         Dim filePath As String = Path.Combine(m_FilesFolder, Uri.UnescapeDataString(context.Request.Url.AbsolutePath.TrimStart("/"c)))
         If File.Exists(filePath) Then
             Dim body As Byte() = File.ReadAllBytes(filePath)
             context.Response.AddHeader("Last-Modified", File.GetLastWriteTimeUtc(filePath).ToString("R"))
+            If filePath.EndsWith(".htm", StringComparison.OrdinalIgnoreCase) Then context.Response.ContentType = "text/html; charset=utf-8"
             context.Response.ContentLength64 = body.Length
             context.Response.OutputStream.Write(body, 0, body.Length)
         Else

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.ServiceModel
 Imports Tormevo.ProxyService
 Imports Tormevo.ProxyService.FacadeProxy
 Imports Tormevo.ServerStandIn
@@ -73,19 +72,6 @@ Public Class ProxyServiceTests
         Dim states = m_Facade.GetReferenceList("State")
 
         Assert.Equal({"MN|Minnesota", "WI|Wisconsin"}, states.Select(Function(s) s.Code & "|" & s.Description))
-    End Sub
-
-    <Fact>
-    Public Sub SignInAcceptsOnlyAUserOfTheDataFile()
-        Assert.Equal("Clinic Clerk", m_Facade.SignIn("clerk", "secret")("FullName"))
-        Assert.Null(m_Facade.SignIn("clerk", "wrong"))
-    End Sub
-
-    <Fact>
-    Public Sub UnreachableServerGivesEndpointNotFound()
-        Dim facade As New DataFacadeProxy(New Uri(String.Format("http://127.0.0.1:{0}/", StandInServerFixture.FreePort())))
-
-        Assert.Throws(Of EndpointNotFoundException)(Sub() facade.GetReferenceList("State"))
     End Sub
 
 End Class

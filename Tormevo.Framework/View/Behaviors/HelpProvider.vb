@@ -1,11 +1,11 @@
-Imports System.Configuration
 Imports System.Windows.Input
+Imports Tormevo.ProxyService
 
 Namespace Tormevo.Framework.View.Behaviors
 
     ''' <summary>
     ''' Names the help page of a part of a view: F1 pressed inside the part opens the page HelpKey
-    ''' (HelpKey.htm) of the offline help server (appSettings OfflineHelpServerURL).
+    ''' (HelpKey.htm) of the offline help server (WrapperHelper).
     ''' </summary>
     Public NotInheritable Class HelpProvider
 
@@ -34,11 +34,10 @@ Namespace Tormevo.Framework.View.Behaviors
             e.Handled = True
         End Sub
 
-        ''' <summary>The address of the help page of the key; Nothing when no help server is set.</summary>
+        ''' <summary>The address of the help page of the key on the offline help server; Nothing without a key.</summary>
         Public Shared Function HelpPage(helpKey As String) As Uri
-            Dim server As String = ConfigurationManager.AppSettings("OfflineHelpServerURL")
-            If String.IsNullOrEmpty(server) OrElse String.IsNullOrEmpty(helpKey) Then Return Nothing
-            Return New Uri(New Uri(server.TrimEnd("/"c) & "/"), helpKey & ".htm")
+            If String.IsNullOrEmpty(helpKey) Then Return Nothing
+            Return WrapperHelper.GetOfflineHelpServerURI(helpKey & ".htm")
         End Function
 
     End Class
