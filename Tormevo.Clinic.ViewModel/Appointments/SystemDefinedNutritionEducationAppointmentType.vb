@@ -10,31 +10,33 @@ Namespace Global.Tormevo.Clinic.ViewModel
 Public Class SystemDefinedNutritionEducationAppointmentType
     Inherits AppointmentProfileBase
 
+#Region "Fields"
+    ''' <summary>Set by Load, which the base runs before this class's initializers would.</summary>
+    Private m_SubTypes As ObservableCollection(Of AppointmentSubTypeItem)
+#End Region
+
     Public Sub New()
-        Me.New(DataServicesFactory.GetDataFacade())
+        Me.New(Nothing)
     End Sub
 
     Public Sub New(facade As DataFacadeProxy)
-        MyBase.New(facade)
-        Load()
+        MyBase.New("SystemDefinedNutritionEducation", facade)
     End Sub
 
-    Protected Overrides ReadOnly Property Kind As String
+    ''' <summary>The nutrition education sub-types; AddSubType marks those the profile offers.</summary>
+    Public ReadOnly Property NutritionEducationAppointmentTypeSubTypesList As ObservableCollection(Of AppointmentSubTypeItem)
         Get
-            Return "SystemDefinedNutritionEducation"
+            Return m_SubTypes
         End Get
     End Property
 
-    ''' <summary>The nutrition education sub-types; AddSubType marks those the profile offers.</summary>
-    Public ReadOnly Property NutritionEducationAppointmentTypeSubTypesList As New ObservableCollection(Of AppointmentSubTypeItem)
-
     Public Overrides Sub Load()
-        MyBase.Load()
         Dim offered As String() = {}
+        m_SubTypes = New ObservableCollection(Of AppointmentSubTypeItem)
+        MyBase.Load()
         If ProfileId IsNot Nothing Then offered = If(m_Facade.GetRecord("AppointmentProfile", ProfileId)("SubTypes"), "").Split(";"c)
-        NutritionEducationAppointmentTypeSubTypesList.Clear()
         For Each subType As ReferenceItem In m_Facade.GetReferenceList("NutritionEducationSubType")
-            NutritionEducationAppointmentTypeSubTypesList.Add(New AppointmentSubTypeItem With {.AppointmentTypeSubTypeId = subType.Code, .AppointmentSubTypeValue = subType.Description, .AddSubType = offered.Contains(subType.Code)})
+            m_SubTypes.Add(New AppointmentSubTypeItem With {.AppointmentTypeSubTypeId = subType.Code, .AppointmentSubTypeValue = subType.Description, .AddSubType = offered.Contains(subType.Code)})
         Next
     End Sub
 
