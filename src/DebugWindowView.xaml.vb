@@ -18,4 +18,12 @@ Partial Public Class DebugWindow
         End Set
     End Property
 
+    ''' <summary>
+    ''' Lists each binding error that BindingErrorTraceListener publishes while this window is open.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        Tormevo.Clinic.ViewModel.EventAggregatorservice.EventService.GetEvent(Of Tormevo.Clinic.ViewModel.FloatingWindowEvents.BindingErrorEvent)().Subscribe(AddressOf ErrorMessagesListBox.Items.Add, Microsoft.Practices.Composite.Presentation.Events.ThreadOption.UIThread)
+    End Sub
+
 End Class

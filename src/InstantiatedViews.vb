@@ -314,7 +314,16 @@ End Class
 Public Class LeadTestContactView
 End Class
 
+''' <summary>
+''' The callout of a participant header icon: shows the participant it is opened for (the DataContext
+''' that AdornedPanelService hands the callout) through that type's data template.
+''' </summary>
 Public Class ParticipantHeaderDetails
+    Inherits ContentControl
+
+    Public Sub New()
+        SetBinding(ContentProperty, New System.Windows.Data.Binding())
+    End Sub
 End Class
 
 Public Class PregnancyOutcomeControl

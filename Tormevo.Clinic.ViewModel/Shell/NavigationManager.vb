@@ -44,8 +44,10 @@ Namespace Tormevo.Clinic.ViewModel
             m_History.Clear()
         End Sub
 
+        ''' <summary>Turns the Shell's spinner on; the Shell turns it off once the view is shown.</summary>
         Private Shared Sub Show(payload As ShellNavigationPayload)
             CurrentPage = payload
+            EventAggregatorservice.EventService.GetEvent(Of PageLoading)().Publish(True)
             EventAggregatorservice.EventService.GetEvent(Of ShellNavigateEvent)().Publish(payload)
         End Sub
 #End Region

@@ -25,6 +25,8 @@ Public Class StartTests
         Dim shell As New Shell()
         Dim menu As New Menu()
         Dim startPage As MenuEntry = menu.Items.SelectMany(Function(g) g.Children).First(Function(e) e.Destination = "StartUpView")
+        Dim loading As New List(Of Boolean)
+        EventAggregatorservice.EventService.GetEvent(Of PageLoading)().Subscribe(AddressOf loading.Add)
         NavigationManager.Start()
         NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = "LoginView"})
 
@@ -35,6 +37,8 @@ Public Class StartTests
         EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent)().Publish(Nothing)
         Assert.Equal("LoginView", shell.ShellNavigationPayload.Destination)
         Assert.False(shell.ShellNavigationPayload.IsDataContextNewObject)
+        ' Each navigation, Back included, turns the Shell's spinner on.
+        Assert.Equal({True, True, True}, loading)
     End Sub
 
     <Fact>

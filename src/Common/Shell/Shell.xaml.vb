@@ -490,6 +490,8 @@ Public Class ShellPage
         Finally
             ' Runs on success and on failure, so the wait cursor never stays on.
             Me.Cursor = Cursors.Arrow
+            ' Ends the PageLoading(True) of the navigation once the shown view has loaded (Loaded priority).
+            Dispatcher.BeginInvoke(DispatcherPriority.Loaded, New Action(Sub() EventAggregatorservice.EventService.GetEvent(Of PageLoading)().Publish(False)))
             GlobalTimer.Clock("ViewModelDataContext(" & ViewModelDataContext.ShellNavigationPayload.Destination & ") End")
         End Try
     End Sub
