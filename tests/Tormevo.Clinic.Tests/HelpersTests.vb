@@ -103,6 +103,15 @@ Public Class HelpersTests
     End Sub
 
     <Fact>
+    Public Sub InvestigateFoodInstrumentsOpensOnTheFirstPageOfTheInstruments()
+        SaveNumbered("FoodInstrument", 25)
+        Dim vm As New InvestigateFoodInstrumentsVM(m_Facade)
+
+        Assert.Equal(2, vm.Controller.PageCount)
+        Assert.Equal(20, vm.Controller.Items.Count)
+    End Sub
+
+    <Fact>
     Public Sub ReferenceTableLooksUpItsKeyFieldsAndHidesTheRecordId()
         Dim foodType As New DataRecord()
         foodType("Name") = "Dairy"
