@@ -58,8 +58,22 @@ End Class
 Public Class TaskStatusToBrushConverter
     Implements IValueConverter
 
+    ''' <summary>
+    ''' Completed tasks show green, overdue ones pink, open or started ones yellow; any other status
+    ''' leaves the row uncoloured.
+    ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Return Brushes.Transparent
+        Dim status As String = If(TryCast(value, String), "").Replace(" ", "").ToLowerInvariant()
+        Select Case status
+            Case "complete", "completed", "closed"
+                Return Brushes.LightGreen
+            Case "overdue", "late"
+                Return Brushes.LightPink
+            Case "open", "inprogress", "started"
+                Return Brushes.LightYellow
+            Case Else
+                Return Brushes.Transparent
+        End Select
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
