@@ -26,6 +26,9 @@ Partial Public Class Application
         Try
 
             Me.StartupUri = New System.Uri("Common\Shell\Shell.xaml", UriKind.Relative)
+            ' Space or Return toggles a check box once; a click gives it keyboard focus.
+            EventManager.RegisterClassHandler(GetType(CheckBox), UIElement.PreviewKeyUpEvent, New KeyEventHandler(AddressOf ToggleButtonBase.OnPreviewKeyUp))
+            EventManager.RegisterClassHandler(GetType(CheckBox), Primitives.ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf ToggleButtonBase.OnClick))
 
             ' These lines are needed to initialize CheckBox columns visibility in any data grid.
             ' We need to initialize at least once before creating the DatagridSearchFieldBehavior instances.

@@ -80,7 +80,7 @@ Public Class Comments
     Public Shared ReadOnly CommentIsReadOnlyProperty As DependencyProperty = _
            DependencyProperty.Register("CommentIsReadOnly", GetType(Boolean), GetType(Comments), _
            New FrameworkPropertyMetadata(False, _
-                                         FrameworkPropertyMetadataOptions.AffectsRender))
+                                         FrameworkPropertyMetadataOptions.AffectsRender, Sub(d, e) SecurityBehaviors.OnCommentsIsReadOnlyChanged(d, EventArgs.Empty)))
 
     Public Property CommentIsReadOnly() As Boolean
         Get

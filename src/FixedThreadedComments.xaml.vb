@@ -48,6 +48,7 @@ Public Class FixedThreadedComments
     ''' added only on a DataContext or visibility change.
     ''' </summary>
     Private Sub OnIsReadOnlyPropertyChanged(ByVal e As DependencyPropertyChangedEventArgs)
+        SecurityBehaviors.OnFixedThreadedCommentsIsReadOnlyChanged(Me, EventArgs.Empty)
         If CType(e.NewValue, Boolean) Then
             If Not m_ThreadedCommentVM Is Nothing Then
                 m_ThreadedCommentVM.MoveCurrentCommentItemOutOfEditMode()

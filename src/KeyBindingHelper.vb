@@ -481,7 +481,7 @@ Public NotInheritable Class KeyBindingHelper
     End Sub
 
     'This will fire everytime a page is loaded, That should be OK.
-    Private Shared Sub OnAdornerLoad(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Friend Shared Sub OnAdornerLoad(ByVal sender As Object, ByVal e As RoutedEventArgs)
         'This is the page, listen for the removehotkeys event, each adorner will need to subscribe.  On Click Command call we want to also make an event to close all hotkeys
 
         Dim adornerHelper As AdornerHelper = TryCast(sender, AdornerHelper)

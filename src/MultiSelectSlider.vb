@@ -17,6 +17,7 @@ Public Class MultiSelectSlider
 
     Private Shared Sub OnIsReadOnlyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         DirectCast(d, MultiSelectSlider).IsHitTestVisible = Not CBool(e.NewValue)
+        SecurityBehaviors.OnMultiSelectSliderIsReadOnlyChanged(d, EventArgs.Empty)
     End Sub
 
     ''' <summary>Simple picks one value; Range picks a range (the slider's selection range).</summary>

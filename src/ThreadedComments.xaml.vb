@@ -122,6 +122,7 @@ Public Partial Class ThreadedComments
   ''' Handles changed behavior when the IsReadOnly property is changed.
   ''' </summary>
   Private Sub OnIsReadOnlyPropertyChanged(e As DependencyPropertyChangedEventArgs)
+    SecurityBehaviors.OnThreadedCommentsIsReadOnlyChanged(Me, EventArgs.Empty)
     ' Only a change to read-only takes the edited comment out of edit mode. A change back to
     ' editable leaves the items as they are.
     If CBool(e.NewValue) Then

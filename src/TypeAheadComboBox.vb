@@ -160,7 +160,7 @@ Partial Public Class TypeAheadComboBox
         ' Only a selection that survived the new source reapplies the filter; with no selection
         ' the filter state is left as it was.
         If SelectedItem IsNot Nothing Then
-            LegacySelected = True
+            UpdateLegacyItem()
 
             ' Refreshes the displayed text for the surviving selection.
             OnSelectedItemUpdated()
@@ -370,8 +370,9 @@ Partial Public Class TypeAheadComboBox
         'Handles a potential issue with the OnItemSource Changed event not properly binding SelectedItem to the object referenced on the holding property.
         If m_LegacySelected = False AndAlso SelectedItem Is Nothing = False Then
             Me.LegacyItem = Me.SelectedItem
-            Me.SelectedValue = Me.SelectedItem
-            m_LegacySelected = True
+            ' With a SelectedValuePath the value is the item's path value, which the selection already gives.
+            If String.IsNullOrEmpty(SelectedValuePath) Then Me.SelectedValue = Me.SelectedItem
+            LegacySelected = True
         End If
     End Sub
 

@@ -193,7 +193,7 @@ Public Class CalendarSelectedTimeSlotsPanel
     End Sub
 
     ''' <summary>
-    ''' Every slot that enters Children gets its bindings here, so both AddChild and RefreshChildren
+    ''' Every slot and gripper that enters Children gets its bindings here, so both AddChild and RefreshChildren
     ''' are covered.
     ''' </summary>
     Protected Overrides Sub OnVisualChildrenChanged(visualAdded As DependencyObject, visualRemoved As DependencyObject)
@@ -201,6 +201,8 @@ Public Class CalendarSelectedTimeSlotsPanel
         If visualAdded IsNot Nothing Then
             If TypeOf visualAdded Is CalendarSelectedAppointmentSlot Then
                 CalendarSelectedAppointmentSlotAdded(DirectCast(visualAdded, CalendarSelectedAppointmentSlot))
+            ElseIf TypeOf visualAdded Is CalendarSelectedTimeSlotGripper Then
+                CalendarSelectedTimeSlotGripperAdded(DirectCast(visualAdded, CalendarSelectedTimeSlotGripper))
             End If
         End If
     End Sub

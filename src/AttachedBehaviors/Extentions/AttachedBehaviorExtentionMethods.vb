@@ -21,6 +21,7 @@ Friend Module AttachedBehaviorExtentionMethods
         Dim Hotkey = New AdornerHelper(Element, HotkeyHelpLabel)
         Hotkey.ContentVerticalAlignment = System.Windows.VerticalAlignment.Top
         Hotkey.ContentHorizontalAlignment = System.Windows.HorizontalAlignment.Left
+        AddHandler Hotkey.Loaded, AddressOf KeyBindingHelper.OnAdornerLoad
 
         'Attach the Adorner
         Dim AdornerLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(Element)
