@@ -28,6 +28,8 @@ Public Class AppointmentsPanel
         'that it the same TimeSlots object is not fired. This causes event overlap.
         'The TimeSlots.EventSubType is the AppointmentsPanels event of that type
         m_FilterTimeSlots.AddBindingDP(Me, EventSubTypeProperty, MasterCalendarValueConverters.FilterTimeSlots.EventSubTypeProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
+        ' A click on a slot's button in the template picks the slot.
+        [AddHandler](Primitives.ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf OnItemSelected))
     End Sub
 #Region "Dependency Properties"
 

@@ -228,6 +228,7 @@ Public Class CalendarSelectedAppointmentSlot
         GripperControl.SetValue(Panel.ZIndexProperty, 98)
 
         RefreshEventItemBindings()
+        AddHandler EventItem.PropertyChanged, AddressOf OnEventItemChanged
         ' The gripper is added to the enclosing CalendarSelectedTimeSlotsPanel so it is
         ' positioned on the same canvas as the slot. EventItem bindings are set first so
         ' StartTime and EndTime are current before the final layout.

@@ -21,6 +21,7 @@ Namespace Tormevo.Clinic.ViewModel
         Private Const TimeFormat As String = "yyyy-MM-ddTHH:mm"
         Private ReadOnly m_Facade As DataFacadeProxy
         Private m_DisplayDate As Date
+        Private m_SelectedDate As Date
         Private m_Summary As New SummaryDaySummary
         Private m_SubTypes As New List(Of CalendarEventSubType)
 #End Region
@@ -32,6 +33,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public Sub New(facade As DataFacadeProxy)
             m_Facade = facade
             m_DisplayDate = Global.Tormevo.ViewModel.TormevoDateAndTimeForView.TormevoDate
+            m_SelectedDate = m_DisplayDate.Date
             BookSelectedCommand = New RelayCommand(Sub(p) BookSelected())
             AddHandler PageLoaded, Sub(s, e) Load()
         End Sub
@@ -70,6 +72,26 @@ Namespace Tormevo.Clinic.ViewModel
                 If otherMonth Then Load()
             End Set
         End Property
+
+        ''' <summary>The day shown in the day view; a date of another month loads that month.</summary>
+        Public Property SelectedDate As Date
+            Get
+                Return m_SelectedDate
+            End Get
+            Set(value As Date)
+                m_SelectedDate = value.Date
+                DisplayDate = value
+                RaisePropertyChanged("SelectedDate")
+                RaisePropertyChanged("SelectedDays")
+            End Set
+        End Property
+
+        ''' <summary>The selected date's day of every clinic: its slots and appointments.</summary>
+        Public ReadOnly Property SelectedDays As List(Of CalendarDay)
+            Get
+                Return m_Summary.OfType(Of CalendarDay).Where(Function(d) d.Date = m_SelectedDate).ToList()
+            End Get
+        End Property
 #End Region
 
 #Region "Methods"
@@ -107,6 +129,7 @@ Namespace Tormevo.Clinic.ViewModel
             Next
             m_Summary = summary
             RaisePropertyChanged("Summary")
+            RaisePropertyChanged("SelectedDays")
             RaisePropertyChanged("SubTypes")
         End Sub
 

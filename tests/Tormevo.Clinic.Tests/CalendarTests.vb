@@ -67,6 +67,18 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub SelectingADayOfAnotherMonthLoadsItAndShowsThatDayOfEachClinic()
+        SaveSlot("201", "NE", "Available", "2031-06-10T09:00", "2031-06-10T10:00")
+        Dim vm = LoadMonth(#5/1/2031#)
+
+        vm.SelectedDate = #6/10/2031 3:00:00 PM#
+
+        Assert.Equal({101, 201}, vm.SelectedDays.Select(Function(d) d.Group.ID))
+        Assert.True(vm.SelectedDays.All(Function(d) d.Date = #6/10/2031#))
+        Assert.Single(vm.SelectedDays(1).AvailableTimeSlots)
+    End Sub
+
+    <Fact>
     Public Sub BookSavesOnlyAnAppointmentThatFitsAFreeSlotOfItsType()
         SaveSlot("101", "CERT", "Available", "2031-05-06T09:00", "2031-05-06T10:00")
         Dim vm = LoadMonth(#5/1/2031#)
