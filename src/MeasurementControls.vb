@@ -10,6 +10,7 @@ Public Class SmallValueHeightControl
     Inherits HeightControl
 End Class
 
-Public Class WeightControl
+''' <summary>The weight entry (WeightControl.xaml): the scale's host beside a box bound to the view model's Weight.</summary>
+Partial Public Class WeightControl
     Inherits UserControl
 End Class

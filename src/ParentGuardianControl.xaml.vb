@@ -1,5 +1,5 @@
 ''' <summary>
-''' Holds no members; the editor is the empty Grid declared in the XAML.
+''' Holds no members; the editor is the identity form (IdentityFormControl) declared in the XAML.
 ''' </summary>
 Public Class ParentGuardianEditor
 

@@ -8,22 +8,20 @@ Imports System.Windows.Markup
 
 Namespace System.Windows.Interactivity
 
-    ''' <summary>Base of triggers: holds the element and the actions to run.</summary>
+    ''' <summary>Base of triggers: holds the actions to run and attaches them with itself.</summary>
     <ContentProperty("Actions")>
     Public MustInherit Class TriggerBase
-        Inherits Freezable
-        Implements IAttachedObject
+        Inherits AttachedObject
 
 #Region "Fields"
         Private Shared ReadOnly ActionsPropertyKey As DependencyPropertyKey =
             DependencyProperty.RegisterReadOnly("Actions", GetType(TriggerActionCollection), GetType(TriggerBase), New FrameworkPropertyMetadata(Nothing))
         Public Shared ReadOnly ActionsProperty As DependencyProperty = ActionsPropertyKey.DependencyProperty
-
-        Private m_AssociatedObject As DependencyObject
 #End Region
 
 #Region "Constructor"
         Friend Sub New()
+            MyBase.New(GetType(DependencyObject))
             SetValue(ActionsPropertyKey, New TriggerActionCollection())
         End Sub
 #End Region
@@ -33,18 +31,6 @@ Namespace System.Windows.Interactivity
         Public ReadOnly Property Actions As TriggerActionCollection
             Get
                 Return DirectCast(GetValue(ActionsProperty), TriggerActionCollection)
-            End Get
-        End Property
-
-        Protected ReadOnly Property AssociatedObject As DependencyObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
-
-        Private ReadOnly Property IAttachedObject_AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
-            Get
-                Return m_AssociatedObject
             End Get
         End Property
 #End Region
@@ -57,38 +43,13 @@ Namespace System.Windows.Interactivity
             Next
         End Sub
 
-        Protected Overridable Sub OnAttached()
+        Protected Overrides Sub OnAttached()
+            Actions.Attach(AssociatedObject)
         End Sub
 
-        Protected Overridable Sub OnDetaching()
-        End Sub
-
-        Public Sub Attach(dependencyObject As DependencyObject) Implements IAttachedObject.Attach
-            If dependencyObject Is m_AssociatedObject Then Return
-            If m_AssociatedObject IsNot Nothing Then Throw New InvalidOperationException("The trigger is already attached to another object.")
-            WritePreamble()
-            m_AssociatedObject = dependencyObject
-            WritePostscript()
-            Actions.Attach(dependencyObject)
-            OnAttached()
-        End Sub
-
-        Public Sub Detach() Implements IAttachedObject.Detach
-            If m_AssociatedObject Is Nothing Then Return
-            OnDetaching()
-            WritePreamble()
-            m_AssociatedObject = Nothing
-            WritePostscript()
+        Protected Overrides Sub OnDetaching()
             Actions.Detach()
         End Sub
-
-        Protected Overrides Function CreateInstanceCore() As Freezable
-            Return DirectCast(Activator.CreateInstance(Me.GetType(), True), Freezable)
-        End Function
-
-        Protected Overrides Function FreezeCore(isChecking As Boolean) As Boolean
-            Return False
-        End Function
 #End Region
 
     End Class
@@ -174,84 +135,20 @@ Namespace System.Windows.Interactivity
 
     End Class
 
-    ''' <summary>Base of actions: run by their trigger through Invoke.</summary>
+    ''' <summary>Base of actions: run by their trigger through Invoke (attach and detach are AttachedObject's).</summary>
     Public MustInherit Class TriggerAction
-        Inherits Freezable
-        Implements IAttachedObject
+        Inherits AttachedObject
 
-#Region "Fields"
-        Private m_AssociatedObject As DependencyObject
-        Private ReadOnly m_AssociatedType As Type
-#End Region
-
-#Region "Constructor"
         Friend Sub New(associatedType As Type)
-            m_AssociatedType = associatedType
+            MyBase.New(associatedType)
         End Sub
-#End Region
 
-#Region "Properties"
-        Protected ReadOnly Property AssociatedType As Type
-            Get
-                Return m_AssociatedType
-            End Get
-        End Property
-
-        Protected ReadOnly Property AssociatedObject As DependencyObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
-
-        Private ReadOnly Property IAttachedObject_AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
-#End Region
-
-#Region "Methods"
         ''' <summary>The action's work; parameter is what the trigger passes (the event arguments for EventTrigger).</summary>
         Protected MustOverride Sub Invoke(parameter As Object)
 
         Friend Sub CallInvoke(parameter As Object)
-            If m_AssociatedObject IsNot Nothing Then Invoke(parameter)
+            If AssociatedObject IsNot Nothing Then Invoke(parameter)
         End Sub
-
-        Protected Overridable Sub OnAttached()
-        End Sub
-
-        Protected Overridable Sub OnDetaching()
-        End Sub
-
-        Public Sub Attach(dependencyObject As DependencyObject) Implements IAttachedObject.Attach
-            If dependencyObject Is m_AssociatedObject Then Return
-            If m_AssociatedObject IsNot Nothing Then Throw New InvalidOperationException("The action is already attached to another object.")
-            If dependencyObject IsNot Nothing AndAlso Not m_AssociatedType.IsInstanceOfType(dependencyObject) Then
-                Throw New InvalidOperationException(String.Format("{0} cannot be attached to a {1}.", Me.GetType().Name, dependencyObject.GetType().Name))
-            End If
-            WritePreamble()
-            m_AssociatedObject = dependencyObject
-            WritePostscript()
-            If dependencyObject IsNot Nothing Then OnAttached()
-        End Sub
-
-        Public Sub Detach() Implements IAttachedObject.Detach
-            If m_AssociatedObject Is Nothing Then Return
-            OnDetaching()
-            WritePreamble()
-            m_AssociatedObject = Nothing
-            WritePostscript()
-        End Sub
-
-        Protected Overrides Function CreateInstanceCore() As Freezable
-            Return DirectCast(Activator.CreateInstance(Me.GetType(), True), Freezable)
-        End Function
-
-        Protected Overrides Function FreezeCore(isChecking As Boolean) As Boolean
-            Return False
-        End Function
-#End Region
 
     End Class
 
