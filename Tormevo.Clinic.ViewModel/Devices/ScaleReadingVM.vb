@@ -15,9 +15,12 @@ Namespace Tormevo.Clinic.ViewModel
         Private m_Message As String
 #End Region
 
+#Region "Constructor"
+        ''' <summary>Subscribes to the readings that HealthOMeterHost publishes.</summary>
         Public Sub New()
             EventAggregatorservice.EventService.GetEvent(Of HealthOMeterValuesChangedEvent)().Subscribe(AddressOf OnReading, ThreadOption.UIThread)
         End Sub
+#End Region
 
 #Region "Properties"
         ''' <summary>The last weight read, in kilograms; Nothing when the scale gave none.</summary>
@@ -42,6 +45,8 @@ Namespace Tormevo.Clinic.ViewModel
         End Property
 #End Region
 
+#Region "Methods"
+        ''' <summary>A weight becomes Weight; an error clears it and says why.</summary>
         Private Sub OnReading(reading As ScaleReading)
             If reading Is Nothing OrElse reading.ScaleError <> ScaleErrors.None Then
                 Weight = Nothing
@@ -51,6 +56,7 @@ Namespace Tormevo.Clinic.ViewModel
                 Message = Nothing
             End If
         End Sub
+#End Region
 
     End Class
 
