@@ -120,13 +120,7 @@ Namespace System.Windows.Interactivity
 #End Region
 
 #Region "Properties"
-        Protected ReadOnly Property AssociatedObject As DependencyObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
-
-        Private ReadOnly Property IAttachedObject_AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
+        Private ReadOnly Property AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
             Get
                 Return m_AssociatedObject
             End Get
