@@ -1,6 +1,7 @@
 Imports System.Data
 Imports Tormevo.Clinic.ViewModel.Events
 Imports Tormevo.ProxyService
+Imports Tormevo.ProxyService.FacadeProxy
 
 Namespace Tormevo.Clinic.ViewModel
 
@@ -47,6 +48,54 @@ Namespace Tormevo.Clinic.ViewModel
                 RaisePropertyChanged("Items")
             End Set
         End Property
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' Base of the communication screens: the data facade they read and save through, their shared
+    ''' labels, and saving a record then showing the saved records again.
+    ''' </summary>
+    Public MustInherit Class CommunicationScreenBase
+        Inherits ViewModelBase
+
+#Region "Fields"
+        Protected ReadOnly m_Facade As DataFacadeProxy
+#End Region
+
+        ''' <summary>Uses the given facade, or the program's when it is Nothing.</summary>
+        Protected Sub New(facade As DataFacadeProxy)
+            m_Facade = If(facade, DataServicesFactory.GetDataFacade())
+        End Sub
+
+#Region "Properties"
+        Public ReadOnly Property CommTypeText As String = "Communication Type"
+        Public ReadOnly Property TemplateTypeText As String = "Template"
+#End Region
+
+#Region "Methods"
+        ''' <summary>The entries of the named reference list as pick-list items.</summary>
+        Protected Function ListOf(listName As String, Optional isExpired As Boolean = False) As List(Of CommunicationListItem)
+            Return ToListItems(m_Facade.GetReferenceList(listName), isExpired)
+        End Function
+
+        ''' <summary>The first record of the entity matching the criteria, Nothing when none does.</summary>
+        Protected Function FindFirst(entity As String, criteria As Dictionary(Of String, String)) As DataRecord
+            Return m_Facade.Search(entity, criteria).FirstOrDefault()
+        End Function
+
+        ''' <summary>Shows every saved record of the entity in the results, one column a field.</summary>
+        Protected Sub LoadResults(entity As String, results As SearchResults, ParamArray columns As String())
+            results.Items = ToDataView(m_Facade.Search(entity, New Dictionary(Of String, String)), columns)
+        End Sub
+
+        ''' <summary>Saves the record, marks the page clean, shows the saved records and the message.</summary>
+        Protected Sub SaveAndShow(entity As String, record As DataRecord, message As String, results As SearchResults, ParamArray columns As String())
+            m_Facade.Save(entity, record)
+            PageIsDirty = False
+            LoadResults(entity, results, columns)
+            ShowStatus(message)
+        End Sub
 #End Region
 
     End Class

@@ -8,29 +8,27 @@ Namespace Tormevo.Clinic.ViewModel
     ''' days back, family, last name and the level that sends them.
     ''' </summary>
     Public Class ManageCommunicationQueueVM
-        Inherits ViewModelBase
+        Inherits CommunicationScreenBase
 
 #Region "Fields"
-        Private ReadOnly m_Facade As DataFacadeProxy
         Private m_IncludeExpiredTemplates As Boolean
         Private m_CommunicationTemplates As List(Of CommunicationListItem)
 #End Region
 
         Public Sub New()
-            Me.New(DataServicesFactory.GetDataFacade())
+            Me.New(Nothing)
         End Sub
 
         Public Sub New(facade As DataFacadeProxy)
-            m_Facade = facade
-            AppointmentTypes = ToListItems(facade.GetReferenceList("AppointmentType"))
-            SentByLevels = ToListItems(facade.GetReferenceList("SentByLevel"))
-            m_CommunicationTemplates = ToListItems(facade.GetReferenceList("CommunicationTemplate"))
+            MyBase.New(facade)
+            AppointmentTypes = ListOf("AppointmentType")
+            SentByLevels = ListOf("SentByLevel")
+            m_CommunicationTemplates = ListOf("CommunicationTemplate")
             QueueResults = New SearchResults(New RelayCommand(AddressOf Search), "Search")
         End Sub
 
 #Region "Properties"
         Public ReadOnly Property AppointmentTypeText As String = "Appointment Type"
-        Public ReadOnly Property TemplateTypeText As String = "Template"
         Public ReadOnly Property IncludeExpiredTemplatesText As String = "Include expired templates"
         Public ReadOnly Property DaysToSearchBackText As String = "Days Back"
         Public ReadOnly Property FamilyIDText As String = "Family ID"
@@ -59,8 +57,8 @@ Namespace Tormevo.Clinic.ViewModel
             End Get
             Set(value As Boolean)
                 m_IncludeExpiredTemplates = value
-                m_CommunicationTemplates = ToListItems(m_Facade.GetReferenceList("CommunicationTemplate"))
-                If value Then m_CommunicationTemplates.AddRange(ToListItems(m_Facade.GetReferenceList("ExpiredCommunicationTemplate"), True))
+                m_CommunicationTemplates = ListOf("CommunicationTemplate")
+                If value Then m_CommunicationTemplates.AddRange(ListOf("ExpiredCommunicationTemplate", True))
                 RaisePropertyChanged("CommunicationTemplates")
             End Set
         End Property

@@ -7,27 +7,26 @@ Namespace Tormevo.Clinic.ViewModel
     ''' Keeps the subject line of each communication template, by communication type and template.
     ''' </summary>
     Public Class ManageCommunicationTemplatesVM
-        Inherits ViewModelBase
+        Inherits CommunicationScreenBase
 
 #Region "Fields"
-        Private ReadOnly m_Facade As DataFacadeProxy
+        Private Const Entity As String = "CommunicationTemplate"
+        Private Shared ReadOnly Columns As String() = {"CommunicationType", "TemplateCode", "Subject"}
 #End Region
 
         Public Sub New()
-            Me.New(DataServicesFactory.GetDataFacade())
+            Me.New(Nothing)
         End Sub
 
         Public Sub New(facade As DataFacadeProxy)
-            m_Facade = facade
-            CommunicationTypes = ToListItems(facade.GetReferenceList("CommunicationType"))
-            CommunicationTemplates = ToListItems(facade.GetReferenceList("CommunicationTemplate"))
+            MyBase.New(facade)
+            CommunicationTypes = ListOf("CommunicationType")
+            CommunicationTemplates = ListOf("CommunicationTemplate")
             TemplateResults = New SearchResults(New RelayCommand(AddressOf Save), "Save")
-            LoadTemplates()
+            LoadResults(Entity, TemplateResults, Columns)
         End Sub
 
 #Region "Properties"
-        Public ReadOnly Property CommTypeText As String = "Communication Type"
-        Public ReadOnly Property TemplateTypeText As String = "Template"
         Public ReadOnly Property TemplateSubjectText As String = "Subject"
 
         Public ReadOnly Property CommunicationTypes As List(Of CommunicationListItem)
@@ -52,19 +51,11 @@ Namespace Tormevo.Clinic.ViewModel
                 AddValidationError("TemplateSubject", New ArgumentException("Choose a communication type and a template, and enter a subject."))
                 Return
             End If
-            Dim record As DataRecord = m_Facade.Search("CommunicationTemplate", New Dictionary(Of String, String) From {{"CommunicationType", typeCode}, {"TemplateCode", templateCode}}).FirstOrDefault()
-            If record Is Nothing Then record = New DataRecord()
+            Dim record As DataRecord = If(FindFirst(Entity, New Dictionary(Of String, String) From {{"CommunicationType", typeCode}, {"TemplateCode", templateCode}}), New DataRecord())
             record("CommunicationType") = typeCode
             record("TemplateCode") = templateCode
             record("Subject") = TemplateSubject.Trim()
-            m_Facade.Save("CommunicationTemplate", record)
-            PageIsDirty = False
-            LoadTemplates()
-            ShowStatus("The template subject is saved.")
-        End Sub
-
-        Private Sub LoadTemplates()
-            TemplateResults.Items = ToDataView(m_Facade.Search("CommunicationTemplate", New Dictionary(Of String, String)), "CommunicationType", "TemplateCode", "Subject")
+            SaveAndShow(Entity, record, "The template subject is saved.", TemplateResults, Columns)
         End Sub
 #End Region
 

@@ -8,26 +8,26 @@ Namespace Tormevo.Clinic.ViewModel
     ''' date and months. Choosing a type shows its saved settings.
     ''' </summary>
     Public Class ManageCommunicationTypesVM
-        Inherits ViewModelBase
+        Inherits CommunicationScreenBase
 
 #Region "Fields"
-        Private ReadOnly m_Facade As DataFacadeProxy
+        Private Const Entity As String = "CommunicationType"
+        Private Shared ReadOnly Columns As String() = {"Code", "ShortSubject", "ProfileNameReplacementPattern", "IsMilestone", "StartDate", "Months"}
         Private m_SelectedCommunicationTypeItem As Object
 #End Region
 
         Public Sub New()
-            Me.New(DataServicesFactory.GetDataFacade())
+            Me.New(Nothing)
         End Sub
 
         Public Sub New(facade As DataFacadeProxy)
-            m_Facade = facade
-            CommunicationTypes = ToListItems(facade.GetReferenceList("CommunicationType"))
+            MyBase.New(facade)
+            CommunicationTypes = ListOf("CommunicationType")
             CommunicationTypesResults = New SearchResults(New RelayCommand(AddressOf Save), "Save")
-            LoadTypes()
+            LoadResults(Entity, CommunicationTypesResults, Columns)
         End Sub
 
 #Region "Properties"
-        Public ReadOnly Property CommTypeText As String = "Communication Type"
         Public ReadOnly Property ShortSubjectText As String = "Short Subject"
         Public ReadOnly Property ProfileNameReplacementPatternText As String = "Profile Name Pattern"
         Public ReadOnly Property InfoText As String = "The pattern may name {FirstName} and {LastName}."
@@ -93,15 +93,12 @@ Namespace Tormevo.Clinic.ViewModel
             record("HasExpectedFormTemplate") = HasExpectedFormTemplate.ToString()
             record("StartDate") = StartDate
             record("Months") = Months
-            m_Facade.Save("CommunicationType", record)
-            PageIsDirty = False
-            LoadTypes()
-            ShowStatus("The communication type is saved.")
+            SaveAndShow(Entity, record, "The communication type is saved.", CommunicationTypesResults, Columns)
         End Sub
 
         Private Function FindSaved(typeCode As String) As DataRecord
             If typeCode Is Nothing Then Return Nothing
-            Return m_Facade.Search("CommunicationType", New Dictionary(Of String, String) From {{"Code", typeCode}}).FirstOrDefault()
+            Return FindFirst(Entity, New Dictionary(Of String, String) From {{"Code", typeCode}})
         End Function
 
         Private Sub ShowSaved(record As DataRecord)
@@ -115,10 +112,6 @@ Namespace Tormevo.Clinic.ViewModel
             StartDate = record("StartDate")
             Months = record("Months")
             RaisePropertyChanged()
-        End Sub
-
-        Private Sub LoadTypes()
-            CommunicationTypesResults.Items = ToDataView(m_Facade.Search("CommunicationType", New Dictionary(Of String, String)), "Code", "ShortSubject", "ProfileNameReplacementPattern", "IsMilestone", "StartDate", "Months")
         End Sub
 #End Region
 
