@@ -24,6 +24,7 @@ Namespace Tormevo.Clinic.ViewModel
             Details = m_Facade.GetReferenceList("VendorBypassReasonCode").Select(Function(r) r.Code).ToList()
             SelectedVendorMonitoringVisit = New MonitoringVisit(If(FindFirst(Entity), New DataRecord()), ToListItems("VendorMonitor"), ToListItems("VendorMonitoringVisitType"))
             SaveCommand = New RelayCommand(AddressOf Save)
+            PrintDocumentsCommand = New RelayCommand(AddressOf PrintDocuments)
         End Sub
 
 #Region "Properties"
@@ -31,6 +32,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public ReadOnly Property Details As List(Of String)
         Public ReadOnly Property SelectedVendorMonitoringVisit As MonitoringVisit
         Public ReadOnly Property SaveCommand As ICommand
+        Public ReadOnly Property PrintDocumentsCommand As ICommand
 #End Region
 
 #Region "Methods"
@@ -47,6 +49,16 @@ Namespace Tormevo.Clinic.ViewModel
             visit.Record = m_Facade.Save(Entity, visit.Record)
             PageIsDirty = False
             ShowStatus(StatusMessageTypeEnum.Information, "The monitoring visit is saved.")
+        End Sub
+
+        ''' <summary>Opens the print of the visit's documents in the vendor shell; a visit not yet saved has none.</summary>
+        Private Sub PrintDocuments(parameter As Object)
+            ClearValidationErrors("PrintDocuments")
+            If SelectedVendorMonitoringVisit.Record.Id Is Nothing Then
+                AddValidationError("PrintDocuments", New ArgumentException("Save the visit before printing its documents."))
+                Return
+            End If
+            NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = "VendorPrintVerificationView", .DataContext = New VendorPrintVerificationViewModel(m_Facade), .IsDataContextNewObject = True, .Shell = Shells.Vendor})
         End Sub
 #End Region
 

@@ -24,9 +24,25 @@ Namespace Tormevo.Clinic.ViewModel
         Public Sub New(facade As DataFacadeProxy)
             MyBase.New(facade)
             Results = New ObservableCollection(Of PriceSurveyItem)(m_Facade.Search(Entity, New Dictionary(Of String, String)).Select(Function(r) New PriceSurveyItem(Me, r)))
+            CheckAllCommand = New RelayCommand(Sub(p) CheckAll(True))
+            UncheckAllCommand = New RelayCommand(Sub(p) CheckAll(False))
         End Sub
 
         Public ReadOnly Property Results As ObservableCollection(Of PriceSurveyItem)
+        Public ReadOnly Property CheckAllCommand As ICommand
+        Public ReadOnly Property UncheckAllCommand As ICommand
+
+        ''' <summary>Ticks or clears every item of the survey; each item that changes is saved.</summary>
+        Private Sub CheckAll(isChecked As Boolean)
+            For Each item As PriceSurveyItem In Results.Where(Function(i) i.IsChecked <> isChecked)
+                item.IsChecked = isChecked
+            Next
+        End Sub
+
+        ''' <summary>Saves the item's record (its tick or its cost).</summary>
+        Friend Sub SaveItem(item As PriceSurveyItem)
+            item.Record = m_Facade.Save(Entity, item.Record)
+        End Sub
 
         ''' <summary>Saves the item's new cost, or refuses text that is no amount of zero or more.</summary>
         Friend Sub ChangeCost(item As PriceSurveyItem, value As String)
@@ -38,7 +54,7 @@ Namespace Tormevo.Clinic.ViewModel
                 Return
             End If
             item.Record("Cost") = amount.ToString(CultureInfo.InvariantCulture)
-            item.Record = m_Facade.Save(Entity, item.Record)
+            SaveItem(item)
             ShowStatus(StatusMessageTypeEnum.Information, String.Format("The price of {0} is saved.", item.itm_nm))
         End Sub
 
@@ -83,6 +99,18 @@ Namespace Tormevo.Clinic.ViewModel
                 m_Owner.ChangeCost(Me, value)
                 RaisePropertyChanged("cost")
                 RaisePropertyChanged("error_count")
+            End Set
+        End Property
+
+        ''' <summary>The item's tick (field Checked, Y or N), saved as it changes.</summary>
+        Public Property IsChecked As Boolean
+            Get
+                Return Record("Checked") = "Y"
+            End Get
+            Set(value As Boolean)
+                Record("Checked") = If(value, "Y", "N")
+                m_Owner.SaveItem(Me)
+                RaisePropertyChanged("IsChecked")
             End Set
         End Property
 
