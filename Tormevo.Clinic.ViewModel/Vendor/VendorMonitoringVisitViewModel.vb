@@ -41,6 +41,7 @@ Namespace Tormevo.Clinic.ViewModel
             Dim visit As MonitoringVisit = SelectedVendorMonitoringVisit
             ClearValidationErrors("visit_dt")
             ClearValidationErrors("vis_typ_cd")
+            ClearValidationErrors("PrintDocuments")
             If Not visit.visit_dt.HasValue OrElse visit.visit_dt.Value > visit.MaxAllowedDate OrElse visit.visit_dt.Value < visit.MinAllowedDate Then
                 AddValidationError("visit_dt", New ArgumentException("Enter the visit date, within the last year and not after today."))
             End If

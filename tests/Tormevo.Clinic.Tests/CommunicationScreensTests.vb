@@ -153,6 +153,17 @@ Public Class CommunicationScreensTests
         Assert.Equal({False, True}, vm.LocalAgencyList.Select(Function(a) a.IsSelected))
         Assert.True(vm.ClinicList(0).IsSelected)
         Assert.True(vm.PageIsDirty)
+
+        vm.SaveCommand.Execute(Nothing)
+        Assert.Single(vm.ValidationErrors)
+        vm.OutreachType = "School"
+        vm.OrganizationName = "Hill School"
+        vm.Contacts(0).FirstName.ItemValue = "Ann"
+        vm.SaveCommand.Execute(Nothing)
+        Dim saved As DataRecord = m_Facade.Search("OutreachOrganization", New Dictionary(Of String, String) From {{"Name", "Hill School"}}).Single()
+        Assert.Equal({"200", "101"}, {saved("Agencies"), saved("Clinics")})
+        Assert.Equal("Ann", m_Facade.Search("OutreachOrganizationContact", New Dictionary(Of String, String) From {{"OrganizationId", saved.Id}}).Single()("FirstName"))
+        Assert.Empty(m_Facade.Search("OutreachOrganizationSite", New Dictionary(Of String, String)))
     End Sub
 
     <Fact>

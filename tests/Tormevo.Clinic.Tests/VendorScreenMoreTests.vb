@@ -28,6 +28,8 @@ Public Class VendorScreenMoreTests
         vm.SaveCommand.Execute(Nothing)
         Assert.Single(vm.ValidationErrors)
         Assert.Empty(All("VendorMonitoringVisit"))
+        vm.PrintDocumentsCommand.Execute(Nothing)
+        Assert.Equal(2, vm.ValidationErrors.Count)
 
         vm.SelectedVendorMonitoringVisit.visit_dt = Date.Today
         vm.SaveCommand.Execute(Nothing)
@@ -73,6 +75,20 @@ Public Class VendorScreenMoreTests
 
         row.cost = "2.49"
         Assert.Equal("2.49", m_Fixture.Facade.GetRecord("PriceSurveyItem", item.Id)("Cost"))
+
+        vm.CheckAllCommand.Execute(Nothing)
+        Assert.Equal("Y", m_Fixture.Facade.GetRecord("PriceSurveyItem", item.Id)("Checked"))
+        vm.UncheckAllCommand.Execute(Nothing)
+        Assert.False(row.IsChecked)
+    End Sub
+
+    <Fact>
+    Public Sub TheTrainingScheduleShowsTheComingTrainingsEarliestFirst()
+        m_Fixture.Add("VendorTraining", "TrainingDate", Date.Today.AddDays(9).ToString("yyyy-MM-dd"), "Location", "Annex")
+        m_Fixture.Add("VendorTraining", "TrainingDate", Date.Today.AddDays(-3).ToString("yyyy-MM-dd"), "Location", "Past")
+        m_Fixture.Add("VendorTraining", "TrainingDate", Date.Today.ToString("yyyy-MM-dd"), "Location", "Main hall")
+        Dim vm As New VendorAuthorizationTrainingScheduleViewModel(m_Fixture.Facade)
+        Assert.Equal({"Main hall", "Annex"}, vm.Results.Cast(Of System.Data.DataRowView)().Select(Function(r) r("Location")))
     End Sub
 
     <Fact>

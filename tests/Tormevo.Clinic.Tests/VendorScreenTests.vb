@@ -27,7 +27,8 @@ Public Class VendorServerFixture
     End Function
 End Class
 
-Public Class DefinePeerGroupTests
+''' <summary>The vendor screens that share one server: peer groups, food basket, CMP and individual communications.</summary>
+Public Class VendorScreenTests
     Implements IClassFixture(Of VendorServerFixture)
 
     Private ReadOnly m_Fixture As VendorServerFixture
@@ -53,17 +54,6 @@ Public Class DefinePeerGroupTests
         Assert.False(vm.PageIsDirty)
     End Sub
 
-End Class
-
-Public Class FoodBasketAnalysisTests
-    Implements IClassFixture(Of VendorServerFixture)
-
-    Private ReadOnly m_Fixture As VendorServerFixture
-
-    Public Sub New(fixture As VendorServerFixture)
-        m_Fixture = fixture
-    End Sub
-
     <Fact>
     Public Sub ChoosingTheSectionLoadsTheItemsAndAnUndecidedChoiceClearsThem()
         m_Fixture.Add("FoodBasketItem", "Name", "Milk, 1 gallon")
@@ -74,6 +64,32 @@ Public Class FoodBasketAnalysisTests
 
         vm.PopulateFoodBasketChosen(Nothing)
         Assert.Empty(vm.FoodBasketItems)
+    End Sub
+
+    <Fact>
+    Public Sub AVendorManagerMayEditTheApplicationAndNoOneSignedInMayNot()
+        Dim application As DataRecord = m_Fixture.Add("VendorApplication", "Status", "Pending")
+        LoginVM.CurrentUser = m_Fixture.Facade.SignIn("vendor", "vendor")
+        Dim vm As New VendorCMPViewModel(m_Fixture.Facade)
+        Assert.Equal(application.Id, vm.VendorApplicationID)
+        Assert.False(vm.Permissions.ReadOnly)
+
+        LoginVM.CurrentUser = Nothing
+        Assert.True(New VendorCMPViewModel(m_Fixture.Facade).Permissions.ReadOnly)
+    End Sub
+
+    <Fact>
+    Public Sub PickingALevelSavesItAndAnUnknownLevelIsRefused()
+        Dim vm As New VendorCommunicationIndividualViewModel(m_Fixture.Facade)
+        Assert.Equal({"STATE", "CLINIC"}, vm.MaintenanceVendor.ProgramLevels.Select(Function(l) l.MaintenanceListId))
+
+        vm.UserDistributionListId = "REGION"
+        Assert.Single(vm.ValidationErrors)
+        Assert.Null(vm.Communication.Id)
+
+        vm.UserDistributionListId = "CLINIC"
+        Assert.Empty(vm.ValidationErrors)
+        Assert.Equal("CLINIC", m_Fixture.Facade.GetRecord("VendorCommunication", vm.Communication.Id)("SentByLevel"))
     End Sub
 
 End Class
@@ -136,54 +152,6 @@ Public Class VendorApplicationTests
         Dim done As DataRecord = m_Fixture.Facade.GetRecord("VendorApplication", vm.Application.Id)
         Assert.Equal(storeName, done("StoreName"))
         Assert.Equal("Y", done("CheckItemDone"))
-    End Sub
-
-End Class
-
-Public Class VendorCMPTests
-    Implements IClassFixture(Of VendorServerFixture)
-
-    Private ReadOnly m_Fixture As VendorServerFixture
-
-    Public Sub New(fixture As VendorServerFixture)
-        m_Fixture = fixture
-    End Sub
-
-    <Fact>
-    Public Sub AVendorManagerMayEditTheApplicationAndNoOneSignedInMayNot()
-        Dim application As DataRecord = m_Fixture.Add("VendorApplication", "Status", "Pending")
-        LoginVM.CurrentUser = m_Fixture.Facade.SignIn("vendor", "vendor")
-        Dim vm As New VendorCMPViewModel(m_Fixture.Facade)
-        Assert.Equal(application.Id, vm.VendorApplicationID)
-        Assert.False(vm.Permissions.ReadOnly)
-
-        LoginVM.CurrentUser = Nothing
-        Assert.True(New VendorCMPViewModel(m_Fixture.Facade).Permissions.ReadOnly)
-    End Sub
-
-End Class
-
-Public Class VendorCommunicationIndividualTests
-    Implements IClassFixture(Of VendorServerFixture)
-
-    Private ReadOnly m_Fixture As VendorServerFixture
-
-    Public Sub New(fixture As VendorServerFixture)
-        m_Fixture = fixture
-    End Sub
-
-    <Fact>
-    Public Sub PickingALevelSavesItAndAnUnknownLevelIsRefused()
-        Dim vm As New VendorCommunicationIndividualViewModel(m_Fixture.Facade)
-        Assert.Equal({"STATE", "CLINIC"}, vm.MaintenanceVendor.ProgramLevels.Select(Function(l) l.MaintenanceListId))
-
-        vm.UserDistributionListId = "REGION"
-        Assert.Single(vm.ValidationErrors)
-        Assert.Null(vm.Communication.Id)
-
-        vm.UserDistributionListId = "CLINIC"
-        Assert.Empty(vm.ValidationErrors)
-        Assert.Equal("CLINIC", m_Fixture.Facade.GetRecord("VendorCommunication", vm.Communication.Id)("SentByLevel"))
     End Sub
 
 End Class
