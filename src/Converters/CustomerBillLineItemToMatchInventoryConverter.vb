@@ -1,22 +1,8 @@
-Imports System.Globalization
-
 Namespace Converters
 
-    ''' <summary>
-    ''' Declared among VendorMonitoringVisit's resources; no binding of the view goes through it,
-    ''' so it hands the value on unchanged both ways.
-    ''' </summary>
+    ''' <summary>Declared among VendorMonitoringVisit's resources; no binding goes through it.</summary>
     Public Class CustomerBillLineItemToMatchInventoryConverter
-        Implements IValueConverter
-
-        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-            Return value
-        End Function
-
-        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Return value
-        End Function
-
+        Inherits PassThroughValueConverter
     End Class
 
 End Namespace
