@@ -168,6 +168,28 @@ Public Class ParticipantScreenTests
     End Sub
 
     <Fact>
+    Public Sub FolderHeaderShowsTheOpenVisitsParticipantAndFamilyOnEachScreenOpened()
+        Dim ann As DataRecord = Save("Participant", "FirstName", "Ann", "LastName", "Berg", "FamilyId", "F31", "PersonStatus", "A")
+        Save("Participant", "FirstName", "Liv", "LastName", "Berg", "FamilyId", "F31", "PersonIconType", "FemaleInfant")
+        Save("Participant", "FirstName", "Ola", "LastName", "Dahl")
+        Dim vm As New ParticipantFolderShellVM(m_Facade)
+        Save("Visit", "Status", "Open", "ParticipantId", ann.Id)
+        vm.ShellNavigationPayload = New NavigationPayload With {.Destination = "IncomeOverviewView"}
+
+        Assert.Equal("Ann Berg", vm.ParticipantName)
+        Assert.Equal("A", vm.Participant("PersonStatus"))
+        Assert.Equal({"Ann", "Liv"}, vm.FamilyMembers.Select(Function(m) m("FirstName")).OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub ChoosingATransferShowsItsAuditDetail()
+        Save("JournalTransaction", "TransactionType", "Transfer", "AuditReasonText", "Moved clinic")
+        Dim vm As New JournalTransactionTransfersVM(m_Facade)
+        vm.SelectedJournal = vm.AccountJournals(vm.AccountJournals.Count - 1)
+        Assert.Equal("Moved clinic", vm.Detail.EditableJournalTransactionDetail.AuditReasonText)
+    End Sub
+
+    <Fact>
     Public Sub CommunicationsSearchFindsByDirectionAndWantsACriterion()
         Save("Communication", "Direction", "IN", "CommunicationType", "LETTER")
         Save("Communication", "Direction", "OUT", "CommunicationType", "LETTER")
