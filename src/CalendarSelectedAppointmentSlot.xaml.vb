@@ -172,6 +172,13 @@ Public Class CalendarSelectedAppointmentSlot
         RaiseEvent Canceled(EventItem)
     End Sub
 
+    ''' <summary>The template's cancel button (PART_CancelButton) raises Canceled.</summary>
+    Public Overrides Sub OnApplyTemplate()
+        MyBase.OnApplyTemplate()
+        Dim cancelButton = TryCast(GetTemplateChild("PART_CancelButton"), ButtonBase)
+        If cancelButton IsNot Nothing Then AddHandler cancelButton.Click, AddressOf OnCancelClicked
+    End Sub
+
     Public Overridable Sub OnParentHeightChanged(e As DependencyPropertyChangedEventArgs)
         SetSize()
     End Sub

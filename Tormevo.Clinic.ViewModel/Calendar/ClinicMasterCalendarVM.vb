@@ -19,7 +19,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public Const SlotEntity As String = "TimeSlot"
         Public Const AppointmentEntity As String = "Appointment"
         Private Const TimeFormat As String = "yyyy-MM-ddTHH:mm"
-        Private ReadOnly m_Facade As DataFacadeProxy
+        Protected ReadOnly m_Facade As DataFacadeProxy
         Private m_DisplayDate As Date
         Private m_SelectedDate As Date
         Private m_Summary As New SummaryDaySummary
@@ -100,7 +100,7 @@ Namespace Tormevo.Clinic.ViewModel
         ''' into one day per clinic and date.
         ''' </summary>
         Public Sub Load()
-            Dim groups = m_Facade.GetReferenceList("Clinic").Select(Function(c) New CalendarGroup With {.ID = CInt(c.Code), .Name = c.Description}).ToList()
+            Dim groups = LoadGroups()
             m_SubTypes = m_Facade.GetReferenceList("AppointmentType").Select(Function(t, i) New CalendarEventSubType With {.ID = i + 1, .Code = t.Code, .Name = t.Description}).ToList()
             Dim first As New Date(m_DisplayDate.Year, m_DisplayDate.Month, 1)
             Dim days As New Dictionary(Of String, CalendarDay)
@@ -109,6 +109,24 @@ Namespace Tormevo.Clinic.ViewModel
                     days(DayKey(g.ID.ToString(), first.AddDays(d))) = New CalendarDay With {.Date = first.AddDays(d), .Group = g}
                 Next
             Next
+            LoadItems(days, first)
+            Dim summary As New SummaryDaySummary
+            For Each d In days.Values
+                summary.Add(d)
+            Next
+            m_Summary = summary
+            RaisePropertyChanged("Summary")
+            RaisePropertyChanged("SelectedDays")
+            RaisePropertyChanged("SubTypes")
+        End Sub
+
+        ''' <summary>The groups of the calendar: one a clinic.</summary>
+        Protected Overridable Function LoadGroups() As List(Of CalendarGroup)
+            Return m_Facade.GetReferenceList("Clinic").Select(Function(c) New CalendarGroup With {.ID = CInt(c.Code), .Name = c.Description}).ToList()
+        End Function
+
+        ''' <summary>Puts the slots and appointments of the month from first onto their days (keyed by DayKey).</summary>
+        Protected Overridable Sub LoadItems(days As Dictionary(Of String, CalendarDay), first As Date)
             Dim criteria As New Dictionary(Of String, String) From {{"StartTime", first.ToString("yyyy-MM", CultureInfo.InvariantCulture) & "*"}}
             For Each r In m_Facade.Search(SlotEntity, criteria)
                 Dim day As CalendarDay = Nothing
@@ -123,14 +141,6 @@ Namespace Tormevo.Clinic.ViewModel
                                    .Description = r("Description"), .EventSubType = FindSubType(r("AppointmentType")), .Group = day.Group})
                 End If
             Next
-            Dim summary As New SummaryDaySummary
-            For Each d In days.Values
-                summary.Add(d)
-            Next
-            m_Summary = summary
-            RaisePropertyChanged("Summary")
-            RaisePropertyChanged("SelectedDays")
-            RaisePropertyChanged("SubTypes")
         End Sub
 
         ''' <summary>
@@ -172,7 +182,7 @@ Namespace Tormevo.Clinic.ViewModel
             Return Date.ParseExact(text, TimeFormat, CultureInfo.InvariantCulture)
         End Function
 
-        Private Shared Function DayKey(clinic As String, time As Date) As String
+        Protected Shared Function DayKey(clinic As String, time As Date) As String
             Return clinic & "|" & time.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         End Function
 #End Region

@@ -114,6 +114,22 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub TheTrainingCalendarShowsTheTrainingsOfTheMonthAndSkipsAnUndatedOne()
+        For Each values In {({"2031-08-12", "09:00", "11:30", "Annex"}), ({"2031-08-12", "14:00", "", "Main hall"}), ({"2031-08-xx", "09:00", "10:00", "Lost"})}
+            Dim r As New DataRecord
+            r("TrainingDate") = values(0) : r("StartTime") = values(1) : r("EndTime") = values(2) : r("Location") = values(3)
+            m_Facade.Save("VendorTraining", r)
+        Next
+        Dim vm As New VendorTrainingMasterCalendarVM(m_Facade)
+        vm.SelectedDate = #8/12/2031#
+
+        Dim trainings = Assert.Single(vm.SelectedDays).Events
+        Assert.Equal({"Annex", "Main hall"}, trainings.Select(Function(e) e.Description))
+        Assert.Equal(#8/12/2031 3:00:00 PM#, trainings(1).EndTime)
+        Assert.Equal(2, vm.Summary.OfType(Of CalendarDay).Sum(Function(d) d.Events.Count))
+    End Sub
+
+    <Fact>
     Public Sub TimeDurationNeverEndsBeforeItStarts()
         Dim span As New TimeDuration(#1/1/2031 9:00:00 AM#, TimeSpan.FromHours(1))
         span.EndTime = #1/1/2031 8:00:00 AM#
