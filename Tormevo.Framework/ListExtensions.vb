@@ -2,6 +2,9 @@ Imports System.Runtime.CompilerServices
 
 Namespace Tormevo.Framework
 
+    ''' <summary>
+    ''' List helpers of the key bindings.
+    ''' </summary>
     Public Module ListExtensions
 
         ''' <summary>

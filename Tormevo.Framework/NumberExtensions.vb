@@ -2,6 +2,9 @@ Imports System.Runtime.CompilerServices
 
 Namespace Tormevo.Framework
 
+    ''' <summary>
+    ''' Number helpers of the layout code.
+    ''' </summary>
     Public Module NumberExtensions
 
         ''' <summary>True for a number that is neither NaN nor infinite.</summary>
@@ -10,6 +13,7 @@ Namespace Tormevo.Framework
             Return Not Double.IsNaN(value) AndAlso Not Double.IsInfinity(value)
         End Function
 
+        ''' <summary>True for a real number above 0.</summary>
         <Extension()>
         Public Function IsPositiveRealNumber(value As Double) As Boolean
             Return value.IsRealNumber() AndAlso value > 0

@@ -59,10 +59,12 @@ Namespace Tormevo.Framework
             OnDispatcher(Sub() MyBase.ClearItems())
         End Sub
 
+        ''' <summary>
+        ''' Runs the change on the collection's dispatcher. All changes run on that one thread, so
+        ''' they never overlap; no lock is held while another thread waits for it.
+        ''' </summary>
         Private Sub OnDispatcher(change As Action)
-            SyncLock Items
-                If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(DispatcherPriority.Normal, change)
-            End SyncLock
+            If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(DispatcherPriority.Normal, change)
         End Sub
 #End Region
 

@@ -37,10 +37,6 @@ Namespace Microsoft.Practices.Composite.Events
 
     End Class
 
-    ''' <summary>Identifies one subscription, for Unsubscribe(token).</summary>
-    Public NotInheritable Class SubscriptionToken
-    End Class
-
     ''' <summary>Base of all aggregated events: holds the Dispatcher used for UIThread delivery.</summary>
     Public MustInherit Class EventBase
 
@@ -58,14 +54,6 @@ Namespace Microsoft.Practices.Composite.Events
                 m_UIDispatcher = value
             End Set
         End Property
-#End Region
-
-#Region "Methods"
-        ''' <summary>Removes the subscription that the token names.</summary>
-        Public MustOverride Sub Unsubscribe(token As SubscriptionToken)
-
-        ''' <summary>True while the subscription that the token names is held.</summary>
-        Public MustOverride Function Contains(token As SubscriptionToken) As Boolean
 #End Region
 
     End Class

@@ -9,7 +9,6 @@ Namespace System.Windows.Interactivity
 
     ''' <summary>An object that can be attached to one DependencyObject at a time.</summary>
     Public Interface IAttachedObject
-        ReadOnly Property AssociatedObject As DependencyObject
         Sub Attach(dependencyObject As DependencyObject)
         Sub Detach()
     End Interface
@@ -45,20 +44,8 @@ Namespace System.Windows.Interactivity
 #End Region
 
 #Region "Properties"
-        ''' <summary>The type of element this object can be attached to.</summary>
-        Protected ReadOnly Property AssociatedType As Type
-            Get
-                Return m_AssociatedType
-            End Get
-        End Property
-
+        ''' <summary>The element the object is attached to; Nothing while detached.</summary>
         Protected ReadOnly Property AssociatedObject As DependencyObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
-
-        Private ReadOnly Property IAttachedObject_AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
             Get
                 Return m_AssociatedObject
             End Get
@@ -117,14 +104,6 @@ Namespace System.Windows.Interactivity
         Friend Sub New()
             AddHandler DirectCast(Me, INotifyCollectionChanged).CollectionChanged, AddressOf OnItemsChanged
         End Sub
-#End Region
-
-#Region "Properties"
-        Private ReadOnly Property AssociatedObject As DependencyObject Implements IAttachedObject.AssociatedObject
-            Get
-                Return m_AssociatedObject
-            End Get
-        End Property
 #End Region
 
 #Region "Methods"

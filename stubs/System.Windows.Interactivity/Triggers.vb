@@ -67,15 +67,6 @@ Namespace System.Windows.Interactivity
         Private m_Handler As [Delegate]
 #End Region
 
-#Region "Constructors"
-        Public Sub New()
-        End Sub
-
-        Public Sub New(eventName As String)
-            Me.EventName = eventName
-        End Sub
-#End Region
-
 #Region "Properties"
         Public Property EventName As String
             Get
@@ -167,15 +158,13 @@ Namespace System.Windows.Interactivity
         End Property
     End Class
 
-    ''' <summary>Runs Command with CommandParameter when its trigger fires, if the command can execute.</summary>
+    ''' <summary>Runs Command when its trigger fires, if the command can execute.</summary>
     Public NotInheritable Class InvokeCommandAction
         Inherits TriggerAction(Of DependencyObject)
 
 #Region "Fields"
         Public Shared ReadOnly CommandProperty As DependencyProperty =
             DependencyProperty.Register("Command", GetType(ICommand), GetType(InvokeCommandAction), Nothing)
-        Public Shared ReadOnly CommandParameterProperty As DependencyProperty =
-            DependencyProperty.Register("CommandParameter", GetType(Object), GetType(InvokeCommandAction), Nothing)
 #End Region
 
 #Region "Properties"
@@ -187,21 +176,12 @@ Namespace System.Windows.Interactivity
                 SetValue(CommandProperty, value)
             End Set
         End Property
-
-        Public Property CommandParameter As Object
-            Get
-                Return GetValue(CommandParameterProperty)
-            End Get
-            Set(value As Object)
-                SetValue(CommandParameterProperty, value)
-            End Set
-        End Property
 #End Region
 
 #Region "Methods"
         Protected Overrides Sub Invoke(parameter As Object)
             Dim cmd As ICommand = Command
-            If cmd IsNot Nothing AndAlso cmd.CanExecute(CommandParameter) Then cmd.Execute(CommandParameter)
+            If cmd IsNot Nothing AndAlso cmd.CanExecute(Nothing) Then cmd.Execute(Nothing)
         End Sub
 #End Region
 

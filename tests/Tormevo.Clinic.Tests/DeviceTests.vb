@@ -48,7 +48,7 @@ Public Class DeviceTests
                 e.Callback(New SignaturePadResponseEventArgs(True, e.ParamString))
             End Sub
         Dim saveEvent = EventAggregatorservice.EventService.GetEvent(Of SignaturePadSaveToFileEvent)()
-        Dim token = saveEvent.Subscribe(pad)
+        saveEvent.Subscribe(pad)
         Try
             Dim vm As New SignatureVM(m_Facade)
             vm.SaveCommand.Execute(Nothing)
@@ -59,14 +59,15 @@ Public Class DeviceTests
                 Assert.False(store.FileExists(written))
             End Using
         Finally
-            saveEvent.Unsubscribe(token)
+            saveEvent.Unsubscribe(pad)
         End Try
     End Sub
 
     <Fact>
     Public Sub FailedSignatureSaveShowsThePadsReason()
         Dim saveEvent = EventAggregatorservice.EventService.GetEvent(Of SignaturePadSaveToFileEvent)()
-        Dim token = saveEvent.Subscribe(Sub(e) e.Callback(New SignaturePadResponseEventArgs(False, "Signature Image is not captured")))
+        Dim pad As Action(Of SignaturePadRequestEventArgs) = Sub(e) e.Callback(New SignaturePadResponseEventArgs(False, "Signature Image is not captured"))
+        saveEvent.Subscribe(pad)
         Try
             Dim vm As New SignatureVM(m_Facade)
             vm.SaveCommand.Execute(Nothing)
@@ -74,7 +75,7 @@ Public Class DeviceTests
             Assert.Equal("Signature Image is not captured", vm.Message)
             Assert.Null(vm.SavedSignatureId)
         Finally
-            saveEvent.Unsubscribe(token)
+            saveEvent.Unsubscribe(pad)
         End Try
     End Sub
 

@@ -35,7 +35,7 @@ Namespace Tormevo.Framework.View.Behaviors
         End Sub
 
         ''' <summary>The address of the help page of the key on the offline help server; Nothing without a key.</summary>
-        Public Shared Function HelpPage(helpKey As String) As Uri
+        Private Shared Function HelpPage(helpKey As String) As Uri
             If String.IsNullOrEmpty(helpKey) Then Return Nothing
             Return WrapperHelper.GetOfflineHelpServerURI(helpKey & ".htm")
         End Function
