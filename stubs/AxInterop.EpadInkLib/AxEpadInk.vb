@@ -33,7 +33,6 @@ Namespace AxEpadInkLib
 
     Private ReadOnly m_Devices As New List(Of Rectangle)
     Private m_Connected As Integer = -1
-    Private ReadOnly m_Samples As New List(Of _DEpadInkEvents_FirePadDataEvent)
     Private m_OcxState As System.Windows.Forms.AxHost.State
 
 #End Region
@@ -75,7 +74,6 @@ Namespace AxEpadInkLib
     Public Function OpenConnection(ByVal index As Short) As Short
       If index < 0 OrElse index >= m_Devices.Count Then Return 0
       m_Connected = index
-      m_Samples.Clear()
       Return 1
     End Function
 
@@ -108,23 +106,14 @@ Namespace AxEpadInkLib
 
 #Region "Ink"
 
-    ''' <summary>A pen sample from the connected pad: kept and raised as FirePadData. Ignored when no pad is connected.</summary>
+    ''' <summary>A pen sample from the connected pad, raised as FirePadData. Ignored when no pad is connected.</summary>
     Public Sub PadData(ByVal absX As Integer, ByVal absY As Integer, ByVal touch As Integer)
       If m_Connected < 0 Then Return
-      Dim sample As New _DEpadInkEvents_FirePadDataEvent(absX, absY, touch)
-      m_Samples.Add(sample)
-      RaiseEvent FirePadData(Me, sample)
+      RaiseEvent FirePadData(Me, New _DEpadInkEvents_FirePadDataEvent(absX, absY, touch))
     End Sub
 
-    ''' <summary>Number of pen samples kept since the connection opened or the ink was cleared.</summary>
-    Public ReadOnly Property SampleCount() As Integer
-      Get
-        Return m_Samples.Count
-      End Get
-    End Property
-
+    ''' <summary>Clears the ink shown on the pad's own screen; the stand-in pad has no screen and keeps no ink.</summary>
     Public Sub connClearInk()
-      m_Samples.Clear()
     End Sub
 
 #End Region

@@ -14,11 +14,10 @@ Namespace HealthOMeterV2Scales
     NoScaleAtCOMPortMinusOne
   End Enum
 
-  ''' <summary>One reading: a weight in its units, or an error with no weight.</summary>
+  ''' <summary>One reading: a weight in the units the scale was told to use, or an error with no weight.</summary>
   Public Class ScaleReading
 
     Private ReadOnly m_Weight As Decimal
-    Private ReadOnly m_Units As ScaleUnits
     Private ReadOnly m_Error As ScaleErrors
     Private ReadOnly m_TakenAt As DateTime = DateTime.Now
 
@@ -26,20 +25,13 @@ Namespace HealthOMeterV2Scales
       m_Error = scaleError
     End Sub
 
-    Public Sub New(ByVal weight As Decimal, ByVal units As ScaleUnits)
+    Public Sub New(ByVal weight As Decimal)
       m_Weight = weight
-      m_Units = units
     End Sub
 
     Public ReadOnly Property Weight() As Decimal
       Get
         Return m_Weight
-      End Get
-    End Property
-
-    Public ReadOnly Property Units() As ScaleUnits
-      Get
-        Return m_Units
       End Get
     End Property
 
@@ -49,7 +41,7 @@ Namespace HealthOMeterV2Scales
       End Get
     End Property
 
-    Public ReadOnly Property TakenAt() As DateTime
+    Friend ReadOnly Property TakenAt() As DateTime
       Get
         Return m_TakenAt
       End Get
@@ -111,13 +103,13 @@ Namespace HealthOMeterV2Scales
 
 #Region "Methods"
 
-    ''' <summary>A weight read off the scale, in UnitsRequired. After Dispose it is refused with a StatusChanged.</summary>
+    ''' <summary>A weight read off the scale, in UnitsRequired (the stand-in converts nothing). After Dispose it is refused with a StatusChanged.</summary>
     Public Sub SetWeight(ByVal weight As Decimal)
       If m_Disposed Then
         RaiseEvent StatusChanged(Me, New ScaleStatusArgs(New ObjectDisposedException("HealthOMeterScale")))
         Return
       End If
-      m_Latest = New ScaleReading(weight, UnitsRequired)
+      m_Latest = New ScaleReading(weight)
       RaiseEvent ReadingChanged(Me, New ReadingChangedArgs(m_Latest))
     End Sub
 

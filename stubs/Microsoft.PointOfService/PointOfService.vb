@@ -38,24 +38,14 @@ Namespace Microsoft.PointOfService
     End Sub
   End Class
 
+  ''' <summary>A scan arrived; its label and symbology are on the scanner (ScanDataLabel, ScanDataType).</summary>
   Public Class DataEventArgs
     Inherits EventArgs
-
-    Public ReadOnly Property Status As Integer
-
-    Public Sub New(ByVal status As Integer)
-      Me.Status = status
-    End Sub
   End Class
 
+  ''' <summary>The device failed.</summary>
   Public Class DeviceErrorEventArgs
     Inherits EventArgs
-
-    Public ReadOnly Property Message As String
-
-    Public Sub New(ByVal message As String)
-      Me.Message = message
-    End Sub
   End Class
 
   Public Delegate Sub DeviceChangedEventHandler(ByVal sender As Object, ByVal e As DeviceChangedEventArgs)
@@ -180,8 +170,8 @@ Namespace Microsoft.PointOfService
     End Sub
 
     ''' <summary>A device failure, raised as ErrorEvent while the scanner is enabled.</summary>
-    Public Sub ReportError(ByVal message As String)
-      If m_DeviceEnabled Then RaiseEvent ErrorEvent(Me, New DeviceErrorEventArgs(message))
+    Public Sub ReportError()
+      If m_DeviceEnabled Then RaiseEvent ErrorEvent(Me, New DeviceErrorEventArgs())
     End Sub
 
     Private Sub Deliver()
@@ -189,7 +179,7 @@ Namespace Microsoft.PointOfService
       ScanDataLabel = scan.Item1
       ScanDataType = scan.Item2
       m_DataEventEnabled = False
-      RaiseEvent DataEvent(Me, New DataEventArgs(0))
+      RaiseEvent DataEvent(Me, New DataEventArgs())
     End Sub
 
 #End Region

@@ -119,11 +119,6 @@ Namespace Topaz
       RaiseEvent PenUp(Me, EventArgs.Empty)
     End Sub
 
-    ''' <summary>Number of points kept since the last ClearTablet.</summary>
-    Public Function NumberOfTabletPoints() As Integer
-      Return m_Strokes.Sum(Function(s) s.Count)
-    End Function
-
     Public Sub ClearTablet()
       m_Strokes.Clear()
       m_PenDown = False

@@ -23,7 +23,7 @@ Public Class DeviceTests
         Dim vm As New ScaleReadingVM()
         Dim scaleEvent = EventAggregatorservice.EventService.GetEvent(Of HealthOMeterValuesChangedEvent)()
 
-        scaleEvent.Publish(New ScaleReading(12.4D, ScaleUnits.Kilograms))
+        scaleEvent.Publish(New ScaleReading(12.4D))
         Assert.Equal(12.4D, vm.Weight)
 
         scaleEvent.Publish(New ScaleReading(ScaleErrors.NoScaleAtCOMPortMinusOne))
