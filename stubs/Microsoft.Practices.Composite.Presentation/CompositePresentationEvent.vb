@@ -3,7 +3,6 @@
 Imports System.Collections.Generic
 Imports System.Reflection
 Imports System.Runtime.CompilerServices
-Imports System.Threading
 Imports System.Windows.Threading
 Imports Microsoft.Practices.Composite.Events
 
@@ -13,7 +12,6 @@ Namespace Microsoft.Practices.Composite.Presentation.Events
     Public Enum ThreadOption
         PublisherThread
         UIThread
-        BackgroundThread
     End Enum
 
     ''' <summary>An aggregated event carrying a TPayload.</summary>
@@ -76,19 +74,12 @@ Namespace Microsoft.Practices.Composite.Presentation.Events
             For Each pair In targets
                 Dim s As Subscription = pair.Key
                 Dim a As Action(Of TPayload) = pair.Value
-                Select Case s.Option
-                    Case ThreadOption.BackgroundThread
-                        ThreadPool.QueueUserWorkItem(Sub(state) a(payload))
-                    Case ThreadOption.UIThread
-                        Dim d As Dispatcher = UIDispatcher
-                        If d Is Nothing OrElse d.CheckAccess() Then
-                            a(payload)
-                        Else
-                            d.BeginInvoke(New Action(Sub() a(payload)))
-                        End If
-                    Case Else
-                        a(payload)
-                End Select
+                Dim d As Dispatcher = UIDispatcher
+                If s.Option = ThreadOption.UIThread AndAlso d IsNot Nothing AndAlso Not d.CheckAccess() Then
+                    d.BeginInvoke(New Action(Sub() a(payload)))
+                Else
+                    a(payload)
+                End If
             Next
         End Sub
 #End Region

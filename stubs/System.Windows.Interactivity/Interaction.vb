@@ -22,22 +22,22 @@ Namespace System.Windows.Interactivity
 #Region "Methods"
         ''' <summary>The behaviors attached to obj; adding one attaches it.</summary>
         Public Shared Function GetBehaviors(obj As DependencyObject) As BehaviorCollection
-            Dim behaviors As BehaviorCollection = DirectCast(obj.GetValue(BehaviorsProperty), BehaviorCollection)
-            If behaviors Is Nothing Then
-                behaviors = New BehaviorCollection()
-                obj.SetValue(BehaviorsProperty, behaviors)
-            End If
-            Return behaviors
+            Return DirectCast(GetCollection(obj, BehaviorsProperty, Function() New BehaviorCollection()), BehaviorCollection)
         End Function
 
         ''' <summary>The triggers attached to obj; adding one attaches it and its actions.</summary>
         Public Shared Function GetTriggers(obj As DependencyObject) As TriggerCollection
-            Dim triggers As TriggerCollection = DirectCast(obj.GetValue(TriggersProperty), TriggerCollection)
-            If triggers Is Nothing Then
-                triggers = New TriggerCollection()
-                obj.SetValue(TriggersProperty, triggers)
+            Return DirectCast(GetCollection(obj, TriggersProperty, Function() New TriggerCollection()), TriggerCollection)
+        End Function
+
+        ''' <summary>The collection the property holds for obj; made and set (so attached) on first read.</summary>
+        Private Shared Function GetCollection(obj As DependencyObject, collectionProperty As DependencyProperty, make As Func(Of Object)) As Object
+            Dim collection As Object = obj.GetValue(collectionProperty)
+            If collection Is Nothing Then
+                collection = make()
+                obj.SetValue(collectionProperty, collection)
             End If
-            Return triggers
+            Return collection
         End Function
 
         Private Shared Sub OnCollectionChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
