@@ -50,6 +50,7 @@ Namespace Tormevo.Framework
             MyBase.New(Enumerable.Empty(Of ThreadSafeObservableCollection(Of T)))
         End Sub
 
+        ''' <summary>Adds the container's collection to the items and follows the container from now on.</summary>
         Public Sub AddContainer(container As ThreadSafeObservableCollectionContainer(Of T))
             m_Containers.Add(container)
             AddHandler container.SourceCollectionChanged, AddressOf OnContainerChanged

@@ -85,15 +85,24 @@ Namespace Tormevo.Framework
             Next
         End Sub
 
+        ''' <summary>Adds the collection's items (once per collection) and follows its changes.</summary>
         Protected Sub AddSource(source As ThreadSafeObservableCollection(Of T))
             If source Is Nothing OrElse m_Sources.Contains(source) Then Return
             m_Sources.Add(source)
-            AddHandler source.CollectionChanged, Sub(s, e) Rebuild()
+            AddHandler source.CollectionChanged, AddressOf OnSourceChanged
             Rebuild()
         End Sub
 
+        ''' <summary>Drops every collection and its items, and stops following them.</summary>
         Protected Sub RemoveSources()
+            For Each source In m_Sources
+                RemoveHandler source.CollectionChanged, AddressOf OnSourceChanged
+            Next
             m_Sources.Clear()
+            Rebuild()
+        End Sub
+
+        Private Sub OnSourceChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
             Rebuild()
         End Sub
 
