@@ -59,10 +59,12 @@ Namespace Tormevo.Framework
             OnDispatcher(Sub() MyBase.ClearItems())
         End Sub
 
+        ''' <summary>
+        ''' Runs the change on the collection's dispatcher. All changes run on that one thread, so
+        ''' they never overlap; no lock is held while another thread waits for it.
+        ''' </summary>
         Private Sub OnDispatcher(change As Action)
-            SyncLock Items
-                If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(DispatcherPriority.Normal, change)
-            End SyncLock
+            If m_Dispatcher.CheckAccess() Then change() Else m_Dispatcher.Invoke(DispatcherPriority.Normal, change)
         End Sub
 #End Region
 
@@ -83,15 +85,24 @@ Namespace Tormevo.Framework
             Next
         End Sub
 
+        ''' <summary>Adds the collection's items (once per collection) and follows its changes.</summary>
         Protected Sub AddSource(source As ThreadSafeObservableCollection(Of T))
             If source Is Nothing OrElse m_Sources.Contains(source) Then Return
             m_Sources.Add(source)
-            AddHandler source.CollectionChanged, Sub(s, e) Rebuild()
+            AddHandler source.CollectionChanged, AddressOf OnSourceChanged
             Rebuild()
         End Sub
 
+        ''' <summary>Drops every collection and its items, and stops following them.</summary>
         Protected Sub RemoveSources()
+            For Each source In m_Sources
+                RemoveHandler source.CollectionChanged, AddressOf OnSourceChanged
+            Next
             m_Sources.Clear()
+            Rebuild()
+        End Sub
+
+        Private Sub OnSourceChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
             Rebuild()
         End Sub
 
