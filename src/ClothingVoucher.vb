@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The voucher section of the vendor application form (VendorApplication.xaml). The first commit
-''' gives it no fields; it shows the application's data context as it is given.
+''' gives it no fields, so the section is empty.
 ''' </summary>
 Public Class ClothingVoucher
     Inherits UserControl

@@ -1,6 +1,6 @@
 ''' <summary>
-''' The prenatal services section that the pregnancy history hosts. The views give it no fields of
-''' its own: it shows what its DataContext's template gives, inheriting the host's DataContext.
+''' The prenatal services section that the pregnancy history hosts. The first commit gives it no
+''' fields, so the section is empty.
 ''' </summary>
 Public Class PrenatalServicesControl
     Inherits UserControl

@@ -1,9 +1,11 @@
 Imports System.Globalization
 Imports System.Windows.Data
 
+' Converters that views name by a theme key (Themes/Theme.xaml) and that no other class of the
+' view does the work of.
+
 ''' <summary>
-''' Converters that views name by a theme key (Themes/Theme.xaml) and that no other class of the
-''' view does the work of.
+''' Enables a vendor form's fields unless its permissions are read-only.
 ''' </summary>
 Public Class ReadOnlyToEnabledMultiConverter
     Implements IMultiValueConverter
@@ -52,8 +54,7 @@ Public Class BooleanToCheckedConverter
 End Class
 
 ''' <summary>
-''' Background for a monitoring task cell. The view gives no status-to-colour table, so every
-''' status keeps the row's own background.
+''' Background for a monitoring task cell, by the task's status.
 ''' </summary>
 Public Class TaskStatusToBrushConverter
     Implements IValueConverter
