@@ -10,7 +10,7 @@ Public Class ContentFlipper
 
     Public Sub New()
         ItemsPanel = New ItemsPanelTemplate(New FrameworkElementFactory(GetType(Grid)))
-        AddHandler Loaded, Sub() Arrange()
+        AddHandler Loaded, Sub() ArrangePages()
     End Sub
 
     Public Property FlipperItem1 As String
@@ -32,11 +32,11 @@ Public Class ContentFlipper
     End Property
 
     Private Shared Sub OnFlipperItemChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-        DirectCast(d, ContentFlipper).Arrange()
+        DirectCast(d, ContentFlipper).ArrangePages()
     End Sub
 
     ''' <summary>Puts the front page on top and the side page right under it.</summary>
-    Private Sub Arrange()
+    Private Sub ArrangePages()
         For Each item As ContentFlipperItem In Items.OfType(Of ContentFlipperItem)()
             Panel.SetZIndex(item, If(item.Key = FlipperItem1, 2, If(item.Key = FlipperItem2, 1, 0)))
         Next

@@ -6,40 +6,20 @@
 Public Class DualSearchtextbox
     Inherits ComboBox
 
+#Region "Properties"
+    ''' <summary>
+    ''' What the markup says of the search: the fields it looks in, its name and its label. The view
+    ''' model does the search, so the box only keeps them.
+    ''' </summary>
+    Public Property SearchFields As String
+    Public Property DisplayName As String
+    Public Property LabelContent As Object
+#End Region
+
 #Region "Dependency properties"
-    Public Shared ReadOnly SearchFieldsProperty As DependencyProperty = DependencyProperty.Register("SearchFields", GetType(String), GetType(DualSearchtextbox))
-    Public Shared ReadOnly DisplayNameProperty As DependencyProperty = DependencyProperty.Register("DisplayName", GetType(String), GetType(DualSearchtextbox))
-    Public Shared ReadOnly LabelContentProperty As DependencyProperty = DependencyProperty.Register("LabelContent", GetType(Object), GetType(DualSearchtextbox))
     Public Shared ReadOnly SearchCommandProperty As DependencyProperty = DependencyProperty.Register("SearchCommand", GetType(ICommand), GetType(DualSearchtextbox))
     Public Shared ReadOnly SelectionChangedCommandProperty As DependencyProperty = DependencyProperty.Register("SelectionChangedCommand", GetType(ICommand), GetType(DualSearchtextbox))
     Public Shared ReadOnly SearchTextProperty As DependencyProperty = DependencyProperty.Register("SearchText", GetType(String), GetType(DualSearchtextbox), New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault))
-
-    Public Property SearchFields As String
-        Get
-            Return CStr(GetValue(SearchFieldsProperty))
-        End Get
-        Set(value As String)
-            SetValue(SearchFieldsProperty, value)
-        End Set
-    End Property
-
-    Public Property DisplayName As String
-        Get
-            Return CStr(GetValue(DisplayNameProperty))
-        End Get
-        Set(value As String)
-            SetValue(DisplayNameProperty, value)
-        End Set
-    End Property
-
-    Public Property LabelContent As Object
-        Get
-            Return GetValue(LabelContentProperty)
-        End Get
-        Set(value As Object)
-            SetValue(LabelContentProperty, value)
-        End Set
-    End Property
 
     Public Property SearchCommand As ICommand
         Get

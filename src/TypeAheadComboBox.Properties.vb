@@ -4,9 +4,10 @@
 ''' </summary>
 Partial Public Class TypeAheadComboBox
 
-
+#Region " Markup settings "
     Public Shared ReadOnly TypeAheadProperty As DependencyProperty = DependencyProperty.Register("TypeAhead", GetType(String), GetType(TypeAheadComboBox), New PropertyMetadata(Nothing, AddressOf OnTypeAheadChanged))
 
+    ''' <summary>The member of the items that typing matches against.</summary>
     Public Property TypeAhead As String
         Get
             Return CStr(GetValue(TypeAheadProperty))
@@ -20,9 +21,9 @@ Partial Public Class TypeAheadComboBox
         TextSearch.SetTextPath(DirectCast(d, TypeAheadComboBox), CStr(e.NewValue))
     End Sub
 
-
     Public Shared ReadOnly IsFocusableTextBoxProperty As DependencyProperty = DependencyProperty.Register("IsFocusableTextBox", GetType(Boolean), GetType(TypeAheadComboBox), New PropertyMetadata(True, AddressOf OnIsFocusableTextBoxChanged))
 
+    ''' <summary>Whether the typing box of the template takes the focus.</summary>
     Public Property IsFocusableTextBox As Boolean
         Get
             Return CBool(GetValue(IsFocusableTextBoxProperty))
@@ -80,5 +81,6 @@ Partial Public Class TypeAheadComboBox
     Private Shared Sub OnHighlightColorChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         DirectCast(d, TypeAheadComboBox).Resources(SystemColors.HighlightBrushKey) = e.NewValue
     End Sub
+#End Region
 
 End Class
