@@ -36,7 +36,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public Overridable Sub Load()
             Dim profile As DataRecord = m_Facade.Search("AppointmentProfile", Criteria("Kind", m_Kind)).FirstOrDefault()
             ProfileId = If(profile Is Nothing, Nothing, profile.Id)
-            HasChangePrivileges = UserMayChangeAppointments()
+            HasChangePrivileges = LoginVM.CurrentUserHasRole("Administrator", "Nutritionist")
             RaisePropertyChanged()
         End Sub
 #End Region

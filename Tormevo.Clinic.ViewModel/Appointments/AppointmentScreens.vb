@@ -1,19 +1,9 @@
-Imports Tormevo.Clinic.ViewModel.Events
-Imports Tormevo.ProxyService
-
 Namespace Tormevo.Clinic.ViewModel
 
     ''' <summary>
     ''' Shared helpers of the appointment and clinic screens.
     ''' </summary>
     Public Module AppointmentScreens
-
-        ''' <summary>True when the signed-in user holds a role that may change appointment settings.</summary>
-        Public Function UserMayChangeAppointments() As Boolean
-            If LoginVM.CurrentUser Is Nothing Then Return False
-            Dim roles As String() = If(LoginVM.CurrentUser("Roles"), "").Split(";"c)
-            Return roles.Any(Function(r) r.Trim() = "Administrator" OrElse r.Trim() = "Nutritionist")
-        End Function
 
         ''' <summary>Search criteria from name/value pairs.</summary>
         Public Function Criteria(ParamArray pairs As String()) As Dictionary(Of String, String)
@@ -23,7 +13,6 @@ Namespace Tormevo.Clinic.ViewModel
             Next
             Return result
         End Function
-
 
     End Module
 

@@ -61,6 +61,12 @@ Namespace Tormevo.Clinic.ViewModel
             Shell.RequestedDestination = Nothing
             NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = destination})
         End Sub
+
+        ''' <summary>True when the signed-in user holds one of the roles (the user's Roles field lists them, separated by ";").</summary>
+        Public Shared Function CurrentUserHasRole(ParamArray roles As String()) As Boolean
+            If CurrentUser Is Nothing Then Return False
+            Return If(CurrentUser("Roles"), "").Split(";"c).Any(Function(r) roles.Contains(r.Trim()))
+        End Function
 #End Region
 
     End Class

@@ -39,11 +39,6 @@ Namespace Tormevo.Clinic.ViewModel
             Show(New ShellNavigationPayload With {.Destination = previous.Destination, .DataContext = previous.DataContext, .Shell = previous.Shell, .IsDataContextNewObject = False})
         End Sub
 
-        ''' <summary>Forgets the history, as after signing out.</summary>
-        Public Shared Sub ClearHistory()
-            m_History.Clear()
-        End Sub
-
         ''' <summary>Turns the Shell's spinner on; the Shell turns it off once the view is shown.</summary>
         Private Shared Sub Show(payload As ShellNavigationPayload)
             CurrentPage = payload

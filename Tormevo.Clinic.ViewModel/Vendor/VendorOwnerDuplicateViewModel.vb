@@ -36,10 +36,6 @@ Namespace Tormevo.Clinic.ViewModel.Common
         Public Shared Function GetIsNewContact(element As DependencyObject) As Boolean
             Return CBool(element.GetValue(IsNewContactProperty))
         End Function
-
-        Public Shared Sub SetIsNewContact(element As DependencyObject, value As Boolean)
-            element.SetValue(IsNewContactProperty, value)
-        End Sub
 #End Region
 
 #Region "Fields"

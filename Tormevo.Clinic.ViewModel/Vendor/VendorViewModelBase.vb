@@ -33,18 +33,12 @@ Namespace Tormevo.Clinic.ViewModel
 
         ''' <summary>True when the signed-in user may change vendor data (Administrator or VendorManager).</summary>
         Protected Shared Function UserCanEditVendors() As Boolean
-            If LoginVM.CurrentUser Is Nothing Then Return False
-            Dim roles As String() = If(LoginVM.CurrentUser("Roles"), "").Split(";"c)
-            Return roles.Contains("Administrator") OrElse roles.Contains("VendorManager")
+            Return LoginVM.CurrentUserHasRole("Administrator", "VendorManager")
         End Function
 
         ''' <summary>The first record of the entity matching the criteria (name/value pairs), or Nothing.</summary>
         Protected Function FindFirst(entity As String, ParamArray criteria As String()) As DataRecord
-            Dim filter As New Dictionary(Of String, String)
-            For i As Integer = 0 To criteria.Length - 2 Step 2
-                filter(criteria(i)) = criteria(i + 1)
-            Next
-            Return m_Facade.Search(entity, filter).FirstOrDefault()
+            Return m_Facade.Search(entity, AppointmentScreens.Criteria(criteria)).FirstOrDefault()
         End Function
 
         ''' <summary>The named reference list as ListItemID/ListItem pairs for the vendor combo boxes.</summary>

@@ -16,7 +16,6 @@ Public Class StartTests
 
     Public Sub New(fixture As StandInServerFixture)
         m_Fixture = fixture
-        NavigationManager.ClearHistory()
         NavigationManager.CurrentPage = Nothing
     End Sub
 
