@@ -101,7 +101,7 @@ Namespace Tormevo.Clinic.ViewModel
     End Class
 
     ''' <summary>
-    ''' Helpers of the communication, reference-table and process screens.
+    ''' Helpers of the screens: pick lists, grids of records and status messages.
     ''' </summary>
     Public Module ScreenHelpers
 

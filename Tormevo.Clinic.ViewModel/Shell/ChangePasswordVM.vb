@@ -1,4 +1,3 @@
-Imports Tormevo.Clinic.ViewModel.Events
 Imports Tormevo.ProxyService
 Imports Tormevo.ProxyService.FacadeProxy
 
@@ -59,7 +58,7 @@ Namespace Tormevo.Clinic.ViewModel
                 Message = "The current password is not correct."
             Else
                 Message = "The password was changed."
-                EventAggregatorservice.EventService.GetEvent(Of StatusMessageEvent)().Publish(New StatusMessageEventArgs With {.StatusMessageType = StatusMessageTypeEnum.Information, .Message = Message})
+                ShowStatus(Message)
             End If
         End Sub
 #End Region

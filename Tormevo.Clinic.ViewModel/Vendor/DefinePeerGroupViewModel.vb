@@ -40,7 +40,7 @@ Namespace Tormevo.Clinic.ViewModel
             End If
             ContactProfile.Record = m_Facade.Save("PeerGroup", ContactProfile.Record)
             PageIsDirty = False
-            ShowStatus(StatusMessageTypeEnum.Information, "The peer group is saved.")
+            ShowStatus("The peer group is saved.")
         End Sub
 
         ''' <summary>Records that the value is not a geographic area of the list.</summary>

@@ -34,7 +34,7 @@ Namespace Tormevo.Clinic.ViewModel
                 FoodBasketItems = New List(Of DataRecord)
             Else
                 FoodBasketItems = m_Facade.Search("FoodBasketItem", New Dictionary(Of String, String))
-                If FoodBasketItems.Count = 0 Then ShowStatus(StatusMessageTypeEnum.Warning, "No food basket items are defined to analyse.")
+                If FoodBasketItems.Count = 0 Then ShowStatus("No food basket items are defined to analyse.", StatusMessageTypeEnum.Warning)
             End If
             RaisePropertyChanged("FoodBasketItems")
         End Sub

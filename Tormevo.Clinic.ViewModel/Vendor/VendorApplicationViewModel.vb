@@ -96,7 +96,7 @@ Namespace Tormevo.Clinic.ViewModel
         Private Sub SendAuthorizationPacket(parameter As Object)
             If Not RequireApplication() Then Return
             If m_Application("Status") <> "Approved" Then
-                ShowStatus(StatusMessageTypeEnum.Warning, "Only an approved application has an authorization packet to send.")
+                ShowStatus("Only an approved application has an authorization packet to send.", StatusMessageTypeEnum.Warning)
                 Return
             End If
             m_Application("AuthorizationPacketSent") = Date.Today.ToString("yyyy-MM-dd")
@@ -113,7 +113,7 @@ Namespace Tormevo.Clinic.ViewModel
 
         Private Function RequireApplication() As Boolean
             If m_Application IsNot Nothing Then Return True
-            ShowStatus(StatusMessageTypeEnum.Warning, "No vendor application is waiting.")
+            ShowStatus("No vendor application is waiting.", StatusMessageTypeEnum.Warning)
             Return False
         End Function
 
@@ -121,7 +121,7 @@ Namespace Tormevo.Clinic.ViewModel
             m_Application = m_Facade.Save("VendorApplication", m_Application)
             PageIsDirty = False
             RaisePropertyChanged("Application")
-            ShowStatus(StatusMessageTypeEnum.Information, message)
+            ShowStatus(message)
             NavigateBack()
         End Sub
 #End Region

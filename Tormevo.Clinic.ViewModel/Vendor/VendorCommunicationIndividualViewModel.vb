@@ -51,7 +51,7 @@ Namespace Tormevo.Clinic.ViewModel
                 End If
                 m_Communication("SentByLevel") = level
                 m_Communication = m_Facade.Save("VendorCommunication", m_Communication)
-                ShowStatus(StatusMessageTypeEnum.Information, "The communication level is saved.")
+                ShowStatus("The communication level is saved.")
             End Set
         End Property
 #End Region

@@ -49,7 +49,7 @@ Namespace Tormevo.Clinic.ViewModel
             If ValidationErrors.Count > 0 Then Return
             visit.Record = m_Facade.Save(Entity, visit.Record)
             PageIsDirty = False
-            ShowStatus(StatusMessageTypeEnum.Information, "The monitoring visit is saved.")
+            ShowStatus("The monitoring visit is saved.")
         End Sub
 
         ''' <summary>Opens the print of the visit's documents in the vendor shell; a visit not yet saved has none.</summary>

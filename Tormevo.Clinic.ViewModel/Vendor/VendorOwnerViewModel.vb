@@ -65,7 +65,7 @@ Namespace Tormevo.Clinic.ViewModel
             SelectedVendorOwner.Vendor("OwnerContactId") = saved.Id
             SelectedVendorOwner.Vendor = m_Facade.Save(VendorEntity, SelectedVendorOwner.Vendor)
             PageIsDirty = False
-            ShowStatus(StatusMessageTypeEnum.Information, "The vendor owner is saved.")
+            ShowStatus("The vendor owner is saved.")
         End Sub
 #End Region
 

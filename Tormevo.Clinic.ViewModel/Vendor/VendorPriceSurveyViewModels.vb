@@ -55,7 +55,7 @@ Namespace Tormevo.Clinic.ViewModel
             End If
             item.Record("Cost") = amount.ToString(CultureInfo.InvariantCulture)
             SaveItem(item)
-            ShowStatus(StatusMessageTypeEnum.Information, String.Format("The price of {0} is saved.", item.itm_nm))
+            ShowStatus(String.Format("The price of {0} is saved.", item.itm_nm))
         End Sub
 
     End Class

@@ -40,7 +40,7 @@ Namespace Tormevo.Clinic.ViewModel
             record("PrintedOn") = Date.Today.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
             record("PrintedBy") = If(LoginVM.CurrentUser Is Nothing, Nothing, LoginVM.CurrentUser.Id)
             m_Facade.Save(Entity, record)
-            ShowStatus(StatusMessageTypeEnum.Information, "The print of the document is recorded.")
+            ShowStatus("The print of the document is recorded.")
         End Sub
 
     End Class

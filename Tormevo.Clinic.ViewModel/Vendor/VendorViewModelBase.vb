@@ -6,7 +6,7 @@ Namespace Tormevo.Clinic.ViewModel
 
     ''' <summary>
     ''' Base of the vendor screens' view models: the data facade they load and save through,
-    ''' status messages, the signed-in user's vendor permissions and going back from a popup.
+    ''' the signed-in user's vendor permissions and going back from a popup.
     ''' </summary>
     Public MustInherit Class VendorViewModelBase
         Inherits ViewModelBase
@@ -21,11 +21,6 @@ Namespace Tormevo.Clinic.ViewModel
         End Sub
 
 #Region "Methods"
-        ''' <summary>Shows a message in the Shell's status area.</summary>
-        Protected Shared Sub ShowStatus(messageType As StatusMessageTypeEnum, message As String)
-            EventAggregatorservice.EventService.GetEvent(Of StatusMessageEvent)().Publish(New StatusMessageEventArgs With {.StatusMessageType = messageType, .Message = message})
-        End Sub
-
         ''' <summary>Closes a popup shown in the vendor shell by going back to the view before it.</summary>
         Protected Shared Sub NavigateBack()
             EventAggregatorservice.EventService.GetEvent(Of NavigationManagerNavigateBackEvent)().Publish(Nothing)

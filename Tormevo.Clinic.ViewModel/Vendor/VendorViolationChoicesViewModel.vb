@@ -45,7 +45,7 @@ Namespace Tormevo.Clinic.ViewModel
             For Each record As DataRecord In m_Facade.Search(Entity, New Dictionary(Of String, String) From {{"ClientNumber", clientId.Trim()}})
                 Results.Add(New ViolationChoice With {.Record = record})
             Next
-            ShowStatus(StatusMessageTypeEnum.Information, String.Format("{0} violation(s) found.", Results.Count))
+            ShowStatus(String.Format("{0} violation(s) found.", Results.Count))
         End Sub
 
         ''' <summary>Marks the ticked violations as chosen; with none ticked nothing is saved.</summary>
@@ -60,7 +60,7 @@ Namespace Tormevo.Clinic.ViewModel
                 choice.Record("Chosen") = "Y"
                 choice.Record = m_Facade.Save(Entity, choice.Record)
             Next
-            ShowStatus(StatusMessageTypeEnum.Information, String.Format("{0} violation(s) chosen.", ticked.Count))
+            ShowStatus(String.Format("{0} violation(s) chosen.", ticked.Count))
         End Sub
 #End Region
 
