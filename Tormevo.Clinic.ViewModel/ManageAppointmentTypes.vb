@@ -81,23 +81,14 @@ Public Class ManageAppointmentTypes
 
 End Class
 
-''' <summary>An appointment type in the list.</summary>
-Public Class AppointmentTypeItem
-    Public Property AppointmentTypeId As String
-    Public Property AppointmentTypeValue As String
-    ''' <summary>When the type was archived; Nothing while it is in use.</summary>
+''' <summary>An appointment type or sub-type in the list, with when it was archived.</summary>
+Public MustInherit Class ArchivableAppointmentItem
+    ''' <summary>When the item was archived; Nothing while it is in use.</summary>
     Public Property ArchivedOn As String
-    Public ReadOnly Property AppointmentTypeSubTypesList As New ObservableCollection(Of AppointmentSubTypeItem)
-
-    Public ReadOnly Property AppointmentSubTypeStringSeperatedBySeparator As String
-        Get
-            Return String.Join(", ", AppointmentTypeSubTypesList.Select(Function(s) s.AppointmentSubTypeValue))
-        End Get
-    End Property
 
     Public ReadOnly Property ArchivedText As String
         Get
-            Return If(String.IsNullOrEmpty(ArchivedOn), "", ArchivedOn)
+            Return If(ArchivedOn, "")
         End Get
     End Property
 
@@ -109,23 +100,25 @@ Public Class AppointmentTypeItem
     End Property
 End Class
 
+''' <summary>An appointment type in the list.</summary>
+Public Class AppointmentTypeItem
+    Inherits ArchivableAppointmentItem
+    Public Property AppointmentTypeId As String
+    Public Property AppointmentTypeValue As String
+    Public ReadOnly Property AppointmentTypeSubTypesList As New ObservableCollection(Of AppointmentSubTypeItem)
+
+    Public ReadOnly Property AppointmentSubTypeStringSeperatedBySeparator As String
+        Get
+            Return String.Join(", ", AppointmentTypeSubTypesList.Select(Function(s) s.AppointmentSubTypeValue))
+        End Get
+    End Property
+End Class
+
 ''' <summary>A sub-type of an appointment type.</summary>
 Public Class AppointmentSubTypeItem
+    Inherits ArchivableAppointmentItem
     Public Property AppointmentTypeSubTypeId As String
     Public Property AppointmentSubTypeValue As String
     Public Property AddSubType As Boolean
-    Public Property ArchivedOn As String
-
-    Public ReadOnly Property ArchivedText As String
-        Get
-            Return If(String.IsNullOrEmpty(ArchivedOn), "", ArchivedOn)
-        End Get
-    End Property
-
-    Public ReadOnly Property ArchivedDateColor As String
-        Get
-            Return If(String.IsNullOrEmpty(ArchivedOn), "Black", "Gray")
-        End Get
-    End Property
 End Class
 End Namespace

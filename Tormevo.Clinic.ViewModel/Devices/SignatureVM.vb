@@ -14,7 +14,6 @@ Namespace Tormevo.Clinic.ViewModel
 
 #Region "Fields"
         Private ReadOnly m_Facade As DataFacadeProxy
-        Private m_IsPadOpen As Boolean
         Private m_Message As String
         Private m_SavedSignatureId As String
 #End Region
@@ -34,17 +33,6 @@ Namespace Tormevo.Clinic.ViewModel
         Public ReadOnly Property OpenPadCommand As RelayCommand
         Public ReadOnly Property ClearCommand As RelayCommand
         Public ReadOnly Property SaveCommand As RelayCommand
-
-        ''' <summary>True once the pad has answered an open request.</summary>
-        Public Property IsPadOpen As Boolean
-            Get
-                Return m_IsPadOpen
-            End Get
-            Set(value As Boolean)
-                m_IsPadOpen = value
-                RaisePropertyChanged("IsPadOpen")
-            End Set
-        End Property
 
         ''' <summary>What the pad or the save last reported.</summary>
         Public Property Message As String
@@ -76,7 +64,6 @@ Namespace Tormevo.Clinic.ViewModel
         End Sub
 
         Private Sub OnPadOpened(response As SignaturePadResponseEventArgs)
-            IsPadOpen = response.Success
             Message = If(response.Success, Nothing, If(response.Message, "The signature pad did not answer."))
         End Sub
 
