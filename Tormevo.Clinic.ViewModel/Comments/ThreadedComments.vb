@@ -14,7 +14,7 @@ Namespace Tormevo.Clinic.ViewModel
         Inherits NotifyPropertyChangedBase
 
 #Region "Fields"
-        Friend Const EntityName As String = "Comment"
+        Private Const EntityName As String = "Comment"
         Private ReadOnly m_Facade As DataFacadeProxy
         Private ReadOnly m_OwnerType As String
         Private ReadOnly m_OwnerId As String

@@ -14,8 +14,10 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class UploadFilePopupViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorQuoteUpload"
+#Region "Fields"
+        Private Const Entity As String = "VendorQuoteUpload"
         Private ReadOnly m_PickFile As Func(Of String)
+#End Region
 
         Public Sub New()
             Me.New(Nothing, AddressOf PickFile)

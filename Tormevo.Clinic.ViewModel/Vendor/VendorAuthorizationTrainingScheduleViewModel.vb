@@ -11,7 +11,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorAuthorizationTrainingScheduleViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorTraining"
+#Region "Fields"
+        Private Const Entity As String = "VendorTraining"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)

@@ -13,7 +13,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorMonitoringVisitViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorMonitoringVisit"
+#Region "Fields"
+        Private Const Entity As String = "VendorMonitoringVisit"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)

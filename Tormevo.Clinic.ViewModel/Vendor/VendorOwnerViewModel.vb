@@ -14,8 +14,10 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorOwnerViewModel
         Inherits VendorViewModelBase
 
-        Friend Const VendorEntity As String = "Vendor"
-        Friend Const ContactEntity As String = "VendorContact"
+#Region "Fields"
+        Private Const VendorEntity As String = "Vendor"
+        Private Const ContactEntity As String = "VendorContact"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)
@@ -48,15 +50,11 @@ Namespace Tormevo.Clinic.ViewModel
             Dim matches As List(Of DataRecord) = m_Facade.Search(ContactEntity, New Dictionary(Of String, String) From {
                 {"FirstName", SelectedVendorOwner.cntc_firstname}, {"LastName", SelectedVendorOwner.cntc_lastname}}).Where(Function(r) r.Id <> SelectedVendorOwner.Contact.Id).ToList()
             If matches.Count > 0 Then
-                Duplicates = New VendorOwnerDuplicateViewModel(m_Facade, Me, matches)
-                NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = "VendorOwnerDuplicateFound", .DataContext = Duplicates, .IsDataContextNewObject = True, .Shell = Shells.Vendor})
+                NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = "VendorOwnerDuplicateFound", .DataContext = New VendorOwnerDuplicateViewModel(m_Facade, Me, matches), .IsDataContextNewObject = True, .Shell = Shells.Vendor})
                 Return
             End If
             SaveOwner(SelectedVendorOwner.Contact)
         End Sub
-
-        ''' <summary>The duplicate choice last offered; Nothing until a save found duplicates.</summary>
-        Public Property Duplicates As VendorOwnerDuplicateViewModel
 
         ''' <summary>Saves the contact as the vendor's owner.</summary>
         Friend Sub SaveOwner(contact As DataRecord)

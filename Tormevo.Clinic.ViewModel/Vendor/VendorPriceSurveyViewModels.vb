@@ -15,7 +15,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorPriceSurveysViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "PriceSurveyItem"
+#Region "Fields"
+        Private Const Entity As String = "PriceSurveyItem"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)

@@ -13,7 +13,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorPrintVerificationViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorPrintVerification"
+#Region "Fields"
+        Private Const Entity As String = "VendorPrintVerification"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)

@@ -13,7 +13,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorViolationChoicesViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorViolation"
+#Region "Fields"
+        Private Const Entity As String = "VendorViolation"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)

@@ -50,7 +50,7 @@ Public Class VendorScreenMoreTests
         vm.SelectedVendorOwner.cntc_lastname = "Lee"
         vm.SaveCommand.Execute(Nothing)
         Assert.Equal("VendorOwnerDuplicateFound", NavigationManager.CurrentPage.Destination)
-        Dim duplicates As VendorOwnerDuplicateViewModel = vm.Duplicates
+        Dim duplicates As VendorOwnerDuplicateViewModel = NavigationManager.CurrentPage.DataContext
         Assert.Equal(2, duplicates.ClientContactsData.Count)
 
         duplicates.SaveCommand.Execute(Nothing)
