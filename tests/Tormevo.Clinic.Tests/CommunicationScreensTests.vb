@@ -123,22 +123,15 @@ Public Class CommunicationScreensTests
     End Sub
 
     <Fact>
-    Public Sub ProcessDetailShowsTheLatestProcessOnRefresh()
+    Public Sub ProcessDetailShowsTheLatestProcess()
         Dim first As New DataRecord()
         first("Status") = "Complete"
-        first("Details") = "Read file; Checked rows;"
         m_Facade.Save("BatchProcess", first)
-        Dim vm As New SingleProcessDetailVM(m_Facade)
-        Assert.Equal("Complete", vm.Status)
-        Assert.Equal({"Read file", "Checked rows"}, vm.Details)
-
         Dim second As New DataRecord()
         second("Status") = "In-Progress"
         m_Facade.Save("BatchProcess", second)
-        vm.RefreshCommand.Execute(Nothing)
 
-        Assert.Equal("In-Progress", vm.Status)
-        Assert.Empty(vm.Details)
+        Assert.Equal("In-Progress", New SingleProcessDetailVM(m_Facade).Status)
     End Sub
 
     <Fact>

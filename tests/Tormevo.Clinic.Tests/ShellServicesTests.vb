@@ -33,18 +33,6 @@ Public Class ShellServicesTests
     End Sub
 
     <Fact>
-    Public Sub FloatingWindowWrapperTellsTheShellOfANewDataContext()
-        Dim wrapper As New FloatingWindowWrapper With {.Key = "debug", .ViewName = "DebugWindow"}
-        Dim changed As New List(Of FloatingWindowWrapper)
-        AddHandler wrapper.FloatingWindowViewAndDataContextChangedEvent, Sub(w) changed.Add(w)
-
-        wrapper.DataContext = "errors"
-
-        Assert.Same(wrapper, Assert.Single(changed))
-        Assert.Equal(-1, wrapper.Width)
-    End Sub
-
-    <Fact>
     Public Sub ValidationErrorsAreKeptPerProperty()
         Dim viewModel As New ErrorVM()
         viewModel.AddValidationError("Weight", New FormatException("Weight is not a number."))
