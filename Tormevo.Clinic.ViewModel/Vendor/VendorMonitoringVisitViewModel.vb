@@ -13,7 +13,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorMonitoringVisitViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorMonitoringVisit"
+#Region "Fields"
+        Private Const Entity As String = "VendorMonitoringVisit"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)
@@ -49,7 +51,7 @@ Namespace Tormevo.Clinic.ViewModel
             If ValidationErrors.Count > 0 Then Return
             visit.Record = m_Facade.Save(Entity, visit.Record)
             PageIsDirty = False
-            ShowStatus(StatusMessageTypeEnum.Information, "The monitoring visit is saved.")
+            ShowStatus("The monitoring visit is saved.")
         End Sub
 
         ''' <summary>Opens the print of the visit's documents in the vendor shell; a visit not yet saved has none.</summary>

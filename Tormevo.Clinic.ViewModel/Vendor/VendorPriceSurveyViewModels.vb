@@ -15,7 +15,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorPriceSurveysViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "PriceSurveyItem"
+#Region "Fields"
+        Private Const Entity As String = "PriceSurveyItem"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)
@@ -55,7 +57,7 @@ Namespace Tormevo.Clinic.ViewModel
             End If
             item.Record("Cost") = amount.ToString(CultureInfo.InvariantCulture)
             SaveItem(item)
-            ShowStatus(StatusMessageTypeEnum.Information, String.Format("The price of {0} is saved.", item.itm_nm))
+            ShowStatus(String.Format("The price of {0} is saved.", item.itm_nm))
         End Sub
 
     End Class

@@ -13,7 +13,9 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorPrintVerificationViewModel
         Inherits VendorViewModelBase
 
-        Friend Const Entity As String = "VendorPrintVerification"
+#Region "Fields"
+        Private Const Entity As String = "VendorPrintVerification"
+#End Region
 
         Public Sub New()
             Me.New(Nothing)
@@ -40,7 +42,7 @@ Namespace Tormevo.Clinic.ViewModel
             record("PrintedOn") = Date.Today.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
             record("PrintedBy") = If(LoginVM.CurrentUser Is Nothing, Nothing, LoginVM.CurrentUser.Id)
             m_Facade.Save(Entity, record)
-            ShowStatus(StatusMessageTypeEnum.Information, "The print of the document is recorded.")
+            ShowStatus("The print of the document is recorded.")
         End Sub
 
     End Class
