@@ -12,7 +12,7 @@ Namespace Tormevo.Clinic.ViewModel
         Inherits VendorViewModelBase
 
 #Region "Fields"
-        Private Const Entity As String = "VendorTraining"
+        Friend Const Entity As String = "VendorTraining"
 #End Region
 
         Public Sub New()
