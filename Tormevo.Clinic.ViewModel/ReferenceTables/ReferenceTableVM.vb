@@ -7,25 +7,18 @@ Namespace Tormevo.Clinic.ViewModel
     ''' The reference tables as the data server lists them: which table a foreign key field points
     ''' at (list ReferenceTableForeignKey, code "Table.Field"), which column describes a row of a
     ''' table (list ReferenceTableDisplayColumn) and the rows of a table (the list of its name).
-    ''' The lists last loaded serve the Shared lookups of the converters.
+    ''' The lists are those of ReferenceTables, shared with the converters.
     ''' </summary>
     Public Class ReferenceTableVM
 
 #Region "Fields"
         Private Const ForeignKeyListName As String = "ReferenceTableForeignKey"
         Private Const DisplayColumnListName As String = "ReferenceTableDisplayColumn"
-        Private Shared m_Current As ReferenceTableVM
-        Private ReadOnly m_Facade As DataFacadeProxy
-        Private ReadOnly m_Lists As New Dictionary(Of String, List(Of ReferenceItem))(StringComparer.OrdinalIgnoreCase)
 #End Region
 
-        Public Sub New()
-            Me.New(DataServicesFactory.GetDataFacade())
-        End Sub
-
+        ''' <summary>The lookups read their lists through the facade given.</summary>
         Public Sub New(facade As DataFacadeProxy)
-            m_Facade = facade
-            m_Current = Me
+            ReferenceTables.Facade = facade
         End Sub
 
 #Region "Methods"
@@ -52,18 +45,10 @@ Namespace Tormevo.Clinic.ViewModel
         End Function
 
         ''' <summary>
-        ''' The named list from the data server, asked for once.
+        ''' The named list from the data server, asked for once (ReferenceTables.GetList).
         ''' </summary>
         Public Shared Function GetReferenceList(listName As String) As List(Of ReferenceItem)
-            If m_Current Is Nothing Then m_Current = New ReferenceTableVM()
-            Dim list As List(Of ReferenceItem) = Nothing
-            SyncLock m_Current.m_Lists
-                If Not m_Current.m_Lists.TryGetValue(listName, list) Then
-                    list = m_Current.m_Facade.GetReferenceList(listName)
-                    m_Current.m_Lists(listName) = list
-                End If
-            End SyncLock
-            Return list
+            Return ReferenceTables.GetList(listName)
         End Function
 #End Region
 

@@ -105,9 +105,10 @@ Namespace Tormevo.Clinic.ViewModel
         Public ReadOnly Property ErrorImageVisible As Boolean
         Public ReadOnly Property NavigateCommand As ICommand
 
+        ''' <summary>The image beside the text of a failure; the view shows the image only then.</summary>
         Public ReadOnly Property PopupImageSource As String
             Get
-                Return If(ErrorImageVisible, Nothing, "pack://application:,,,/Tormevo.Clinic.View;component/images/Success.png")
+                Return If(ErrorImageVisible, "pack://application:,,,/Tormevo.Clinic.View;component/images/Error.png", Nothing)
             End Get
         End Property
 

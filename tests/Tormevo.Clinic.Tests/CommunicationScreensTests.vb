@@ -129,9 +129,12 @@ Public Class CommunicationScreensTests
         m_Facade.Save("BatchProcess", first)
         Dim second As New DataRecord()
         second("Status") = "In-Progress"
+        second("Details") = "Read the file;;Checked 12 rows"
         m_Facade.Save("BatchProcess", second)
 
-        Assert.Equal("In-Progress", New SingleProcessDetailVM(m_Facade).Status)
+        Dim vm As New SingleProcessDetailVM(m_Facade)
+        Assert.Equal("In-Progress", vm.Status)
+        Assert.Equal({"Read the file", "Checked 12 rows"}, vm.Details)
     End Sub
 
     <Fact>

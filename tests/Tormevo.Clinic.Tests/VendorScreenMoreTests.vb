@@ -159,6 +159,19 @@ Public Class VendorScreenMoreTests
     End Sub
 
     <Fact>
+    Public Sub TheVendorFolderListsItsOwnEventsNewestFirstUntilSortedByDate()
+        Dim vendor As DataRecord = m_Fixture.Add("Vendor", "StoreName", "Corner Grocer")
+        m_Fixture.Add("VendorEvent", "VendorId", vendor.Id, "EventDate", "2024-01-05", "Description", "Applied")
+        m_Fixture.Add("VendorEvent", "VendorId", vendor.Id, "EventDate", "2024-03-01", "Description", "Authorized")
+        m_Fixture.Add("VendorEvent", "VendorId", "other", "EventDate", "2024-02-01", "Description", "Other store")
+        Dim vm As New VendorFolder(m_Fixture.Facade)
+        Assert.Equal({"Authorized", "Applied"}, vm.VendorEvents.Select(Function(e) e.Description))
+
+        vm.SortGrid(True)
+        Assert.Equal({"Applied", "Authorized"}, vm.VendorEvents.Select(Function(e) e.Description))
+    End Sub
+
+    <Fact>
     Public Sub AnUploadedFileIsSavedAndAMissingOneIsReported()
         Dim path As String = IO.Path.GetTempFileName()
         File.WriteAllText(path, "milk;2.49")
@@ -166,6 +179,7 @@ Public Class VendorScreenMoreTests
             Dim vm As New UploadFilePopupViewModel(m_Fixture.Facade, Function() path & ".missing")
             vm.ShowUploadFileCommand.Execute(Nothing)
             Assert.True(vm.ImportFilePopupViewModel.ErrorImageVisible)
+            Assert.EndsWith("images/Error.png", vm.ImportFilePopupViewModel.PopupImageSource)
             Assert.True(vm.ImportFilePopupViewModel.GoBackButtonVisible)
             Assert.False(vm.ImportFilePopupViewModel.ContinueButtonVisible)
             Assert.Empty(All("VendorQuoteUpload"))

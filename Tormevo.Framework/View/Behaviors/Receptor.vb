@@ -54,6 +54,9 @@ Namespace Tormevo.Framework.View.Behaviors
             If named.Length > 0 AndAlso Not named.Contains(e.RoutedEvent) Then Return
             Dim method As MethodInfo = DataContext.GetType().GetMethods().FirstOrDefault(Function(m) m.Name = MethodName AndAlso m.GetParameters().Length <= 1)
             If method Is Nothing Then Return
+            ' A TextBox passes its text on at lost focus; the method must see what was typed.
+            Dim typed As BindingExpression = If(TypeOf e.OriginalSource Is TextBox, DirectCast(e.OriginalSource, TextBox).GetBindingExpression(TextBox.TextProperty), Nothing)
+            If typed IsNot Nothing Then typed.UpdateSource()
             If method.GetParameters().Length = 0 Then
                 method.Invoke(DataContext, Nothing)
             Else
