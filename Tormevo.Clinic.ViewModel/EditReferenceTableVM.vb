@@ -19,10 +19,6 @@ Namespace Tormevo.Clinic.ViewModel
 #End Region
 
 #Region "Constructors"
-        Public Sub New(tableName As String)
-            Me.New(DataServicesFactory.GetDataFacade(), tableName)
-        End Sub
-
         ''' <summary>Reads the table and the tables its key fields name.</summary>
         Public Sub New(facade As DataFacadeProxy, tableName As String)
             m_Facade = facade

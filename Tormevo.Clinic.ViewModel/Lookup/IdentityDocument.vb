@@ -6,7 +6,6 @@ Namespace Tormevo.Clinic.ViewModel.Lookup
     Public Class IdentityDocument
         Inherits LookupBase
 
-        Public Property Code As String
         Public Property Description As String
 
         Public Overrides Function ToString() As String

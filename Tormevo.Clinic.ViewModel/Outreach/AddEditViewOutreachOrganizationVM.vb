@@ -9,7 +9,6 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class OutreachListItem
 
 #Region "Properties"
-        Public Property ListName As String
         Public Property Code As String
         Public Property ItemValue As String
         Public Property IsSelected As Boolean
@@ -201,7 +200,7 @@ Namespace Tormevo.Clinic.ViewModel
         End Sub
 
         Private Shared Function ListOf(facade As DataFacadeProxy, listName As String) As List(Of OutreachListItem)
-            Return facade.GetReferenceList(listName).Select(Function(i) New OutreachListItem With {.ListName = listName, .Code = i.Code, .ItemValue = i.Description}).ToList()
+            Return facade.GetReferenceList(listName).Select(Function(i) New OutreachListItem With {.Code = i.Code, .ItemValue = i.Description}).ToList()
         End Function
 #End Region
 

@@ -10,12 +10,11 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class CachedPagingDataGridController
         Inherits PagingDataGridController
 
+#Region "Fields"
         Private m_Cache As List(Of DataRecord)
+#End Region
 
-        Public Sub New(entity As String, Optional pageSize As Integer = 20)
-            MyBase.New(entity, pageSize)
-        End Sub
-
+        ''' <summary>Pages through the records of the entity that the facade finds, pageSize a page.</summary>
         Public Sub New(facade As DataFacadeProxy, entity As String, Optional pageSize As Integer = 20)
             MyBase.New(facade, entity, pageSize)
         End Sub

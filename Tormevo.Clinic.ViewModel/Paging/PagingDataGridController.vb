@@ -33,10 +33,6 @@ Namespace Tormevo.Clinic.ViewModel
 #End Region
 
 #Region "Constructors"
-        Public Sub New(entity As String, Optional pageSize As Integer = 20)
-            Me.New(DataServicesFactory.GetDataFacade(), entity, pageSize)
-        End Sub
-
         Public Sub New(facade As DataFacadeProxy, entity As String, Optional pageSize As Integer = 20)
             m_Facade = facade
             m_Entity = entity
@@ -76,12 +72,6 @@ Namespace Tormevo.Clinic.ViewModel
         Public ReadOnly Property AutoToolTipDictionary As Dictionary(Of Integer, String)
             Get
                 Return m_AutoToolTipDictionary
-            End Get
-        End Property
-
-        Protected ReadOnly Property Sorts As List(Of SortDescription)
-            Get
-                Return m_Sorts
             End Get
         End Property
 #End Region

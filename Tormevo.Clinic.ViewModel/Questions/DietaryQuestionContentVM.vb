@@ -61,6 +61,7 @@ Namespace Tormevo.Clinic.ViewModel
                 m_Answers(question.Text) = question.AnswerValue
             Next
             m_Answers = m_Facade.Save(AnswersEntity, m_Answers)
+            ShowStatus("The answers are saved.")
         End Sub
 #End Region
 

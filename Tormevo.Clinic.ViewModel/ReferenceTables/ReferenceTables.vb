@@ -75,8 +75,7 @@ Namespace Tormevo.Clinic.ViewModel
 
         ''' <summary>The description of the code in the table; the code itself when the table has no such code.</summary>
         Public Function DescriptionOf(listName As String, code As String) As String
-            Dim found As ReferenceItem = GetList(listName).FirstOrDefault(Function(i) String.Equals(i.Code, code, StringComparison.OrdinalIgnoreCase))
-            Return If(found Is Nothing, code, found.Description)
+            Return If(ReferenceTableVM.Describe(listName, code), code)
         End Function
 
         ''' <summary>The code of the description in the table; the description itself when the table has no such entry.</summary>

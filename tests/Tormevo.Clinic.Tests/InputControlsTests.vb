@@ -33,7 +33,7 @@ Public Class InputControlsTests
 
     <Fact>
     Public Sub ReferenceTableLookupsComeThroughTheFacade()
-        Dim referenceTables As New ReferenceTableVM(m_Fixture.Facade)
+        ReferenceTables.Facade = m_Fixture.Facade
 
         Assert.Equal("FoodCategory", ReferenceTableVM.GetActualForeignTableName("FoodSubcategory", "FoodCategoryID"))
         Assert.Null(ReferenceTableVM.GetActualForeignTableName("FoodSubcategory", "FoodTypeID"))
