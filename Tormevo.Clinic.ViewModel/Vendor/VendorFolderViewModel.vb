@@ -12,6 +12,10 @@ Namespace Tormevo.Clinic.ViewModel
     Public Class VendorFolder
         Inherits VendorViewModelBase
 
+#Region "Fields"
+        Private ReadOnly m_Events As List(Of VendorEvent)
+#End Region
+
         Public Sub New()
             Me.New(Nothing)
         End Sub
@@ -23,8 +27,6 @@ Namespace Tormevo.Clinic.ViewModel
             m_Events = events.Select(Function(r) New VendorEvent With {.EventDisplayDate = ReadDate(r("EventDate")), .Description = r("Description")}).ToList()
             SortGrid(False)
         End Sub
-
-        Private ReadOnly m_Events As List(Of VendorEvent)
 
         ''' <summary>The events in the order last asked for.</summary>
         Public Property VendorEvents As ObservableCollection(Of VendorEvent)
