@@ -1,5 +1,4 @@
 Imports Tormevo.ProxyService
-Imports Tormevo.ProxyService.FacadeProxy
 
 Namespace Tormevo.Clinic.ViewModel
 
@@ -7,7 +6,7 @@ Namespace Tormevo.Clinic.ViewModel
     ''' The reference tables as the data server lists them: which table a foreign key field points
     ''' at (list ReferenceTableForeignKey, code "Table.Field"), which column describes a row of a
     ''' table (list ReferenceTableDisplayColumn) and the rows of a table (the list of its name).
-    ''' The lists are those of ReferenceTables, shared with the converters.
+    ''' The lists are the shared ReferenceTables', read once through its Facade.
     ''' </summary>
     Public Class ReferenceTableVM
 
@@ -15,11 +14,6 @@ Namespace Tormevo.Clinic.ViewModel
         Private Const ForeignKeyListName As String = "ReferenceTableForeignKey"
         Private Const DisplayColumnListName As String = "ReferenceTableDisplayColumn"
 #End Region
-
-        ''' <summary>The lookups read their lists through the facade given.</summary>
-        Public Sub New(facade As DataFacadeProxy)
-            ReferenceTables.Facade = facade
-        End Sub
 
 #Region "Methods"
         ''' <summary>
@@ -45,7 +39,7 @@ Namespace Tormevo.Clinic.ViewModel
         End Function
 
         ''' <summary>
-        ''' The named list from the data server, asked for once (ReferenceTables.GetList).
+        ''' The named list from the data server, asked for once.
         ''' </summary>
         Public Shared Function GetReferenceList(listName As String) As List(Of ReferenceItem)
             Return ReferenceTables.GetList(listName)
