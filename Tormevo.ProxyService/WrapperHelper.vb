@@ -13,6 +13,13 @@ Namespace Tormevo.ProxyService
         Public Shared Function GetOfflineHelpServerURI(helpPage As String) As Uri
             Return New Uri(ServiceSettings.GetOfflineHelpServerAddress(), helpPage)
         End Function
+
+        ''' <summary>
+        ''' The address of a page that the data server serves (setting TormevoServerAddress).
+        ''' </summary>
+        Public Shared Function GetServerPageURI(page As String) As Uri
+            Return New Uri(ServiceSettings.GetServerAddress(), page)
+        End Function
 #End Region
 
     End Class

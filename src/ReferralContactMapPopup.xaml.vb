@@ -63,8 +63,9 @@ Partial Public Class ReferralContactMapPopup
     End Sub
 
     Private Sub ReferralContactMapPopup_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-        ' The location script runs each time the browser finishes loading a page.
+        ' The location script runs each time the browser finishes loading a page: the map page of the server.
         AddHandler webBrowser.LoadCompleted, AddressOf WebBrowser_Loaded
+        webBrowser.Source = Tormevo.ProxyService.WrapperHelper.GetServerPageURI("maps/ReferralContactMap.htm")
 
     End Sub
 

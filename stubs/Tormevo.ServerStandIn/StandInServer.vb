@@ -1,6 +1,6 @@
 ' Stand-in for the data server behind Tormevo.ProxyService (which can't be had): serves the
 ' proxies' operations over HTTP on this machine's loopback (localhost), keeps saved records in memory, answers searches
-' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries, the help pages).
+' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries, the help pages, the referral contact map page).
 Imports System.IO
 Imports System.Net
 Imports System.Runtime.Serialization

@@ -96,4 +96,19 @@ Public Class RiskCodeAndOutreachScreensTests
         Assert.Equal("Flyers", Assert.Single(detail.ActivityResults.Cast(Of DataRowView)())("Activity"))
     End Sub
 
+    <Fact>
+    Public Sub ReferralMapReadsTheContactsAddressesOnPageLoadAndTellsTheMap()
+        Save("ReferralContact", "AddressLine1", "12 Elm St", "City", "Salem", "State", "OR", "PostalCode", "97301")
+        Save("ReferralContact", "City", "Bend")
+        Dim published As New List(Of String)
+        EventAggregatorservice.EventService.GetEvent(Of Events.ParticipantServices.ReferralMapChangedEvent)().Subscribe(AddressOf published.Add)
+
+        Dim vm As New ReferralContactMapVM(m_Facade)
+        Assert.Empty(vm.Locations)
+        vm.RaisePageLoadedEvent()
+
+        Assert.Equal({"12 Elm St, Salem, OR 97301", "Bend"}, vm.Locations)
+        Assert.Equal("12 Elm St, Salem, OR 97301&Bend", Assert.Single(published))
+    End Sub
+
 End Class
