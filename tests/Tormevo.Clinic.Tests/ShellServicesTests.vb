@@ -33,6 +33,19 @@ Public Class ShellServicesTests
     End Sub
 
     <Fact>
+    Public Sub FloatingWindowWrapperTellsTheShellWhenItsViewOrDataContextChanges()
+        Dim wrapper As New FloatingWindowWrapper With {.Key = "debug"}
+        Dim changed As New List(Of FloatingWindowWrapper)
+        AddHandler wrapper.FloatingWindowViewAndDataContextChangedEvent, Sub(w) changed.Add(w)
+
+        wrapper.ViewName = "DebugWindow"
+        wrapper.DataContext = "errors"
+
+        Assert.Equal(2, changed.Count)
+        Assert.All(changed, Sub(w) Assert.Same(wrapper, w))
+    End Sub
+
+    <Fact>
     Public Sub ValidationErrorsAreKeptPerProperty()
         Dim viewModel As New ErrorVM()
         viewModel.AddValidationError("Weight", New FormatException("Weight is not a number."))
