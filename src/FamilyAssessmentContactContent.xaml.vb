@@ -1,5 +1,5 @@
 Partial Public Class FamilyAssessmentContactContent
-    Inherits UserControl
+    Inherits ViewBase
 
 #Region " Constructor "
     Public Sub New()

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The XAML root is UserControl, not ViewBase, so this class derives from UserControl.
+''' The XAML root is ViewBase, so this class derives from ViewBase.
 ''' </summary>
 Public Class VendorApplicationDenyPopup
 

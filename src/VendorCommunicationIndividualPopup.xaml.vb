@@ -2,7 +2,7 @@ Imports Tormevo.Clinic.Model
 Imports Tormevo.Clinic.ViewModel
 
 Partial Public Class VendorCommunicationIndividualPopupView
-  Inherits UserControl
+  Inherits ViewBase
 
 #Region " Constructor "
 

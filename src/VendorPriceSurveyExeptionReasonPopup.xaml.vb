@@ -1,5 +1,5 @@
 ''' <summary>
-''' The XAML root supplies the UserControl base, and this class holds no logic.
+''' The XAML root supplies the ViewBase base, and this class holds no logic.
 ''' </summary>
 Public Class VendorPriceSurveyExeptionReasonPopup
 

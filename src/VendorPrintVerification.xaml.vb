@@ -1,7 +1,7 @@
 Imports Tormevo.Framework.Characteristics
 
 Partial Public Class VendorPrintVerificationView
-    Inherits System.Windows.Controls.UserControl
+    Inherits ViewBase
 
 End Class
 
