@@ -66,11 +66,18 @@ Public Class Menu
         Return groups
     End Function
 
+    ''' <summary>The menu definition's entry that opens the named view; Nothing when no entry does.</summary>
+    Public Shared Function FindEntry(destination As String) As MenuEntry
+        Using reader As New StreamReader(GetType(Menu).Assembly.GetManifestResourceStream("MenuDefinition.txt"))
+            Return LoadDefinition(reader).SelectMany(Function(g) g.Children).FirstOrDefault(Function(e) e.Destination = destination)
+        End Using
+    End Function
+
     ''' <summary>
     ''' Navigates to the entry's view, with a new instance of its view model when it names one. A group
     ''' opens no view.
     ''' </summary>
-    Public Sub Navigate(parameter As Object)
+    Public Shared Sub Navigate(parameter As Object)
         Dim entry = DirectCast(parameter, MenuEntry)
         If String.IsNullOrEmpty(entry.Destination) Then Return
         Dim dataContext As Object = Nothing

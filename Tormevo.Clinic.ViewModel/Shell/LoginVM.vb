@@ -46,7 +46,8 @@ Namespace Tormevo.Clinic.ViewModel
 
 #Region "Methods"
         ''' <summary>
-        ''' Signs in; on success tells the menu and opens the page the address asked for, or the start page.
+        ''' Signs in; on success tells the menu and opens the page the address asked for, or the start page,
+        ''' as the menu opens its entry (with its view model and shell).
         ''' </summary>
         Public Sub Login(parameter As Object)
             Dim user As DataRecord = m_Facade.SignIn(UserName, Password)
@@ -59,7 +60,7 @@ Namespace Tormevo.Clinic.ViewModel
             EventAggregatorservice.EventService.GetEvent(Of UserSignedInEvent)().Publish(user)
             Dim destination As String = If(Shell.RequestedDestination, "StartUpView")
             Shell.RequestedDestination = Nothing
-            NavigationManager.Navigate(New ShellNavigationPayload With {.Destination = destination})
+            Menu.Navigate(Menu.FindEntry(destination))
         End Sub
 
         ''' <summary>True when the signed-in user holds one of the roles (the user's Roles field lists them, separated by ";").</summary>

@@ -18,12 +18,12 @@ Namespace Tormevo.Clinic.ViewModel
         Public Property RequestedPage As String
 
         ''' <summary>
-        ''' True when the address names a page; otherwise tells the user, and the Shell shows the login.
+        ''' True when the address names a page that the menu opens; otherwise tells the user, and the Shell shows the login.
         ''' </summary>
         Public Function ProcessURL() As Boolean
             Dim key As String = m_Query.AllKeys.FirstOrDefault(Function(k) String.Equals(k, PageKey, StringComparison.OrdinalIgnoreCase))
             RequestedPage = If(key Is Nothing, Nothing, m_Query(key))
-            If String.IsNullOrWhiteSpace(RequestedPage) Then
+            If String.IsNullOrWhiteSpace(RequestedPage) OrElse Menu.FindEntry(RequestedPage) Is Nothing Then
                 MessageBox.Show("The address does not name a page to open.", "Tormevo", MessageBoxButton.OK, MessageBoxImage.Warning)
                 Return False
             End If

@@ -100,6 +100,18 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub LoginOpensTheAddressedPageWithTheViewModelOfItsMenuEntry()
+        Dim shell As New Shell()
+        shell.NavigateToPhalconRequestedPage(New PhalconURLParser(Nothing) With {.RequestedPage = "ChangePasswordView"})
+        Dim login As New LoginVM(m_Fixture.Facade) With {.UserName = "clerk", .Password = "secret"}
+
+        login.LoginCommand.Execute(Nothing)
+
+        Assert.Equal("ChangePasswordView", shell.ShellNavigationPayload.Destination)
+        Assert.IsType(Of ChangePasswordVM)(shell.ShellNavigationPayload.DataContext)
+    End Sub
+
+    <Fact>
     Public Sub LoginRefusesAWrongPassword()
         Dim shell As New Shell()
         Dim login As New LoginVM(m_Fixture.Facade) With {.UserName = "clerk", .Password = "wrong"}
