@@ -75,7 +75,7 @@ Namespace Tormevo.Clinic.ViewModel.Common
             ValidationErrors.Clear()
             Dim chosen As ClientContactsData = SelectedClientContactsDataItem
             If GetIsNewContact(Me) Then
-                m_Owner.SaveOwner(m_Owner.SelectedVendorOwner.Contact)
+                m_Owner.SaveOwner(New DataRecord With {.Fields = New Dictionary(Of String, String)(m_Owner.SelectedVendorOwner.Contact.Fields)})
             ElseIf chosen IsNot Nothing AndAlso GetIsViewingDuplicateContact(chosen) Then
                 m_Owner.SaveOwner(chosen.Contact)
             Else

@@ -64,6 +64,25 @@ Public Class VendorScreenMoreTests
     End Sub
 
     <Fact>
+    Public Sub AnOwnerTickedAsANewContactIsSavedAsANewRecord()
+        Dim current As DataRecord = m_Fixture.Add("VendorContact", "FirstName", "Ben", "LastName", "Cole")
+        m_Fixture.Add("VendorContact", "FirstName", "Ann", "LastName", "Lee")
+        m_Fixture.Add("Vendor", "StoreName", "Corner Grocer", "OwnerContactId", current.Id)
+        Dim vm As New VendorOwnerViewModel(m_Fixture.Facade)
+        vm.SelectedVendorOwner.cntc_firstname = "Ann"
+        vm.SelectedVendorOwner.cntc_lastname = "Lee"
+        vm.SaveCommand.Execute(Nothing)
+        Dim duplicates As VendorOwnerDuplicateViewModel = NavigationManager.CurrentPage.DataContext
+        duplicates.SetValue(VendorOwnerDuplicateViewModel.IsNewContactProperty, True)
+
+        duplicates.SaveCommand.Execute(Nothing)
+
+        Assert.Equal(3, All("VendorContact").Count)
+        Assert.Equal("Ben", m_Fixture.Facade.GetRecord("VendorContact", current.Id)("FirstName"))
+        Assert.NotEqual(current.Id, All("Vendor").Single()("OwnerContactId"))
+    End Sub
+
+    <Fact>
     Public Sub ATypedCostIsSavedAndTextThatIsNoPriceIsCounted()
         Dim item As DataRecord = m_Fixture.Add("PriceSurveyItem", "ItemNumber", "17", "ItemName", "Milk", "Cost", "3.10")
         Dim vm As New VendorPriceSurveysViewModel(m_Fixture.Facade)
