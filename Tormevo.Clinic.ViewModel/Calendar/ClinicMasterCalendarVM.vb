@@ -167,11 +167,12 @@ Namespace Tormevo.Clinic.ViewModel
             Return True
         End Function
 
-        ''' <summary>Books every picked appointment; the booked ones leave SelectedEvents.</summary>
+        ''' <summary>Books every picked appointment; the booked ones leave SelectedEvents, and the day view redraws its days.</summary>
         Public Sub BookSelected()
             For Each appointment In SelectedEvents.ToList()
                 If Book(appointment) Then SelectedEvents.Remove(appointment)
             Next
+            RaisePropertyChanged("SelectedDays")
         End Sub
 
         Private Function FindSubType(code As String) As CalendarEventSubType

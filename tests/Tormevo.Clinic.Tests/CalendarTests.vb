@@ -100,6 +100,17 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub BookingRedrawsTheDaysOfTheDayView()
+        Dim vm = LoadMonth(#7/1/2031#)
+        Dim raised As New List(Of String)
+        AddHandler vm.PropertyChanged, Sub(s, e) raised.Add(e.PropertyName)
+
+        vm.BookSelectedCommand.Execute(Nothing)
+
+        Assert.Contains("SelectedDays", raised)
+    End Sub
+
+    <Fact>
     Public Sub SubTypeFilterKeepsOnlySlotsOfTheChosenTypes()
         SaveSlot("201", "CERT", "Available", "2031-06-02T09:00", "2031-06-02T10:00")
         SaveSlot("201", "NE", "Available", "2031-06-02T10:00", "2031-06-02T11:00")
