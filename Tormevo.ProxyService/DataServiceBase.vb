@@ -36,6 +36,15 @@ Namespace Tormevo.ProxyService
         End Sub
 #End Region
 
+#Region "Properties"
+        ''' <summary>The address of the server the proxy calls.</summary>
+        Public ReadOnly Property ServerAddress As Uri
+            Get
+                Return m_ServerAddress
+            End Get
+        End Property
+#End Region
+
 #Region "Methods"
         ''' <summary>
         ''' Credentials for a WCF endpoint: the Windows account of this process, or else the name

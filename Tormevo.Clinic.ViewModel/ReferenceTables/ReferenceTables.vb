@@ -48,16 +48,18 @@ Namespace Tormevo.Clinic.ViewModel
 #End Region
 
 #Region "Properties"
-        ''' <summary>The facade the lists are read through; setting it forgets the lists read.</summary>
+        ''' <summary>The facade the lists are read through; setting one of another server forgets the lists read.</summary>
         Public Property Facade As DataFacadeProxy
             Get
                 If m_Facade Is Nothing Then m_Facade = DataServicesFactory.GetDataFacade()
                 Return m_Facade
             End Get
             Set(value As DataFacadeProxy)
+                If Not Equals(value?.ServerAddress, m_Facade?.ServerAddress) Then
+                    m_Lists.Clear()
+                    Catalog.RefTableList.Clear()
+                End If
                 m_Facade = value
-                m_Lists.Clear()
-                Catalog.RefTableList.Clear()
             End Set
         End Property
 

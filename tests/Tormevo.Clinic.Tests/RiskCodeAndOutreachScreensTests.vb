@@ -46,6 +46,16 @@ Public Class RiskCodeAndOutreachScreensTests
     End Sub
 
     <Fact>
+    Public Sub OpeningRiskCodesKeepsTheReferenceTableListOfTheSameServer()
+        Save("ReferenceTable", "Name", "DietCode", "Description", "Diet codes")
+        Dim list As New ReferenceTableListVM(m_Facade)
+
+        Dim riskCodes As New RiskCodeMaintenanceVM(New DataFacadeProxy(m_Facade.ServerAddress))
+
+        Assert.Equal("DietCode", Assert.Single(list.Tables.RefTableList).RefTableName)
+    End Sub
+
+    <Fact>
     Public Sub DataItemCorrectionNeedsAParticipantThenIsSavedAndLogged()
         Dim vm As New UpdateDataItemsVM(m_Facade)
         vm.SelectedDataItem = vm.DataItems.Single(Function(i) i.AppPermissionCode2 = 200044)
