@@ -10,8 +10,8 @@ Namespace Tormevo.Clinic.ViewModel
     End Class
 
     ''' <summary>
-    ''' The open family assessment contact and its participant; saving stores the contact under
-    ''' the participant's name, which it needs.
+    ''' The open family assessment contact and its participant (the open visit's, else the contact's);
+    ''' saving stores the contact under the participant's name, which it needs.
     ''' </summary>
     Public Class FamilyAssessmentContactViewModel
         Inherits ViewModelBase
@@ -28,7 +28,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public Sub New(facade As DataFacadeProxy)
             m_Facade = facade
             m_Contact = If(facade.Search("FamilyAssessmentContact", Criteria("Status", "Open")).LastOrDefault(), New DataRecord With {.Fields = Criteria("Status", "Open")})
-            DemographicsInstance = New ContactDemographics With {.ParticipantName = m_Contact("ParticipantName")}
+            DemographicsInstance = New ContactDemographics With {.ParticipantName = If(facade.Search("Visit", Criteria("Status", "Open")).LastOrDefault()?("ParticipantName"), m_Contact("ParticipantName"))}
             SaveContactCommand = New RelayCommand(Sub(o) SaveContact())
         End Sub
 

@@ -124,8 +124,8 @@ Public Class ParticipantScreenTests
     End Sub
 
     <Fact>
-    Public Sub FamilyAssessmentContactShowsItsParticipantAndSavesOnlyWithAName()
-        Save("FamilyAssessmentContact", "Status", "Open", "ParticipantName", "Ann Berg")
+    Public Sub FamilyAssessmentContactShowsTheOpenVisitsParticipantAndSavesOnlyWithAName()
+        Save("Visit", "Status", "Open", "ParticipantName", "Ann Berg")
         Dim vm As New FamilyAssessmentContactViewModel(m_Facade)
         Assert.Equal("Ann Berg", vm.DemographicsInstance.ParticipantName)
 
