@@ -106,10 +106,33 @@ Namespace Tormevo.Clinic.ViewModel
         Inherits NotifyPropertyChangedBase
 
         Private m_Labor_category_nbr As String
+        Private m_Wics_staff_assignedByWICStaffRole As Boolean
+        Private m_Wics_staff_assignedByGenericStaffRole As Boolean
 
         Public Property WEEK_DAY As String
+
+        ''' <summary>True when the slots go to a staff member (the view shows the staff list).</summary>
         Public Property Wics_staff_assignedByWICStaffRole As Boolean
+            Get
+                Return m_Wics_staff_assignedByWICStaffRole
+            End Get
+            Set(value As Boolean)
+                m_Wics_staff_assignedByWICStaffRole = value
+                RaisePropertyChanged("Wics_staff_assignedByWICStaffRole")
+            End Set
+        End Property
+
+        ''' <summary>True when the slots go to a staff role (the view shows the role list).</summary>
         Public Property Wics_staff_assignedByGenericStaffRole As Boolean
+            Get
+                Return m_Wics_staff_assignedByGenericStaffRole
+            End Get
+            Set(value As Boolean)
+                m_Wics_staff_assignedByGenericStaffRole = value
+                RaisePropertyChanged("Wics_staff_assignedByGenericStaffRole")
+            End Set
+        End Property
+
         Public Property LUNCH_FROM As String
         Public Property LUNCH_TO As String
         ''' <summary>The day's stored settings; Nothing while the day has none of its own.</summary>
