@@ -1,7 +1,11 @@
 ' Stand-in for the ePad-ink signature pad ActiveX and its WinForms wrapper (AxInterop.EpadInkLib),
-' a USB pad that can't be had here. It knows only the pads it is told of (AddDevice), connects to
-' one by index, and raises FirePadData for each pen sample it is given while connected.
+' a USB pad that can't be had here. It knows one pad, whose surface is the control itself: it
+' shows itself over its host, and while connected, strokes drawn on it with the mouse's left button
+' held give the pen samples, raised as FirePadData (touch 0 when the button is released) and shown
+' as ink on the pad's screen until connClearInk.
 Imports System.Drawing
+Imports System.Drawing.Drawing2D
+Imports System.Windows.Forms
 
 Namespace AxEpadInkLib
 
@@ -23,7 +27,8 @@ Namespace AxEpadInkLib
   Public Delegate Sub _DEpadInkEvents_FirePadDataEventHandler(ByVal sender As Object, ByVal e As _DEpadInkEvents_FirePadDataEvent)
 
   ''' <summary>
-  ''' The ePad-ink control. Each pad is known by its data range (minimum and maximum X and Y).
+  ''' The ePad-ink control. Each pad is known by its data range (minimum and maximum X and Y); the
+  ''' one pad here spans 0 to 2000 by 0 to 1200.
   ''' </summary>
   Public Class AxEpadInk
     Inherits System.Windows.Forms.Control
@@ -31,8 +36,11 @@ Namespace AxEpadInkLib
 
 #Region "Variables"
 
-    Private ReadOnly m_Devices As New List(Of Rectangle)
+    Private ReadOnly m_Devices As New List(Of Rectangle) From {Rectangle.FromLTRB(0, 0, 2000, 1200)}
     Private m_Connected As Integer = -1
+    ''' <summary>The ink on the pad's screen, in control pixels.</summary>
+    Private ReadOnly m_Ink As New GraphicsPath()
+    Private m_LastInk As Point?
     Private m_OcxState As System.Windows.Forms.AxHost.State
 
 #End Region
@@ -60,11 +68,6 @@ Namespace AxEpadInkLib
 #End Region
 
 #Region "Devices and connection"
-
-    ''' <summary>A pad plugged in, with the range its coordinates span.</summary>
-    Public Sub AddDevice(ByVal minX As Integer, ByVal maxX As Integer, ByVal minY As Integer, ByVal maxY As Integer)
-      m_Devices.Add(Rectangle.FromLTRB(minX, minY, maxX, maxY))
-    End Sub
 
     Public Function GetNumDevices() As Short
       Return CShort(m_Devices.Count)
@@ -106,14 +109,60 @@ Namespace AxEpadInkLib
 
 #Region "Ink"
 
-    ''' <summary>A pen sample from the connected pad, raised as FirePadData. Ignored when no pad is connected.</summary>
-    Public Sub PadData(ByVal absX As Integer, ByVal absY As Integer, ByVal touch As Integer)
+    ''' <summary>
+    ''' A pen sample at a point of the control while a pad is connected: inked on the pad's screen
+    ''' while touching, and raised as FirePadData in the pad's data range.
+    ''' </summary>
+    Private Sub PadData(ByVal at As Point, ByVal touch As Integer)
       If m_Connected < 0 Then Return
-      RaiseEvent FirePadData(Me, New _DEpadInkEvents_FirePadDataEvent(absX, absY, touch))
+      If touch = 0 Then
+        m_LastInk = Nothing
+      Else
+        If m_LastInk Is Nothing Then m_Ink.StartFigure()
+        m_Ink.AddLine(If(m_LastInk, at), at)
+        m_LastInk = at
+        Invalidate()
+      End If
+      Dim range = m_Devices(m_Connected)
+      RaiseEvent FirePadData(Me, New _DEpadInkEvents_FirePadDataEvent(range.Left + CInt(CLng(at.X) * range.Width / Math.Max(1, ClientSize.Width)),
+                                                                     range.Top + CInt(CLng(at.Y) * range.Height / Math.Max(1, ClientSize.Height)), touch))
     End Sub
 
-    ''' <summary>Clears the ink shown on the pad's own screen; the stand-in pad has no screen and keeps no ink.</summary>
+    ''' <summary>Clears the ink shown on the pad's own screen.</summary>
     Public Sub connClearInk()
+      m_Ink.Reset()
+      m_LastInk = Nothing
+      Invalidate()
+    End Sub
+
+#End Region
+
+#Region "Pad surface"
+
+    ''' <summary>
+    ''' The ActiveX is a hidden control in its host; the stand-in's pad is its surface, so it shows
+    ''' itself over the whole host, in front, where the mouse signs on it.
+    ''' </summary>
+    Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
+      MyBase.OnParentChanged(e)
+      If Parent Is Nothing Then Return
+      Dock = DockStyle.Fill
+      Visible = True
+      BringToFront()
+    End Sub
+
+    Private Sub PenOnPad(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown, Me.MouseMove
+      If e.Button = MouseButtons.Left Then PadData(e.Location, 1)
+    End Sub
+
+    Private Sub PenOffPad(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
+      If e.Button = MouseButtons.Left Then PadData(e.Location, 0)
+    End Sub
+
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+      MyBase.OnPaint(e)
+      e.Graphics.Clear(Color.White)
+      e.Graphics.DrawPath(Pens.Black, m_Ink)
     End Sub
 
 #End Region

@@ -1,7 +1,13 @@
 ' Stand-in for the Health o meter USB scale library (HealthOMeterV2Scales, over the USBXpress driver),
-' a device that can't be had here. The scale reports the weight last set on it (SetWeight) in the
-' units required, and with no weight set, or once that weight is older than KeepLatestReadingForSeconds,
-' it reports that no scale answered.
+' a device that can't be had here. What the scale shows is the last line of a plain text file named
+' by the appSettings key ScaleReadingFile (by default %TEMP%\TormevoScale.txt; a relative path is
+' beside the program): from creation until Dispose the scale reads it, at once and then twice a
+' second on the creating thread, and each change of the file sets that line as the weight in the
+' units required (SetWeight), or, when the line is empty or no number, takes the weight away. With
+' no weight, or once it is older than KeepLatestReadingForSeconds, it reports that no scale answered.
+Imports System.Configuration
+Imports System.Globalization
+Imports System.IO
 
 Namespace HealthOMeterV2Scales
 
@@ -73,7 +79,8 @@ Namespace HealthOMeterV2Scales
   Public Delegate Sub StatusChangedHandler(ByVal o As Object, ByVal e As ScaleStatusArgs)
 
   ''' <summary>
-  ''' The scale. Each weight set on it becomes the current reading and is raised as ReadingChanged.
+  ''' The scale. Each weight set on it becomes the current reading and is raised as ReadingChanged;
+  ''' a weight taken away is raised as a no-scale reading.
   ''' </summary>
   Public Class HealthOMeterScale
     Implements IDisposable
@@ -82,6 +89,10 @@ Namespace HealthOMeterV2Scales
 
     Private m_Latest As ScaleReading
     Private m_Disposed As Boolean
+    Private ReadOnly m_File As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
+      Environment.ExpandEnvironmentVariables(If(ConfigurationManager.AppSettings("ScaleReadingFile"), "%TEMP%\TormevoScale.txt")))
+    Private m_FileText As String
+    Private ReadOnly m_Timer As New System.Windows.Forms.Timer With {.Interval = 500}
 
 #End Region
 
@@ -103,8 +114,34 @@ Namespace HealthOMeterV2Scales
 
 #Region "Methods"
 
+    Public Sub New()
+      ReadFile()
+      AddHandler m_Timer.Tick, Sub() ReadFile()
+      m_Timer.Start()
+    End Sub
+
+    ''' <summary>When the file has changed: its last line as the weight, or an empty or non-numeric line (or none) as no weight.</summary>
+    Private Sub ReadFile()
+      Dim lines As String()
+      Try
+        lines = If(File.Exists(m_File), File.ReadAllLines(m_File), New String() {})
+      Catch ex As IOException
+        Return ' the file is being written; read it on the next tick
+      End Try
+      Dim text As String = String.Join(vbLf, lines)
+      If text = m_FileText Then Return
+      m_FileText = text
+      Dim weight As Decimal
+      If Decimal.TryParse(lines.LastOrDefault(), NumberStyles.Number, CultureInfo.InvariantCulture, weight) Then
+        SetWeight(weight)
+      Else
+        m_Latest = Nothing
+        RaiseEvent ReadingChanged(Me, New ReadingChangedArgs(CurrentReading()))
+      End If
+    End Sub
+
     ''' <summary>A weight read off the scale, in UnitsRequired (the stand-in converts nothing). After Dispose it is refused with a StatusChanged.</summary>
-    Public Sub SetWeight(ByVal weight As Decimal)
+    Private Sub SetWeight(ByVal weight As Decimal)
       If m_Disposed Then
         RaiseEvent StatusChanged(Me, New ScaleStatusArgs(New ObjectDisposedException("HealthOMeterScale")))
         Return
@@ -123,6 +160,7 @@ Namespace HealthOMeterV2Scales
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+      m_Timer.Dispose()
       m_Disposed = True
       m_Latest = Nothing
     End Sub

@@ -1,7 +1,14 @@
 ' Stand-in for POS for .NET (Microsoft.PointOfService) and the barcode scanner service object it
-' loads, which can't be had here. The explorer lists only the devices it is told of (AddDevice);
-' a scanner raises DataEvent only when told data arrived (ReceiveData), and only once it is open,
-' claimed, enabled and has data events enabled, as POS for .NET requires.
+' loads, which can't be had here. The explorer lists one scanner (service object HoneywellScanner).
+' Its scans are the lines appended to a plain text file named by the appSettings key
+' BarcodeScanFile (by default %TEMP%\TormevoScans.txt; a relative path is beside the program):
+' while the scanner is open it reads the lines added since Open, twice a second on the thread that
+' opened it, and each one (the label, symbology Unknown) raises DataEvent only while the scanner is
+' claimed, enabled and has data events enabled, as POS for .NET requires; a file it can't read is a
+' device error (ErrorEvent).
+Imports System.Configuration
+Imports System.IO
+Imports System.Text
 
 Namespace Microsoft.PointOfService
 
@@ -55,15 +62,10 @@ Namespace Microsoft.PointOfService
   ''' <summary>Finds devices and creates their service objects.</summary>
   Public Class PosExplorer
 
-    Private ReadOnly m_Devices As New List(Of DeviceInfo)
+    Private ReadOnly m_Devices As New List(Of DeviceInfo) From {New DeviceInfo("Scanner", "HoneywellScanner")}
 
+    ''' <summary>A device attached while the explorer runs; the stand-in's one scanner is there from the start.</summary>
     Public Event DeviceAddedEvent As DeviceChangedEventHandler
-
-    ''' <summary>A device attached while the explorer runs: kept, and raised as DeviceAddedEvent.</summary>
-    Public Sub AddDevice(ByVal device As DeviceInfo)
-      m_Devices.Add(device)
-      RaiseEvent DeviceAddedEvent(Me, New DeviceChangedEventArgs(device))
-    End Sub
 
     Public Function GetDevices(ByVal type As String) As DeviceCollection
       Dim found As New DeviceCollection
@@ -97,6 +99,11 @@ Namespace Microsoft.PointOfService
     Private m_DeviceEnabled As Boolean
     Private m_DataEventEnabled As Boolean
     Private ReadOnly m_Pending As New Queue(Of Tuple(Of Byte(), String))
+    Private ReadOnly m_ScanFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
+      Environment.ExpandEnvironmentVariables(If(ConfigurationManager.AppSettings("BarcodeScanFile"), "%TEMP%\TormevoScans.txt")))
+    ''' <summary>Where in the scan file the lines not yet read start.</summary>
+    Private m_ScanFileRead As Long
+    Private m_Timer As System.Windows.Forms.Timer
 
 #End Region
 
@@ -143,9 +150,14 @@ Namespace Microsoft.PointOfService
 
 #Region "Methods"
 
+    ''' <summary>Opens the scanner: the lines already in the scan file are not scans, those added from now are.</summary>
     Public Sub Open()
       If m_IsOpen Then Throw New PosControlException(m_Device.ServiceObjectName & " is already open")
       m_IsOpen = True
+      m_ScanFileRead = If(File.Exists(m_ScanFile), New FileInfo(m_ScanFile).Length, 0)
+      m_Timer = New System.Windows.Forms.Timer With {.Interval = 500}
+      AddHandler m_Timer.Tick, Sub() ReadScanFile()
+      m_Timer.Start()
     End Sub
 
     Public Sub Claim(ByVal timeout As Integer)
@@ -160,17 +172,40 @@ Namespace Microsoft.PointOfService
       m_IsClaimed = False
       m_IsOpen = False
       m_Pending.Clear()
+      m_Timer.Dispose()
+    End Sub
+
+    ''' <summary>Each whole line added to the scan file since it was last read is a scan; a file made shorter is read from its start.</summary>
+    Private Sub ReadScanFile()
+      Dim added As String
+      Try
+        If Not File.Exists(m_ScanFile) Then Return
+        Using stream As New FileStream(m_ScanFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite Or FileShare.Delete)
+          If stream.Length < m_ScanFileRead Then m_ScanFileRead = 0
+          stream.Position = m_ScanFileRead
+          added = New StreamReader(stream, Encoding.ASCII).ReadToEnd()
+        End Using
+      Catch ex As IOException
+        ReportError()
+        Return
+      End Try
+      Dim lineEnd As Integer = added.LastIndexOf(vbLf)
+      If lineEnd < 0 Then Return
+      m_ScanFileRead += lineEnd + 1
+      For Each line In added.Substring(0, lineEnd).Replace(vbCr, "").Split(CChar(vbLf))
+        If line.Length > 0 Then ReceiveData(Encoding.ASCII.GetBytes(line), "Unknown")
+      Next
     End Sub
 
     ''' <summary>A barcode read by the device. Dropped unless the scanner is enabled.</summary>
-    Public Sub ReceiveData(ByVal label As Byte(), ByVal symbology As String)
+    Private Sub ReceiveData(ByVal label As Byte(), ByVal symbology As String)
       If Not m_DeviceEnabled Then Return
       m_Pending.Enqueue(Tuple.Create(label, symbology))
       If m_DataEventEnabled Then Deliver()
     End Sub
 
     ''' <summary>A device failure, raised as ErrorEvent while the scanner is enabled.</summary>
-    Public Sub ReportError()
+    Private Sub ReportError()
       If m_DeviceEnabled Then RaiseEvent ErrorEvent(Me, New DeviceErrorEventArgs())
     End Sub
 
