@@ -1,5 +1,10 @@
+Imports System.Configuration
+Imports System.Globalization
 Imports System.IO
-Imports HealthOMeterV2Scales
+Imports System.Reflection
+Imports System.Text
+Imports System.Windows.Forms
+Imports Microsoft.PointOfService
 Imports Tormevo.Clinic.ViewModel
 Imports Tormevo.Framework
 Imports Tormevo.ProxyService
@@ -7,7 +12,9 @@ Imports Tormevo.ProxyService.FacadeProxy
 Imports Xunit
 
 ''' <summary>
-''' The view-model side of the device jobs, through the events their controls publish and answer.
+''' The device jobs: the program's WinForms device hosts and the scanner, with the device stand-ins
+''' fed as a user feeds them (the mouse on the pad, lines in the scale and scanner files), and the
+''' view-model side of the signature through the events its view answers.
 ''' </summary>
 Public Class DeviceTests
     Implements IClassFixture(Of StandInServerFixture)
@@ -19,16 +26,56 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
-    Public Sub ScaleReadingReachesTheViewModel()
+    Public Sub WeightsWrittenToTheScaleFileReachTheWeightEntry()
+        Dim scaleFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings("ScaleReadingFile"))
+        File.WriteAllText(scaleFile, String.Empty)
         Dim vm As New ScaleReadingVM()
-        Dim scaleEvent = EventAggregatorservice.EventService.GetEvent(Of HealthOMeterValuesChangedEvent)()
+        Using host As New Tormevo.Clinic.View.HealthOMeterWinFormUserControl()
+            For Each weight In {12.4D, 13.1D}
+                File.AppendAllText(scaleFile, weight.ToString(CultureInfo.InvariantCulture) & vbLf)
+                Assert.True(WaitFor(Function() vm.Weight.Equals(weight)))
+            Next
 
-        scaleEvent.Publish(New ScaleReading(12.4D))
-        Assert.Equal(12.4D, vm.Weight)
+            File.AppendAllText(scaleFile, "stepped off" & vbLf)
+            Assert.True(WaitFor(Function() Not vm.Weight.HasValue))
+            Assert.NotNull(vm.Message)
+        End Using
+    End Sub
 
-        scaleEvent.Publish(New ScaleReading(ScaleErrors.NoScaleAtCOMPortMinusOne))
-        Assert.Null(vm.Weight)
-        Assert.NotNull(vm.Message)
+    ''' <summary>
+    ''' Each pad type opens in the host and the mouse on its pad control reaches the host's pen
+    ''' handler. That handler draws the WPF preview, so under Mono it stops there, at the missing
+    ''' PresentationCore, before the signature is kept for saving. Each pad type runs in a domain whose
+    ''' configuration names it.
+    ''' </summary>
+    <Theory>
+    <InlineData("Topaz Systems")>
+    <InlineData("ePad-ink")>
+    Public Sub PadOpensAndItsPenReachesTheHost(padType As String)
+        Dim config As String = Path.GetTempFileName()
+        File.WriteAllText(config, String.Format("<configuration><appSettings><add key=""SigPadType"" value=""{0}"" /></appSettings></configuration>", padType))
+        Dim domain = AppDomain.CreateDomain(padType, Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config})
+        Try
+            domain.DoCallBack(AddressOf SignOnThePad)
+        Finally
+            AppDomain.Unload(domain)
+            File.Delete(config)
+        End Try
+    End Sub
+
+    Private Shared Sub SignOnThePad()
+        Using host As New Tormevo.Clinic.View.SignaturePadWinFormUserControl()
+            host.OpenConnection()
+            Assert.True(host.IsConnectionOpen)
+
+            Dim pad As Control = If(CType(host.EPadInkControl, Control), host.AxSigPlusControl)
+            Dim pen = Record.Exception(Sub()
+                                           For Each stroke In {"OnMouseDown", "OnMouseMove", "OnMouseUp"}
+                                               GetType(Control).GetMethod(stroke, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pad, {New MouseEventArgs(MouseButtons.Left, 1, 120, 80, 0)})
+                                           Next
+                                       End Sub)
+            Assert.Contains("PresentationCore", pen.InnerException.Message)
+        End Using
     End Sub
 
     <Fact>
@@ -80,17 +127,35 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
-    Public Sub ScannedBarcodeFindsItsUPC()
-        Dim upc As New DataRecord()
-        upc("UPC") = "070074640709"
-        upc("Description") = "Infant formula 12.4 oz"
-        m_Facade.Save("UPC", upc)
+    Public Sub LinesAddedToTheScanFileFindTheirUPCs()
+        Dim upcs = {"070074640709", "041224701234"}
+        For Each upc In upcs
+            Dim record As New DataRecord()
+            record("UPC") = upc
+            record("Description") = "Formula " & upc
+            m_Facade.Save("UPC", record)
+        Next
         Dim vm As New UPCSearchCriteriaVM(m_Facade)
-
-        EventAggregatorservice.EventService.GetEvent(Of BarcodeScannedEvent)().Publish(New BarcodeScanEventArgs With {.Label = "070074640709", .Symbology = "Upca"})
-
-        Assert.Equal("070074640709", vm.UPC)
-        Assert.Equal("Infant formula 12.4 oz", Assert.Single(vm.Results)("Description"))
+        ' The scanner as BarcodeControl activates it, and its DataEvent handler.
+        Dim explorer As New PosExplorer()
+        Dim scanner = DirectCast(explorer.CreateInstance(explorer.GetDevices("Scanner").Single(Function(d) d.ServiceObjectName = "HoneywellScanner")), Scanner)
+        scanner.Open()
+        scanner.Claim(1000)
+        scanner.DeviceEnabled = True
+        AddHandler scanner.DataEvent, Sub(sender, e)
+                                          EventAggregatorservice.EventService.GetEvent(Of BarcodeScannedEvent)().Publish(New BarcodeScanEventArgs With {.Label = Encoding.ASCII.GetString(scanner.ScanDataLabel), .Symbology = scanner.ScanDataType})
+                                          scanner.DataEventEnabled = True
+                                      End Sub
+        scanner.DataEventEnabled = True
+        Try
+            For Each upc In upcs
+                File.AppendAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings("BarcodeScanFile")), upc & vbLf)
+                Assert.True(WaitFor(Function() vm.UPC = upc))
+                Assert.Equal("Formula " & upc, Assert.Single(vm.Results)("Description"))
+            Next
+        Finally
+            scanner.Close()
+        End Try
     End Sub
 
     <Fact>
@@ -105,5 +170,15 @@ Public Class DeviceTests
 
         Assert.Equal(New Byte() {37, 80, 68, 70}, vm.SelectedDocumentContent)
     End Sub
+
+    ''' <summary>Runs the message loop, where the device stand-ins read their files, until the condition holds or 5 s pass.</summary>
+    Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
+        Dim until As DateTime = DateTime.Now.AddSeconds(5)
+        Do Until condition() OrElse DateTime.Now > until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return condition()
+    End Function
 
 End Class
