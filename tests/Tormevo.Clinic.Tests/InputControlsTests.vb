@@ -57,7 +57,7 @@ Public Class InputControlsTests
     Public Sub CallbackCommandRunsItsCallbacks()
         Dim executed As Object = Nothing
         Dim confirmed As Object = Nothing
-        Dim command As ICallbackCommand = New PassthroughCommand(Sub(p) executed = p, Sub(v) confirmed = v)
+        Dim command As ICallbackCommand = New Tormevo.Clinic.View.PassthroughCommand(Sub(p) executed = p, Sub(v) confirmed = v)
 
         command.Execute("row")
         command.ConfirmationCallback(True)
