@@ -24,7 +24,7 @@ Namespace Tormevo.ProxyService.FacadeProxy
 
 #Region "Methods"
         ''' <summary>
-        ''' Signs the user in. Returns the user's record (fields UserName, FullName, Roles), or
+        ''' Signs the user in. Returns the user's record (fields UserName, FullName, Roles, ClinicId), or
         ''' Nothing when the server refuses the name and password.
         ''' </summary>
         Public Function SignIn(userName As String, password As String) As DataRecord

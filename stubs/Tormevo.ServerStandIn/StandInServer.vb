@@ -1,6 +1,6 @@
 ' Stand-in for the data server behind Tormevo.ProxyService (which can't be had): serves the
 ' proxies' operations over HTTP on this machine's loopback (localhost), keeps saved records in memory, answers searches
-' from them, and reads reference lists, versions and sign-in users from a plain data file; a GET gets a file beside the data file (the spelling dictionaries, the help pages, the referral contact map page).
+' from them, and reads reference lists, versions, sign-in users and the records it starts with from a plain data file; a GET gets a file beside the data file (the spelling dictionaries, the help pages, the referral contact map page).
 Imports System.IO
 Imports System.Net
 Imports System.Runtime.Serialization
@@ -10,13 +10,15 @@ Imports Tormevo.ProxyService
 ''' <summary>
 ''' The server stand-in. Data file lines are "list|code|description" (# starts a comment);
 ''' the lists ApplicationVersion (code), DatabaseVersion (number|version) and
-''' User (name|password|full name|roles) feed the versioning and sign-in operations.
+''' User (name|password|full name|roles|clinic) feed the versioning and sign-in operations.
+''' A line "Record|entity|Id=1|Field=Value|..." is a record the stand-in holds from the start.
 ''' </summary>
 Public Class StandInServer
     Implements IDisposable
 
 #Region "Fields"
     Private Const UserList As String = "User"
+    Private Const RecordLine As String = "Record"
 
     Private ReadOnly m_Lists As New Dictionary(Of String, List(Of String()))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly m_Records As New Dictionary(Of String, List(Of DataRecord))(StringComparer.OrdinalIgnoreCase)
@@ -27,13 +29,23 @@ Public Class StandInServer
 
 #Region "Constructors"
     ''' <summary>
-    ''' Reads the data file.
+    ''' Reads the data file: its lists and the records it starts with.
     ''' </summary>
     Public Sub New(dataFile As String)
         m_FilesFolder = Path.GetDirectoryName(Path.GetFullPath(dataFile))
         For Each line As String In File.ReadAllLines(dataFile)
             If line.Trim().Length = 0 OrElse line.TrimStart().StartsWith("#") Then Continue For
             Dim parts As String() = line.Split("|"c).Select(Function(p) p.Trim()).ToArray()
+            If parts(0) = RecordLine Then
+                ' Ids saved later follow the largest numeric id of the file.
+                Dim record As New DataRecord With {.Fields = parts.Skip(2).ToDictionary(Function(f) f.Split("="c)(0), Function(f) f.Substring(f.IndexOf("="c) + 1))}
+                record.Id = record("Id")
+                record.Fields.Remove("Id")
+                Dim number As Integer
+                If Integer.TryParse(record.Id, number) Then m_LastId = Math.Max(m_LastId, number)
+                Save(parts(1), record)
+                Continue For
+            End If
             GetList(parts(0)).Add(parts.Skip(1).ToArray())
         Next
     End Sub
@@ -147,6 +159,7 @@ Public Class StandInServer
                        user("UserName") = row(0)
                        user("FullName") = If(row.Length > 2, row(2), row(0))
                        user("Roles") = If(row.Length > 3, row(3), "")
+                       user("ClinicId") = If(row.Length > 4, row(4), "")
                        Return user
                    End Function).Take(1).ToList()
     End Function
@@ -161,7 +174,7 @@ Public Class StandInServer
     End Function
 
     ''' <summary>
-    ''' Keeps the record, replacing the one with its id; a record without id gets a new one.
+    ''' Keeps the record, replacing the one with its id where it stands; a record without id gets a new one.
     ''' </summary>
     Private Function Save(entity As String, record As DataRecord) As DataRecord
         Dim records As List(Of DataRecord) = GetRecords(entity)
@@ -169,8 +182,8 @@ Public Class StandInServer
             m_LastId += 1
             record.Id = m_LastId.ToString()
         End If
-        records.RemoveAll(Function(saved) saved.Id = record.Id)
-        records.Add(record)
+        Dim index As Integer = records.FindIndex(Function(saved) saved.Id = record.Id)
+        If index < 0 Then records.Add(record) Else records(index) = record
         Return record
     End Function
 

@@ -64,6 +64,18 @@ Public Class VendorScreenMoreTests
     End Sub
 
     <Fact>
+    Public Sub ASavedVendorKeepsItsPlaceSoTheScreensOpenItAgain()
+        m_Fixture.Add("Vendor", "StoreName", "Corner Grocer")
+        m_Fixture.Add("Vendor", "StoreName", "Lakeside Market")
+        Dim vm As New VendorOwnerViewModel(m_Fixture.Facade)
+        vm.SelectedVendorOwner.cntc_lastname = "Lee"
+
+        vm.SaveCommand.Execute(Nothing)
+
+        Assert.Equal("Corner Grocer", New VendorOwnerViewModel(m_Fixture.Facade).SelectedVendorOwner.store_nm)
+    End Sub
+
+    <Fact>
     Public Sub ATypedCostIsSavedAndTextThatIsNoPriceIsCounted()
         Dim item As DataRecord = m_Fixture.Add("PriceSurveyItem", "ItemNumber", "17", "ItemName", "Milk", "Cost", "3.10")
         Dim vm As New VendorPriceSurveysViewModel(m_Fixture.Facade)
