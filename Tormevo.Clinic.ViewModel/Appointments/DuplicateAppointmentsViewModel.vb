@@ -5,7 +5,8 @@ Imports Tormevo.ProxyService.FacadeProxy
 Namespace Tormevo.Clinic.ViewModel
 
     ''' <summary>
-    ''' The duplicate appointments of a clinic: a client booked more than once on the same day.
+    ''' The duplicate appointments of a clinic: a client (WicId) booked more than once on the same day
+    ''' (of StartTime), in the Appointment fields the master calendar books with.
     ''' </summary>
     Public Class DuplicateAppointmentsViewModel
         Inherits ViewModelBase
@@ -43,10 +44,10 @@ Namespace Tormevo.Clinic.ViewModel
             If String.IsNullOrEmpty(clinicId) Then Return
             Dim clinic As DataRecord = m_Facade.Search("ClinicSetting", Criteria("ClinicId", clinicId)).FirstOrDefault()
             If clinic IsNot Nothing Then _currentClinic.clinic_category_id = clinic("CategoryId")
-            Dim appointments As List(Of DataRecord) = m_Facade.Search("Appointment", Criteria("ClinicId", clinicId))
-            For Each sameDay In appointments.GroupBy(Function(a) a("ClientId") & "|" & a("Date")).Where(Function(g) g.Count() > 1)
+            Dim appointments As List(Of DataRecord) = m_Facade.Search("Appointment", Criteria("Clinic", clinicId))
+            For Each sameDay In appointments.GroupBy(Function(a) a("WicId") & "|" & Left(a("StartTime"), 10)).Where(Function(g) g.Count() > 1 AndAlso Not g.Key.StartsWith("|"))
                 For Each appointment As DataRecord In sameDay
-                    DuplicateAppointments.Add(New DuplicateAppointment With {.CLIENT_FIRST_NAME = appointment("ClientFirstName"), .ACTION_TYPE_CODE = appointment("TypeCode"), .APPOINTMENT_ACTION = appointment("CanceledBy")})
+                    DuplicateAppointments.Add(New DuplicateAppointment With {.CLIENT_FIRST_NAME = appointment("FirstName"), .ACTION_TYPE_CODE = appointment("AppointmentType"), .APPOINTMENT_ACTION = appointment("CanceledBy")})
                 Next
             Next
         End Sub

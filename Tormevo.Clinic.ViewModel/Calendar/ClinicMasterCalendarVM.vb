@@ -10,7 +10,8 @@ Namespace Tormevo.Clinic.ViewModel
     ''' The clinic master calendar: loads the time slots and appointments of the displayed month
     ''' for every clinic through the data facade, and books the slots staff pick.
     ''' Records: TimeSlot and Appointment, with fields Clinic, AppointmentType (codes of the
-    ''' reference lists), StartTime, EndTime (yyyy-MM-ddTHH:mm), SlotType (slots) and Description.
+    ''' reference lists), StartTime, EndTime (yyyy-MM-ddTHH:mm), SlotType (slots) and Description;
+    ''' an appointment is booked for the open visit's participant (WicId its id, FirstName, LastName).
     ''' </summary>
     Public Class ClinicMasterCalendarVM
         Inherits ViewModelBase
@@ -161,6 +162,9 @@ Namespace Tormevo.Clinic.ViewModel
             record("StartTime") = appointment.StartTime.ToString(TimeFormat, CultureInfo.InvariantCulture)
             record("EndTime") = appointment.EndTime.ToString(TimeFormat, CultureInfo.InvariantCulture)
             record("Description") = appointment.Description
+            Dim visit As DataRecord = m_Facade.Search("Visit", Criteria("Status", "Open")).LastOrDefault()
+            Dim client As DataRecord = If(visit Is Nothing, Nothing, m_Facade.GetRecord("Participant", visit("ParticipantId")))
+            If client IsNot Nothing Then record("WicId") = client.Id : record("FirstName") = client("FirstName") : record("LastName") = client("LastName")
             Dim saved = m_Facade.Save(AppointmentEntity, record)
             day.Events.Add(New CalendarEvent With {.ID = saved.Id, .StartTime = appointment.StartTime, .EndTime = appointment.EndTime,
                            .Description = appointment.Description, .EventSubType = appointment.EventSubType, .Group = day.Group})

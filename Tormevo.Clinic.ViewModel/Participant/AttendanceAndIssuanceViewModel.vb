@@ -66,7 +66,7 @@ Namespace Tormevo.Clinic.ViewModel
         ''' <summary>Shows the stored appointments of the day.</summary>
         Public Sub LoadDay()
             APPOINTMENTS.Clear()
-            For Each stored As DataRecord In m_Facade.Search("Appointment", Criteria("AppointmentDate", m_CurrentDate.ToString("yyyy-MM-dd"))).OrderBy(Function(r) r("AppointmentTime"))
+            For Each stored As DataRecord In m_Facade.Search("Appointment", Criteria("StartTime", m_CurrentDate.ToString("yyyy-MM-dd") & "*")).OrderBy(Function(r) r("StartTime"))
                 APPOINTMENTS.Add(New AttendanceAppointment(stored, m_Issues))
             Next
             SelectedClinicSlot.ACTION_TARGET_CLINIC_SLOT.SELECTED_APPOINTMENT = Nothing
@@ -170,7 +170,7 @@ Namespace Tormevo.Clinic.ViewModel
         Public ReadOnly Property APPOINTMENT_TIME As Date?
             Get
                 Dim time As Date
-                If Date.TryParse(m_Record("AppointmentDate") & " " & m_Record("AppointmentTime"), time) Then Return time
+                If Date.TryParse(m_Record("StartTime"), time) Then Return time
                 Return Nothing
             End Get
         End Property

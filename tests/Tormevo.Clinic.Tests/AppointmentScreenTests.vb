@@ -96,9 +96,10 @@ Public Class DuplicateAppointmentsTests
     End Sub
 
     <Fact>
-    Public Sub OnlyAClientBookedTwiceOnOneDayIsListed()
-        For Each booking As String() In {({"C1", "Mia", "2026-03-02"}), ({"C1", "Mia", "2026-03-02"}), ({"C2", "Ben", "2026-03-02"}), ({"C1", "Mia", "2026-03-03"})}
-            m_Facade.Save("Appointment", New DataRecord With {.Fields = AppointmentScreens.Criteria("ClinicId", "101", "ClientId", booking(0), "ClientFirstName", booking(1), "Date", booking(2))})
+    Public Sub OnlyAClientBookedTwiceOnOneDayIsListedAndBookingsWithoutClientAreNot()
+        For Each booking As String() In {({"C1", "Mia", "2026-03-02T09:00"}), ({"C1", "Mia", "2026-03-02T14:00"}), ({"C2", "Ben", "2026-03-02T09:00"}), ({"C1", "Mia", "2026-03-03T09:00"}),
+                                         ({"", "", "2026-03-02T10:00"}), ({"", "", "2026-03-02T11:00"})}
+            m_Facade.Save("Appointment", New DataRecord With {.Fields = AppointmentScreens.Criteria("Clinic", "101", "WicId", booking(0), "FirstName", booking(1), "StartTime", booking(2))})
         Next
         m_Facade.Save("ClinicSetting", New DataRecord With {.Fields = AppointmentScreens.Criteria("ClinicId", "101", "CategoryId", "SAT")})
 

@@ -100,6 +100,24 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub ABookingOfTheOpenVisitsParticipantShowsInAttendanceAndTwiceADayInDuplicateAppointments()
+        SaveSlot("101", "CERT", "Available", "2031-07-08T09:00", "2031-07-08T11:00")
+        Dim mia = m_Facade.Save("Participant", New DataRecord With {.Fields = AppointmentScreens.Criteria("FirstName", "Mia", "LastName", "Lind")})
+        m_Facade.Save("Visit", New DataRecord With {.Fields = AppointmentScreens.Criteria("Status", "Open", "ParticipantId", mia.Id)})
+        Dim vm = LoadMonth(#7/1/2031#)
+        For Each start As Date In {#7/8/2031 10:00:00 AM#, #7/8/2031 9:00:00 AM#}
+            vm.SelectedEvents.Add(New CalendarEvent With {.StartTime = start, .EndTime = start.AddMinutes(30), .EventSubType = vm.SubTypes(0), .Group = DayOf(vm, 101, #7/8/2031#).Group})
+        Next
+
+        vm.BookSelectedCommand.Execute(Nothing)
+
+        Dim attendance As New AttendanceAndIssuanceViewModel(m_Facade) With {.currentDate = #7/8/2031#}
+        Assert.Equal({#7/8/2031 9:00:00 AM#, #7/8/2031 10:00:00 AM#}, attendance.APPOINTMENTS.Select(Function(a) a.APPOINTMENT_TIME.Value))
+        Assert.Equal({mia.Id, "Lind"}, {attendance.APPOINTMENTS(0).WIC_ID, attendance.APPOINTMENTS(0).LAST_NAME})
+        Assert.Equal({"Mia", "Mia"}, New DuplicateAppointmentsViewModel(m_Facade, "101").DuplicateAppointments.Select(Function(a) a.CLIENT_FIRST_NAME))
+    End Sub
+
+    <Fact>
     Public Sub SubTypeFilterKeepsOnlySlotsOfTheChosenTypes()
         SaveSlot("201", "CERT", "Available", "2031-06-02T09:00", "2031-06-02T10:00")
         SaveSlot("201", "NE", "Available", "2031-06-02T10:00", "2031-06-02T11:00")

@@ -49,7 +49,7 @@ Public Class ParticipantScreenTests
 
     <Fact>
     Public Sub AttendanceShowsTheDaySavesArrivalAndWantsAWicIdToSearch()
-        Save("Appointment", "AppointmentDate", "2024-03-05", "AppointmentTime", "09:30", "WicId", "W77", "LastName", "Berg", "FeeAdjustments", "9")
+        Save("Appointment", "StartTime", "2024-03-05T09:30", "WicId", "W77", "LastName", "Berg", "FeeAdjustments", "9")
         Dim vm As New AttendanceAndIssuanceViewModel(m_Facade) With {.currentDate = New Date(2024, 3, 5)}
         Dim row As AttendanceAppointment = Assert.Single(vm.APPOINTMENTS)
         Assert.Equal("Berg", row.LAST_NAME)

@@ -60,16 +60,31 @@ Public Class StartTests
             Next
         Next
 
-        ' The view models load their data in their constructors from the server at the default address.
-        Dim dataFile As String = Path.GetTempFileName()
-        Using server As New Tormevo.ServerStandIn.StandInServer(dataFile)
+        ' The view models load their data in their constructors from the server at the default address, on its own data file.
+        Using server As New Tormevo.ServerStandIn.StandInServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "referencedata.txt"))
             server.Start(8790)
             For Each entry As MenuEntry In New Menu().Items.SelectMany(Function(g) g.Children)
                 Assert.True(declared.Contains(entry.Destination), entry.Destination & " is no class of src")
                 If entry.ViewModel.Length > 0 Then Assert.NotNull(Activator.CreateInstance(GetType(Menu).Assembly.GetType(entry.ViewModel, True)))
             Next
         End Using
-        File.Delete(dataFile)
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateAppointmentsFromTheMenuListsTheSignedInUsersClinicFromTheStandInsDataFile()
+        Using server As New Tormevo.ServerStandIn.StandInServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "referencedata.txt"))
+            server.Start(8790)
+            Dim shell As New Shell()
+            Dim menu As New Menu()
+            Dim login As New LoginVM() With {.UserName = "clerk", .Password = "clerk"}
+            login.LoginCommand.Execute(Nothing)
+
+            menu.NavigateCommand.Execute(menu.Items.SelectMany(Function(g) g.Children).First(Function(e) e.Destination = "DuplicateAppointmentsView"))
+
+            Dim vm = DirectCast(shell.ShellNavigationPayload.DataContext, DuplicateAppointmentsViewModel)
+            Assert.Equal({"Mia", "Mia"}, vm.DuplicateAppointments.Select(Function(a) a.CLIENT_FIRST_NAME))
+            Assert.Equal("FULL", vm._currentClinic.clinic_category_id)
+        End Using
     End Sub
 
     <Fact>
