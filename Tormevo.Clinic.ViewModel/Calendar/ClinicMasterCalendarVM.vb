@@ -164,7 +164,11 @@ Namespace Tormevo.Clinic.ViewModel
             record("Description") = appointment.Description
             Dim visit As DataRecord = m_Facade.Search("Visit", Criteria("Status", "Open")).LastOrDefault()
             Dim client As DataRecord = If(visit Is Nothing, Nothing, m_Facade.GetRecord("Participant", visit("ParticipantId")))
-            If client IsNot Nothing Then record("WicId") = client.Id : record("FirstName") = client("FirstName") : record("LastName") = client("LastName")
+            If client IsNot Nothing Then
+                record("WicId") = client.Id
+                record("FirstName") = client("FirstName")
+                record("LastName") = client("LastName")
+            End If
             Dim saved = m_Facade.Save(AppointmentEntity, record)
             day.Events.Add(New CalendarEvent With {.ID = saved.Id, .StartTime = appointment.StartTime, .EndTime = appointment.EndTime,
                            .Description = appointment.Description, .EventSubType = appointment.EventSubType, .Group = day.Group})

@@ -1,6 +1,6 @@
-Imports System.Collections.ObjectModel
 Imports System.Windows
 Imports System.Windows.Input
+Imports Tormevo.Clinic.ViewModel.Events
 Imports Tormevo.ProxyService
 Imports Tormevo.ProxyService.FacadeProxy
 
@@ -61,7 +61,6 @@ Namespace Tormevo.Clinic.ViewModel.Common
 #Region "Properties"
         Public ReadOnly Property ClientContactsData As List(Of ClientContactsData)
         Public Property SelectedClientContactsDataItem As ClientContactsData
-        Public ReadOnly Property ValidationErrors As New ObservableCollection(Of String)
         Public ReadOnly Property SaveCommand As ICommand
         Public ReadOnly Property BackCommand As ICommand
 #End Region
@@ -69,17 +68,16 @@ Namespace Tormevo.Clinic.ViewModel.Common
 #Region "Methods"
         ''' <summary>
         ''' Saves the owner as a new contact (IsNewContact) or makes the chosen existing contact the
-        ''' owner, then goes back to the owner view; with neither, nothing is saved.
+        ''' owner, then goes back to the owner view; with neither, nothing is saved and a warning says so.
         ''' </summary>
         Private Sub Save(parameter As Object)
-            ValidationErrors.Clear()
             Dim chosen As ClientContactsData = SelectedClientContactsDataItem
             If GetIsNewContact(Me) Then
                 m_Owner.SaveOwner(New DataRecord With {.Fields = New Dictionary(Of String, String)(m_Owner.SelectedVendorOwner.Contact.Fields)})
             ElseIf chosen IsNot Nothing AndAlso GetIsViewingDuplicateContact(chosen) Then
                 m_Owner.SaveOwner(chosen.Contact)
             Else
-                ValidationErrors.Add("Choose one of the existing contacts, or tick 'This is a new contact'.")
+                ShowStatus("Choose one of the existing contacts, or tick 'This is a new contact'.", StatusMessageTypeEnum.Warning)
                 Return
             End If
             NavigationManager.NavigateBack(Nothing)

@@ -140,12 +140,8 @@ Namespace HealthOMeterV2Scales
       End If
     End Sub
 
-    ''' <summary>A weight read off the scale, in UnitsRequired (the stand-in converts nothing). After Dispose it is refused with a StatusChanged.</summary>
+    ''' <summary>A weight read off the scale, in UnitsRequired (the stand-in converts nothing).</summary>
     Private Sub SetWeight(ByVal weight As Decimal)
-      If m_Disposed Then
-        RaiseEvent StatusChanged(Me, New ScaleStatusArgs(New ObjectDisposedException("HealthOMeterScale")))
-        Return
-      End If
       m_Latest = New ScaleReading(weight)
       RaiseEvent ReadingChanged(Me, New ReadingChangedArgs(m_Latest))
     End Sub

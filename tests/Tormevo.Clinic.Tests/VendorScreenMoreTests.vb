@@ -1,6 +1,7 @@
 Imports System.IO
 Imports Tormevo.Clinic.ViewModel
 Imports Tormevo.Clinic.ViewModel.Common
+Imports Tormevo.Clinic.ViewModel.Events
 Imports Tormevo.ProxyService
 Imports Xunit
 
@@ -53,8 +54,10 @@ Public Class VendorScreenMoreTests
         Dim duplicates As VendorOwnerDuplicateViewModel = NavigationManager.CurrentPage.DataContext
         Assert.Equal(2, duplicates.ClientContactsData.Count)
 
+        Dim warnings As New List(Of StatusMessageEventArgs)
+        EventAggregatorservice.EventService.GetEvent(Of StatusMessageEvent)().Subscribe(AddressOf warnings.Add, Microsoft.Practices.Composite.Presentation.Events.ThreadOption.PublisherThread, True)
         duplicates.SaveCommand.Execute(Nothing)
-        Assert.Single(duplicates.ValidationErrors)
+        Assert.Equal(StatusMessageTypeEnum.Warning, Assert.Single(warnings).StatusMessageType)
         Assert.Null(All("Vendor").Single()("OwnerContactId"))
 
         duplicates.SelectedClientContactsDataItem = duplicates.ClientContactsData(1)
