@@ -240,14 +240,16 @@ Public Class AdornedPanelService
       contentControl = CType(toolTipContent, CalloutContentControl)
     Else
       contentControl = New CalloutContentControl()
-      contentControl.Content = toolTipContent
+      contentControl.Content = Element.GetValue(PanelContentProperty)
     End If
 
 
     ' Copies the alignment set on the attached content, so the callout keeps the placement chosen
     ' in markup.
-    contentControl.AdornedHorizontalAlignment = toolTipContent.AdornedHorizontalAlignment
-    contentControl.AdornedVerticalAlignment = toolTipContent.AdornedVerticalAlignment
+    If toolTipContent IsNot Nothing Then
+      contentControl.AdornedHorizontalAlignment = toolTipContent.AdornedHorizontalAlignment
+      contentControl.AdornedVerticalAlignment = toolTipContent.AdornedVerticalAlignment
+    End If
 
     ' By default the callout binds against the element's data, not whatever DataContext the
     ' content control had.
