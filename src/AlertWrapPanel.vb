@@ -62,7 +62,7 @@ Public Class AlertWrapPanel
         Dim Y As Double = 0.0R
         Dim ThisRowHeight As Double = 0.0R
 
-        Dim ColumnHeight(_ColumnCount) As Double
+        Dim ColumnHeight(Me.Children.Count - 1) As Double
 
 
         'Incremented when new child is added to column array
