@@ -72,7 +72,7 @@ Partial Public Class BarcodeControl
             UpdateEventHistory(String.Format("Activation Failed: {0}", selectedScanner.ServiceObjectName))
 
             ' Reset the scanner variable.
-            m_ActiveScanner = Nothing
+            DeactivateScanner()
         End Try
     End Sub
     ''' <summary>
@@ -122,12 +122,13 @@ Partial Public Class BarcodeControl
         End Try
     End Sub
     ''' <summary>
-    ''' This activates any added scanner, not only HoneywellScanner, and does not call
+    ''' This activates any added scanner, not only HoneywellScanner, and calls
     ''' DeactivateScanner first.
     ''' </summary>
     Private Sub Explorer_DeviceAddedEvent(sender As Object, e As DeviceChangedEventArgs)
         ' Activate the scanner.
         If e.Device.Type = "Scanner" Then
+            DeactivateScanner()
             ActivateScanner(e.Device)
         End If
     End Sub
