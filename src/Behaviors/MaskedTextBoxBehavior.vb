@@ -42,7 +42,8 @@ Namespace Behaviors
         ''' Used to pull out the text unfiltered by the Edit Mask
         ''' </summary>
         Public Shared ReadOnly RawTextProperty As DependencyProperty =
-            DependencyProperty.Register("RawText", GetType(String), GetType(MaskedTextBoxBehavior), Nothing)
+            DependencyProperty.Register("RawText", GetType(String), GetType(MaskedTextBoxBehavior),
+            New PropertyMetadata(Nothing, AddressOf OnRawTextChanged))
 
         ''' <summary>
         ''' Describes the rule employed when padding out the text to match
@@ -80,10 +81,10 @@ Namespace Behaviors
         ''' </summary>
         Public Property RawText As String
             Get
-                Return StripLiterals(AssociatedObject.Text)
+                Return DirectCast(GetValue(RawTextProperty), String)
             End Get
             Set(ByVal value As String)
-                AssociatedObject.Text = ExpandLiterals(value)
+                SetValue(RawTextProperty, value)
             End Set
         End Property
 
@@ -182,6 +183,14 @@ Namespace Behaviors
             DirectCast(d, MaskedTextBoxBehavior).OnEditMaskChanged(e)
         End Sub
 
+        Private Shared Sub OnRawTextChanged(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
+            Dim b As MaskedTextBoxBehavior = DirectCast(d, MaskedTextBoxBehavior)
+            Dim value As String = If(DirectCast(e.NewValue, String), "")
+            If b.AssociatedObject Is Nothing OrElse b._maskarray Is Nothing Then Return
+            If b.StripLiterals(b.AssociatedObject.Text) = value Then Return
+            b.AssociatedObject.Text = b.ExpandLiterals(value)
+        End Sub
+
         ''' <summary>
         ''' One entry per text position. A bracket group is a single entry several characters long.
         ''' </summary>
@@ -195,6 +204,8 @@ Namespace Behaviors
         Private Sub OnEditMaskChanged(ByVal e As DependencyPropertyChangedEventArgs)
             ' Parse before padding, since padding reads _maskarray.
             ParseMask(EditMask)
+            ' A RawText given before the mask or the TextBox is shown now, not overwritten by padding.
+            If RawText IsNot Nothing Then OnRawTextChanged(Me, New DependencyPropertyChangedEventArgs(RawTextProperty, Nothing, RawText))
             PadTextToEditMask()
         End Sub
 #End Region
@@ -209,9 +220,12 @@ Namespace Behaviors
             AddHandler AssociatedObject.TextChanged, AddressOf MaskedTextBoxBehavior_TextChanged
             AddHandler AssociatedObject.KeyDown, AddressOf MaskedTextBoxBehavior_KeyDown
             AddHandler AssociatedObject.SelectionChanged, AddressOf MaskedTextBoxBehavior_SelectionChanged
+            AddHandler AssociatedObject.Loaded, AddressOf MaskedTextBoxBehavior_Loaded
+            AddHandler AssociatedObject.Unloaded, AddressOf MaskedTextBoxBehavior_Unloaded
             ' Assigning through the indexer means a second behavior on the same TextBox replaces
             ' the entry instead of throwing.
             Instances(AssociatedObject) = Me
+            If RawText IsNot Nothing Then OnRawTextChanged(Me, New DependencyPropertyChangedEventArgs(RawTextProperty, Nothing, RawText))
             ' The mask can be set before a TextBox is attached, and PadTextToEditMask returns
             ' early in that case, so padding is repeated here.
             PadTextToEditMask()
@@ -222,11 +236,22 @@ Namespace Behaviors
             RemoveHandler AssociatedObject.TextChanged, AddressOf MaskedTextBoxBehavior_TextChanged
             RemoveHandler AssociatedObject.KeyDown, AddressOf MaskedTextBoxBehavior_KeyDown
             RemoveHandler AssociatedObject.SelectionChanged, AddressOf MaskedTextBoxBehavior_SelectionChanged
+            RemoveHandler AssociatedObject.Loaded, AddressOf MaskedTextBoxBehavior_Loaded
+            RemoveHandler AssociatedObject.Unloaded, AddressOf MaskedTextBoxBehavior_Unloaded
             'less important than how easy it is to add the instance to the dictionary, but it seems prudent
             Instances.Remove(AssociatedObject)
         End Sub
 
+        Private Sub MaskedTextBoxBehavior_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+            Instances(AssociatedObject) = Me
+        End Sub
+
+        Private Sub MaskedTextBoxBehavior_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+            Instances.Remove(AssociatedObject)
+        End Sub
+
         Private Sub MaskedTextBoxBehavior_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
+            If _maskarray IsNot Nothing Then SetCurrentValue(RawTextProperty, StripLiterals(AssociatedObject.Text))
             ' Edits made by this behavior raise TextChanged again; the flag keeps those from being
             ' treated as user input.
             If _ProcessingKeystrokes Then Return
@@ -247,8 +272,8 @@ Namespace Behaviors
         ''' Only ever pads. Text longer than the mask is left as it is.
         ''' </summary>
         Private Sub PadTextToEditMask()
-            ' Returns while not attached, since the mask may change first.
-            If AssociatedObject Is Nothing Then Return
+            ' Returns while not attached or before a mask is parsed, since either may come first.
+            If AssociatedObject Is Nothing OrElse _maskarray Is Nothing Then Return
             If AssociatedObject.Text.Length < _maskarray.Count Then
                 Dim text As String = AssociatedObject.Text
                 For i As Integer = AssociatedObject.Text.Length To _maskarray.Count - 1
@@ -538,12 +563,13 @@ Namespace Behaviors
                     Dim newtext As String = ""
                     ' Positions from prevpos up to oldendpos are filled with mask defaults; the
                     ' remaining ones up to the literal are read back from the current text.
-                    Dim oldendpos As Integer = (nextliteralpos - startpos) + prevpos
+                    Dim fieldstart As Integer = If(isPositionALiteral(prevpos), prevpos + 1, prevpos)
+                    Dim oldendpos As Integer = nextliteralpos - (startpos - fieldstart)
                     For i As Integer = prevpos To nextliteralpos - 1
                         If i < oldendpos Then
                             newtext += MaskCharacterDefault(_maskarray(i))
                         Else
-                            Dim chartotest As Char = (AssociatedObject.Text.Chars(prevpos + (oldendpos - i)))
+                            Dim chartotest As Char = (AssociatedObject.Text.Chars(fieldstart + (i - oldendpos)))
                             If Not isCharGoodAtPosition(chartotest, i) Then
                                 Exit Sub
                             End If
@@ -552,7 +578,7 @@ Namespace Behaviors
                     Next
                     ' Text is only rewritten after every carried character has passed, so a
                     ' rejected one leaves the text untouched.
-                    AssociatedObject.Text = AssociatedObject.Text.Substring(0, oldendpos - 1) + newtext + _
+                    AssociatedObject.Text = AssociatedObject.Text.Substring(0, prevpos) + newtext + _
                       AssociatedObject.Text.Substring(nextliteralpos)
                     CaretIndex = prevpos + newtext.Length + 1
                 End If
@@ -566,7 +592,7 @@ Namespace Behaviors
         ''' </summary>
         Private Sub ReplaceCharacter(ByVal chr As Char)
             Dim ending As String = ""
-            If CaretIndex < (AssociatedObject.Text.Length + 1) Then ending = AssociatedObject.Text.Substring(CaretIndex + 1)
+            If CaretIndex < AssociatedObject.Text.Length Then ending = AssociatedObject.Text.Substring(CaretIndex + 1)
             Dim x As Integer = CaretIndex
             AssociatedObject.Text = AssociatedObject.Text.Substring(0, CaretIndex) _
              + chr.ToString + ending
@@ -862,6 +888,7 @@ Namespace Behaviors
             'map the position to the matching location in the mask array
             'return blank if you can't do this
             If pos < 0 Then Return ""
+            If _maskarray Is Nothing Then Return ""
             If _maskarray.Count <= pos Then Return ""
             Return _maskarray(pos)
         End Function
