@@ -14,6 +14,9 @@ Imports System.Windows.Media
 Public Class BindableScrollViewer
     Inherits System.Windows.Controls.ScrollViewer
 
+    ' Set by the first ScrollChanged, once the viewer has a measured extent to clamp against.
+    Private hasScrolled As Boolean
+
 #Region " Scrollable Height "
 
 #Region " BindableScrollableHeight "
@@ -205,12 +208,13 @@ Public Class BindableScrollViewer
     ''' </summary>
     Private Sub BindableScrollViewer_ScrollChanged(ByVal sender As Object, ByVal e As ScrollChangedEventArgs) Handles Me.ScrollChanged
 
-        ' The "Scrollable" properties receive the full content extent, not extent minus viewport.
+        hasScrolled = True
+        ' The "Scrollable" properties receive the extent minus the viewport, as ScrollViewer's own do.
         ' The extents must be set before the offsets, because offset coercion clamps against them.
         ' For example, content grows from 500 to 900 and the offset moves to 700. Set first, the
         ' offset would be clamped to the old 500.
-        BindableScrollableHeight = e.ExtentHeight
-        BindableScrollableWidth = e.ExtentWidth
+        BindableScrollableHeight = Math.Max(0.0, e.ExtentHeight - e.ViewportHeight)
+        BindableScrollableWidth = Math.Max(0.0, e.ExtentWidth - e.ViewportWidth)
         ' The changed callback then finds HorizontalOffset already equal to the new value and
         ' returns without scrolling again.
         BindableHorizontalOffset = e.HorizontalOffset
@@ -257,9 +261,12 @@ Public Class BindableScrollViewer
         End If
 
         Dim offset As Double = CType(value, Double)
-        ' Clamps to the range 0 to extent. With an extent of 800, -20 becomes 0 and 1000 becomes
-        ' 800. Until the first ScrollChanged, the extent is the default copied from ScrollViewer
-        ' (0), so every bound offset coerces to 0.
+        ' Clamps to the range 0 to the scrollable width. With a scrollable width of 800, -20 becomes
+        ' 0 and 1000 becomes 800. Until the first ScrollChanged, only the lower bound applies and
+        ' the viewer clamps the rest once it has laid out.
+        If (Not hasScrolled) Then
+            Return Math.Max(0.0, offset)
+        End If
         Return Math.Max(0.0, Math.Min(offset, Me.BindableScrollableWidth))
 
     End Function
@@ -302,8 +309,11 @@ Public Class BindableScrollViewer
         End If
 
         Dim offset As Double = CType(value, Double)
-        ' Clamps to the range 0 to the extent height. For example, with a height of 1200, 1500
-        ' becomes 1200.
+        ' Clamps to the range 0 to the scrollable height. For example, with a height of 1200, 1500
+        ' becomes 1200. Until the first ScrollChanged, only the lower bound applies.
+        If (Not hasScrolled) Then
+            Return Math.Max(0.0, offset)
+        End If
         Return Math.Max(0.0, Math.Min(offset, Me.BindableScrollableHeight))
 
     End Function
