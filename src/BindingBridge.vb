@@ -1,4 +1,5 @@
 Imports System.Windows
+Imports System.Collections.Specialized
 
 Public Class BindingBridge
     ''' <summary>
@@ -47,5 +48,17 @@ Public Class BindingBridge
         For Each command As BindingBridgeItem In commands
             command.Source = fe
         Next
+
+        Dim notify As INotifyCollectionChanged = TryCast(commands, INotifyCollectionChanged)
+        If notify IsNot Nothing Then
+            AddHandler notify.CollectionChanged, Sub(sender As Object, args As NotifyCollectionChangedEventArgs)
+                                                     If args.NewItems Is Nothing Then
+                                                         Return
+                                                     End If
+                                                     For Each added As BindingBridgeItem In args.NewItems
+                                                         added.Source = fe
+                                                     Next
+                                                 End Sub
+        End If
     End Sub
 End Class
