@@ -19,7 +19,7 @@ Public Class BindingErrorTextAndCSVWriter
     Private Shared m_IsActive As Boolean = False
 
     Sub New
-        EventAggregatorservice.EventService.GetEvent(Of BindingErrorEvent)().Subscribe(AddressOf OnBindingErrorEvent)
+        IsActive = True
     End Sub
 
     ''' <summary>
