@@ -63,12 +63,14 @@ Public Class BindingErrorTraceListener
     End Sub
 
     Public Overrides Sub WriteLine(ByVal message As String)
+        _Message.Append(message)
+        Dim FullMessage = _Message.ToString
+        _Message.Length = 0
         ' This work is deferred to the current thread's dispatcher, so the window is created and
         ' events are published after the trace call returns.
         Dispatcher.CurrentDispatcher.BeginInvoke(
             New ParameterlessAction(
             Sub()
-                _Message.Append(message)
                 Dim ViewModel As String
                 ' Any failure reading the current page falls back to an empty name, so the error
                 ' is still reported.
@@ -84,9 +86,8 @@ Public Class BindingErrorTraceListener
 
                 ' With no current page, the text begins "CurrentPage.View=;" followed by the
                 ' buffered message.
-                Dim DebugInfo = "CurrentPage.View=" & ViewModel & ";" & _Message.ToString
+                Dim DebugInfo = "CurrentPage.View=" & ViewModel & ";" & FullMessage
 
-                _Message.Length = 0
                 ' m_Window is never cleared, so only the first error creates and shows the window.
                 If m_Window Is Nothing Then
                     m_Window = New FloatingWindow
