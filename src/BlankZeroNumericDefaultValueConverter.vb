@@ -11,7 +11,7 @@ Public Class BlankZeroNumericDefaultValueConverter
              Object Implements IValueConverter.Convert
 
         Dim strValue As String
-        strValue = value.ToString()
+        strValue = If(value Is Nothing, "", value.ToString())
         If strValue = "0" Then
             strValue = ""
         End If
