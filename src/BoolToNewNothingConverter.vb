@@ -18,7 +18,7 @@ Public Class BoolToNewNothingConverter
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return String.Compare(CStr(parameter), "New") = 0
+        Return String.Compare(CStr(value), "New") = 0
     End Function
 
 End Class
