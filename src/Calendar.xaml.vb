@@ -108,8 +108,8 @@ Partial Public Class DatePickerBase
 
             End Select
 
-            ' A blackout day leaves the selection as it was.
-            If IsBlackoutDay(blackoutDates, _internalDateEnteredFromKeyboard) Then
+            ' A blackout day or text that gave no date leaves the selection as it was.
+            If _internalDateEnteredFromKeyboard = DateTime.MinValue OrElse IsBlackoutDay(blackoutDates, _internalDateEnteredFromKeyboard) Then
                 Return
             End If
 
@@ -120,8 +120,7 @@ Partial Public Class DatePickerBase
 
             If Not String.IsNullOrEmpty(TextBox.Text) Then
                 ' Parsed with the current culture's date rules.
-                DateTime.TryParse(TextBox.Text, i)
-                If IsBlackoutDay(blackoutDates, i) Then
+                If Not DateTime.TryParse(TextBox.Text, i) OrElse IsBlackoutDay(blackoutDates, i) Then
                     Return
                 End If
                 If i = datePicker.DisplayDate Then
@@ -137,24 +136,28 @@ Partial Public Class DatePickerBase
     End Sub
 
     ''' <summary>
-    ''' List.Contains matches exact DateTime values, so a time part on either side prevents a match.
+    ''' The list holds each range as a Start, End pair; a date matches when it falls inside any pair.
     ''' </summary>
     Private Function IsBlackoutDay(BlackourDays As List(Of DateTime), DateToCheck As DateTime) As Boolean
         If BlackourDays.Count < 1 Then
             Return False
         Else
-            Return BlackourDays.Contains(DateToCheck)
+            For k As Integer = 0 To BlackourDays.Count - 2 Step 2
+                If DateToCheck >= BlackourDays(k) AndAlso DateToCheck <= BlackourDays(k + 1) Then Return True
+            Next
+            Return False
         End If
     End Function
 
     ''' <summary>
-    ''' Only the Start of each range is collected, so IsBlackoutDay matches range start dates only.
+    ''' The Start and End of each range are collected as a pair for IsBlackoutDay.
     ''' </summary>
     Private Function GetBlackoutDates(BlackoutDays As Controls.CalendarBlackoutDatesCollection) As List(Of DateTime)
         Dim blackoutDates As New List(Of DateTime)
 
         For Each range As CalendarDateRange In BlackoutDays
             blackoutDates.Add(range.Start)
+            blackoutDates.Add(range.End)
         Next
 
 
