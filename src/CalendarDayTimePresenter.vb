@@ -93,7 +93,9 @@ Public Class CalendarDayTimePresenter : Inherits System.Windows.Controls.Control
         ' Changes before load are skipped; the Loaded handler calls Refresh and picks them up.
         If Not Me.IsLoaded Then Return
         UpdateTimeSlots()
-        Me.SlotData.OrderBy(Function(x) x.StartTime)
+        Dim Sorted As List(Of TimeSlotData) = Me.SlotData.OrderBy(Function(x) x.StartTime).ToList()
+        Me.SlotData.Clear()
+        Sorted.ForEach(Sub(x) Me.SlotData.Add(x))
     End Sub
 
     Private Sub UpdateTimeSlots()
