@@ -14,7 +14,7 @@ Public MustInherit Class CalendarFilterControl : Inherits MultiExpandPanelItem
     ''' </summary>
     Public Shared ReadOnly FilterConditionProperty As DependencyProperty = DependencyProperty.Register("FilterCondition",
                                                                                                         GetType(CalendarFilterCondition(Of Object)),
-                                                                                                        GetType(CalendarFilterCheckListControl),
+                                                                                                        GetType(CalendarFilterControl),
                                                                                                         New UIPropertyMetadata(Nothing))
 
     Public Property FilterCondition() As CalendarFilterCondition(Of Object)
