@@ -233,7 +233,12 @@ Public Class CalendarSelectedTimeSlotGripper
         Dim OldValue As Double = e.OldValue
         Dim NewValue As Double = e.NewValue
         ' This scales the slot with the day's height. Going from 1440 to 720 gives a ratio of 0.5,
-        ' so a slot at 600–660 moves to 300–330. An OldValue of 0 makes the ratio infinite or NaN.
+        ' so a slot at 600–660 moves to 300–330. An OldValue of 0 gives no scale, so the slot is
+        ' rebuilt from the Current* properties instead.
+        If OldValue <= 0 Then
+            ResetLayout()
+            Exit Sub
+        End If
         Dim Ratio As Double = NewValue / OldValue
         ' This uses the laid-out Top and ActualHeight, not the Current* properties, and sends the
         ' result through the DesiredLocation clamp.
@@ -248,10 +253,9 @@ Public Class CalendarSelectedTimeSlotGripper
         ' max(ParentHeight, MinHeight) - MinHeight. With ParentHeight 1440 and MinHeight 30, Top
         ' can reach 1410.
         NewValue.Top = Math.Min(Math.Max(NewValue.Top, 0), Math.Max(ParentHeight, MinHeight) - MinHeight)
-        ' Bottom is raised to at least Top + MinHeight and then capped at the same bound as Top,
-        ' so the cap wins. If Top sits at the bound, Bottom equals Top and CanvasLocation.Height
-        ' falls back to 1.
-        NewValue.Bottom = Math.Min(Math.Max(NewValue.Bottom, NewValue.Top + MinHeight), Math.Max(ParentHeight, MinHeight) - MinHeight)
+        ' Bottom is raised to at least Top + MinHeight and then capped at max(ParentHeight,
+        ' MinHeight), so the slot keeps at least MinHeight and can reach the day's end.
+        NewValue.Bottom = Math.Min(Math.Max(NewValue.Bottom, NewValue.Top + MinHeight), Math.Max(ParentHeight, MinHeight))
         SetValue(Canvas.TopProperty, NewValue.Top)
         Height = NewValue.Height
     End Sub
@@ -314,9 +318,9 @@ Public Class CalendarSelectedTimeSlotGripper
     End Sub
 
     Protected Sub OnGripperBottomDeltaChanged(Distance As Double)
-        ' This sets Height directly, so only the MinHeight floor applies. The ParentHeight clamp
-        ' in OnDesiredLocationChanged does not run for the bottom gripper.
-        Height = Math.Max(Height + Distance, MinHeight)
+        ' This sets Height directly, between the MinHeight floor and the space left below Top.
+        ' The clamp in OnDesiredLocationChanged does not run for the bottom gripper.
+        Height = Math.Min(Math.Max(Height + Distance, MinHeight), Math.Max(ParentHeight - Top, MinHeight))
     End Sub
 
     Protected Sub OnGripperDragDeltaChanged(Distance As Double)
