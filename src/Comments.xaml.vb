@@ -131,6 +131,9 @@ Public Class Comments
             Return m_PopupParent
         End Get
         Set(ByVal value As PopupContainer)
+            If m_PopupParent IsNot Nothing Then
+                RemoveHandler m_PopupParent.IsVisibleChanged, AddressOf OnPopupParentIsVisibleChanged
+            End If
             m_PopupParent = value
 
             ' Removing before adding keeps a single handler when the same container is assigned
@@ -238,19 +241,18 @@ Public Class Comments
                 m_MaxRestoreButton.SetValue(AdvancedToolTip.TextProperty, m_RestoreButtonTooltip)
             Else
                 m_MaxRestoreButton.Style = Me.FindResource("MaximizeButton")
-                ' Without a captured size, restore only swaps the style and tooltip. The shapes,
-                ' transform, drag behavior and height limit stay as they are in maximized mode.
+                ' Without a captured size, the width and height stay unset.
                 If m_Width.HasValue Then
                     Me.Width = m_Width
                     Me.Height = m_Height
-                    m_StickyNoteNormal.Visibility = Windows.Visibility.Visible
-                    m_StickyNoteMaximized.Visibility = Windows.Visibility.Collapsed
-                    m_MainGrid.RenderTransform = m_MainGridRenderTransform
-                    m_BehaviorCollection.Add(m_MouseDragElememtBehavior)
+                End If
+                m_StickyNoteNormal.Visibility = Windows.Visibility.Visible
+                m_StickyNoteMaximized.Visibility = Windows.Visibility.Collapsed
+                m_MainGrid.RenderTransform = m_MainGridRenderTransform
+                m_BehaviorCollection.Add(m_MouseDragElememtBehavior)
 
-                    If richTextBox IsNot Nothing Then
-                        SetRichTextBoxMaxHeight(richTextBox, m_RichTextBoxMaxHeightOffsetInNormalMode, 100)
-                    End If
+                If richTextBox IsNot Nothing Then
+                    SetRichTextBoxMaxHeight(richTextBox, m_RichTextBoxMaxHeightOffsetInNormalMode, 100)
                 End If
                 m_MaxRestoreButton.SetValue(AdvancedToolTip.TextProperty, m_MaxButtonTooltip)
             End If
