@@ -161,7 +161,14 @@ Public Class CommentsLaunchButton
         ' click builds one whose DataContext is the new view model.
         If Not (m_ThreadedCommentsControl Is Nothing) Then
             m_ThreadedCommentsControl.Visibility = Windows.Visibility.Collapsed
+            RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
+        End If
+
+        If Not e.OldValue Is Nothing Then
+            Dim oldViewModel As Tormevo.Clinic.ViewModel.ThreadedComments = DirectCast(e.OldValue, Tormevo.Clinic.ViewModel.ThreadedComments)
+            RemoveHandler oldViewModel.CommentAdded, AddressOf OnThreadedCommentsChanged
+            RemoveHandler oldViewModel.CommentDeleted, AddressOf OnThreadedCommentsChanged
         End If
 
         If Not e.NewValue Is Nothing Then
@@ -318,12 +325,22 @@ Public Class CommentsLaunchButton
     Private Sub LaunchButtonButton_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
         If Not m_CommentControl Is Nothing Then
             m_CommentControl.Visibility = Windows.Visibility.Collapsed
+            RemoveFromTopLevelViewGrid(m_CommentControl)
             m_CommentControl = Nothing
         End If
 
         If Not m_ThreadedCommentsControl Is Nothing Then
             m_ThreadedCommentsControl.Visibility = Windows.Visibility.Collapsed
+            RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
+        End If
+    End Sub
+
+    Private Sub RemoveFromTopLevelViewGrid(ByVal element As FrameworkElement)
+        BindingOperations.ClearAllBindings(element)
+        Dim parentPanel As Panel = TryCast(element.Parent, Panel)
+        If Not parentPanel Is Nothing Then
+            parentPanel.Children.Remove(element)
         End If
     End Sub
 
