@@ -5,7 +5,7 @@ Public Class ConvertValidationMessageToMessageType
     Implements IValueConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
-		Dim valueAsString = CStr(value)
+		Dim valueAsString = If(CStr(value), String.Empty)
 		' Markers are checked in this order, so a message holding several reports Erratum before
 		' Warning before Informational; text with none gives "None".
 		If valueAsString.Contains("MessageType:Erratum") Then
