@@ -81,6 +81,7 @@ Public Class DashboardWrapPanel
 
             ' The top comes from the column's running height, so each tile sits directly under the
             ' previous tile in its column.
+            If ColumnIndex > ColumnHeight.GetUpperBound(0) Then ReDim Preserve ColumnHeight(ColumnIndex)
             child.Arrange(New Rect(X, ColumnHeight(ColumnIndex), child.DesiredSize.Width, child.DesiredSize.Height))
 
             ColumnHeight(ColumnIndex) += child.DesiredSize.Height
