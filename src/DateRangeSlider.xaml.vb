@@ -19,6 +19,8 @@ Public Class DateRangeSlider
     Public Sub New()
         InitializeComponent()
 
+        Value = New TimeDuration(DateTime.Now, New TimeSpan(1, 0, 0))
+
         AddHandler Me.Loaded, AddressOf Slider_Loaded
 
         AddHandler Part_Grip.MouseLeftButtonDown, AddressOf Grip_MouseLeftButtonDown
@@ -142,6 +144,8 @@ Public Class DateRangeSlider
     Public Sub OnMaximumChanged(e As DependencyPropertyChangedEventArgs)
         If IsUpperValueLockedToMax Then
             Value.EndTime = CDate(e.NewValue)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Value"))
+            ReCalculateGripPosition()
         End If
     End Sub
 
@@ -387,7 +391,7 @@ Public Class DateRangeSlider
             If (Orientation = Windows.Controls.Orientation.Horizontal) Then
                 ' Dragging right has no effect once the end already sits at Maximum, and
                 ' dragging left none once the start sits at Minimum.
-                If (diffX > 0) AndAlso (Value.EndTime < Maximum) Then
+                If (diffX > 0) AndAlso (Value.EndTime < Maximum) AndAlso Not IsLowerValueLockedToMin Then
                     Dim newEndTime As Double
                     ' Converts a pixel delta into ticks over the usable track (width minus two
                     ' thumbs). For a 24 h range, a 500 px control and a 10 px thumb, the track
@@ -401,7 +405,7 @@ Public Class DateRangeSlider
                     ' The start is derived from the clamped end, so when the end stops at
                     ' Maximum the band keeps its length.
                     Value.StartTime = Value.EndTime - timeDuration
-                ElseIf (diffX < 0) AndAlso (Value.StartTime > Minimum) Then
+                ElseIf (diffX < 0) AndAlso (Value.StartTime > Minimum) AndAlso Not IsUpperValueLockedToMax Then
                     Dim newStartTime As Double
                     newStartTime = Value.StartTime.Ticks + (timeSpanTicks * (diffX / (Me.ActualWidth - (m_thumbWidth * 2))))
                     If newStartTime < Minimum.Ticks Then
@@ -416,7 +420,7 @@ Public Class DateRangeSlider
                 ' move measures its delta from here.
                 _prevPositionX = e.GetPosition(Nothing).X
             Else
-                If (diffY > 0) AndAlso (Value.EndTime < Maximum) Then
+                If (diffY > 0) AndAlso (Value.EndTime < Maximum) AndAlso Not IsLowerValueLockedToMin Then
                     Dim newEndTime As Double = Value.EndTime.Ticks + (timeSpanTicks * (diffY / (Me.ActualHeight - (m_thumbWidth * 2))))
                     If newEndTime > Maximum.Ticks Then
                         Value.EndTime = Maximum
@@ -424,7 +428,7 @@ Public Class DateRangeSlider
                         Value.EndTime = New DateTime(CLng(newEndTime))
                     End If
                     Value.StartTime = Value.EndTime - timeDuration
-                ElseIf (diffY < 0) AndAlso (Value.StartTime > Minimum) Then
+                ElseIf (diffY < 0) AndAlso (Value.StartTime > Minimum) AndAlso Not IsUpperValueLockedToMax Then
                     Dim newStartTime As Double = Value.StartTime.Ticks + (timeSpanTicks * (diffY / (Me.ActualHeight - (m_thumbWidth * 2))))
                     If newStartTime < Minimum.Ticks Then
                         Value.StartTime = Minimum
