@@ -101,7 +101,7 @@ Public Class DayControl
   Public ReadOnly Property LogicalDivisionsCount As Integer
     Get
       Dim minutescount As Double = 24 * 60
-      Dim divisions = LogicalInterval.TotalMinutes / minutescount
+      Dim divisions = minutescount / LogicalInterval.TotalMinutes
       Return System.Math.Floor(divisions)
     End Get
   End Property
@@ -383,8 +383,8 @@ Public Class DayControl
     End If
 
     HasData = True
-    ' The list is emptied only after the control has loaded.
-    If IsLoaded Then Clear()
+    ' The list is emptied before the rows are rebuilt.
+    Clear()
     RefreshAppointmentDataList()
     ' Scrolls to DefaultDisplayTime as a fraction of the day. For example, 08:00 is 480 / 1440 =
     ' 1/3, so a ScrollableHeight of 1200 gives an offset of 400.
