@@ -114,7 +114,7 @@ Public NotInheritable Class DecimalTextBoxBehavior
             ' Decimal and OemPeriod pass the first test only so that they can be checked here
             ' against an existing point.
             If e.Key = Key.Decimal OrElse e.Key = Key.OemPeriod Then
-                e.Handled = HandleDecimal(sender)
+                e.Handled = (e.Key = Key.OemPeriod AndAlso isShiftPresed) OrElse HandleDecimal(sender)
             End If
         Else
             ' Prevent default behavior.
