@@ -1,4 +1,5 @@
 Imports System.Windows.Controls.Primitives
+Imports System.Runtime.ExceptionServices
 Imports System.Windows
 
 Public Class DialogHost
@@ -126,6 +127,7 @@ Public Class DialogHost
     Catch ex As Exception
     End Try
     AddHandler win.Loaded, AddressOf DialogWindowLoaded
+    Dim showError As Exception = Nothing
     Try
       Dim result = win.ShowDialog()
       ' Only an explicit True counts. Closing the window without setting DialogResult gives
@@ -136,6 +138,9 @@ Public Class DialogHost
         IsDialogResultValid = False
       End If
     Catch ex As Exception
+      IsDialogResultValid = False
+      IsDialogBeingOpened = False
+      showError = ex
     End Try
 
     Try
@@ -146,6 +151,10 @@ Public Class DialogHost
     ' Detaches the content so the same element can be placed in the next window, because an
     ' element has only one logical parent.
     win.Content = Nothing
+
+    If (showError IsNot Nothing) Then
+      ExceptionDispatchInfo.Capture(showError).Throw()
+    End If
 
   End Sub
 
