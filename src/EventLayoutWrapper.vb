@@ -57,7 +57,7 @@ Public Class EventLayoutWrapper
         End Get
         Set(ByVal value As Integer)
             m_ColumnCount = value
-            RaisePropertyChanged("ColumnCount")
+            RaisePropertyChanged("ColumnCount", "Width", "ColumnPosition")
         End Set
     End Property
 
@@ -76,6 +76,8 @@ Public Class EventLayoutWrapper
             Return m_EventData
         End Get
         Set(ByVal value As ICalendarEvent)
+            Dim OldNotifier As INotifyPropertyChanged = TryCast(m_EventData, INotifyPropertyChanged)
+            If OldNotifier IsNot Nothing Then RemoveHandler OldNotifier.PropertyChanged, AddressOf OnEventDataPropertyChanged
             m_EventData = value
             ' value must be non-null and implement INotifyPropertyChanged, otherwise the cast
             ' or AddHandler throws.
