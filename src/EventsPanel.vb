@@ -119,6 +119,7 @@ Public Class EventsPanel : Inherits DayGridBase
             If empty Is Nothing Then
                 Dim CreateRetVal = New ThreadSafeObservableCollection(Of ICalendarEvent)
                 SetValue(EventsSelectedProperty, CreateRetVal)
+                RemoveHandler CreateRetVal.CollectionChanged, AddressOf OnEventsSelectedCollectionChanged
                 AddHandler CreateRetVal.CollectionChanged, AddressOf OnEventsSelectedCollectionChanged
                 Return CreateRetVal
             Else
@@ -308,8 +309,8 @@ Public Class EventsPanel : Inherits DayGridBase
                 Next item
 
             ' This covers Add, Remove and Replace. A Replace carries both lists. New items are
-            ' marked first and old ones cleared after, so an event that is in both ends up
-            ' deselected.
+            ' marked first and old ones cleared after, unless the event is still in
+            ' EventsSelected.
             Case Else
                 If e.NewItems IsNot Nothing Then
                     ' OfType drops any entry that is not an ICalendarEvent, so the Count check
@@ -331,7 +332,7 @@ Public Class EventsPanel : Inherits DayGridBase
                         For Each itm In CollectionItems
                             Dim TargetItems = EventItemCollection.Where(Function(EventItem) EventItem.EventData.Equals(itm))
                             For Each ItemsToSetNotSelected In TargetItems
-                                ItemsToSetNotSelected.IsSelected = False
+                                ItemsToSetNotSelected.IsSelected = Me.EventsSelected.Contains(itm)
                             Next
                         Next
                     End If
@@ -443,7 +444,7 @@ Public Class EventsPanel : Inherits DayGridBase
     End Sub
 
     Public Overloads Function GetIndexByTime(Value As DateTime) As Integer
-        GetIndexByTime = CInt(Math.Floor((Me.LogicalInterval.TotalMinutes / Value.TimeOfDay.TotalMinutes)))
+        GetIndexByTime = CInt(Math.Floor((Value.TimeOfDay.TotalMinutes / Me.LogicalInterval.TotalMinutes)))
     End Function
 
 End Class
