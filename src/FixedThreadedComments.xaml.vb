@@ -117,7 +117,7 @@ Public Class FixedThreadedComments
 
         ' A blank item is added only when no item is already in edit mode. This keeps at most one
         ' edit open, which the delete logic depends on.
-        If Not IsReadOnly AndAlso Not m_ThreadedCommentVM.CommentItems Is Nothing AndAlso Not m_ThreadedCommentVM.CommentItems.Any(Function(c) c.IsInEditMode) Then
+        If Not IsReadOnly AndAlso Not CBool(Me.GetValue(SecurityBehaviors.GroupReadOnlyProperty)) AndAlso Not m_ThreadedCommentVM.CommentItems Is Nothing AndAlso Not m_ThreadedCommentVM.CommentItems.Any(Function(c) c.IsInEditMode) Then
             m_ThreadedCommentVM.AddCommand.Execute(Nothing)
         End If
 
