@@ -61,6 +61,25 @@ Public NotInheritable Class GenericWatermarkBehavior
             Dim dpd As DependencyPropertyDescriptor = DependencyPropertyDescriptor.FromProperty(ItemsControl.ItemsSourceProperty, itemsControl.GetType())
             ' A non-null ItemsSource hides the hint even when that source has no items.
             dpd.AddValueChanged(itemsControl, AddressOf ItemsSourceChanged)
+            AddHandler itemsControl.Unloaded, AddressOf ItemsControl_Unloaded
+            AddHandler itemsControl.Loaded, AddressOf ItemsControl_Loaded
+        End If
+    End Sub
+
+    Private Shared Sub ItemsControl_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim ic As ItemsControl = DirectCast(sender, ItemsControl)
+        If itemsControls.Remove(ic.ItemContainerGenerator) Then
+            RemoveHandler ic.ItemContainerGenerator.ItemsChanged, AddressOf ItemsChanged
+            DependencyPropertyDescriptor.FromProperty(ItemsControl.ItemsSourceProperty, ic.GetType()).RemoveValueChanged(ic, AddressOf ItemsSourceChanged)
+        End If
+    End Sub
+
+    Private Shared Sub ItemsControl_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim ic As ItemsControl = DirectCast(sender, ItemsControl)
+        If Not itemsControls.ContainsKey(ic.ItemContainerGenerator) Then
+            AddHandler ic.ItemContainerGenerator.ItemsChanged, AddressOf ItemsChanged
+            itemsControls.Add(ic.ItemContainerGenerator, ic)
+            DependencyPropertyDescriptor.FromProperty(ItemsControl.ItemsSourceProperty, ic.GetType()).AddValueChanged(ic, AddressOf ItemsSourceChanged)
         End If
     End Sub
 
@@ -77,7 +96,7 @@ Public NotInheritable Class GenericWatermarkBehavior
         Dim itemsControl As ItemsControl = Nothing
         If itemsControls.TryGetValue(sender, itemsControl) Then
             ' ItemCount counts the items in this one change, not the items left in the list.
-            If e.ItemCount > 0 Then
+            If itemsControl.Items.Count > 0 Then
                 RemoveWatermark(itemsControl)
             Else
                 ShowWatermark(itemsControl)
@@ -124,7 +143,8 @@ Public NotInheritable Class GenericWatermarkBehavior
         Dim layer As AdornerLayer = AdornerLayer.GetAdornerLayer(control)
         ' layer could be null if control is no longer in the visual tree 
         If layer IsNot Nothing Then
-            ' Every call adds a new adorner; RemoveWatermark clears all of them together.
+            ' Any earlier hint adorner is cleared first, so only one is shown at a time.
+            RemoveWatermark(control)
             layer.Add(New GenericAdorner(control, GetWatermark(control)))
         End If
     End Sub
