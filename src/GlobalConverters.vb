@@ -24,11 +24,9 @@ Public Class ScaleMultiConverter
         If parameter IsNot Nothing AndAlso CDbl(values(1)) = 0 Then
             Return CDbl(parameter)
         End If
-        ' CInt rounds the divisor to a whole number, half to even, so 100 / 2.6 becomes 100 / 3 =
-        ' 33.33. A divisor from -0.5 to 0.5 passes the zero check but rounds to 0, and the
-        ' division then yields Infinity or NaN instead of an exception. A zero divisor with no
-        ' parameter behaves the same way.
-        Return CDbl(values(0)) / CInt(values(1))
+        ' A zero divisor with no parameter makes the division yield Infinity or NaN instead of an
+        ' exception.
+        Return CDbl(values(0)) / CDbl(values(1))
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetTypes() As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object() Implements System.Windows.Data.IMultiValueConverter.ConvertBack
@@ -153,9 +151,8 @@ Public Class CurrencyTwoDecimalPointsConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         Try
-            ' CLng rounds to a whole number first, so the decimals always read ".00". For example,
-            ' 12.75 gives "$13.00".
-            Return CLng(value).ToString("$##,##0.00")
+            ' The cents are kept and shown with two decimals. For example, 12.75 gives "$12.75".
+            Return CDec(value).ToString("$##,##0.00")
         Catch ex As Exception
 
         End Try
@@ -164,7 +161,7 @@ Public Class CurrencyTwoDecimalPointsConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
         Try
-            Return CLng(value)
+            Return CDec(value)
         Catch ex As Exception
 
         End Try
@@ -212,7 +209,7 @@ Public Class DayNameConverter
         Dim paramValue As String = CStr(parameter)
 
         ' A null parameter, or a value that matches no shortest name, returns Nothing.
-        If paramValue IsNot Nothing Then
+        If paramValue IsNot Nothing AndAlso value IsNot Nothing Then
             ' The three name arrays share one index order with Sunday at 0, so the same index maps
             ' between forms. "AbbreviatedText" gives for example "Mon", "SmallText" gives the
             ' shortest name, and any other parameter gives the full name.
@@ -280,10 +277,10 @@ Public Class DollarInMillions : Implements IValueConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         Try
-            ' Divides by 100000, so 2,500,000 gives 25, and ConvertBack multiplies 25 back to
+            ' Divides by 1000000, so 2,500,000 gives 2.5, and ConvertBack multiplies 2.5 back to
             ' 2,500,000. Unconvertible values pass through unchanged.
-            Dim resultValue As Double = CDbl(value) / 100000
-            Return CDbl(value) / 100000
+            Dim resultValue As Double = CDbl(value) / 1000000
+            Return CDbl(value) / 1000000
         Catch ex As Exception
 
         End Try
@@ -292,7 +289,7 @@ Public Class DollarInMillions : Implements IValueConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
         Try
-            Return CDbl(value) * 100000
+            Return CDbl(value) * 1000000
         Catch ex As Exception
 
         End Try
