@@ -113,10 +113,10 @@ Public Class KeyEventArgsExtensions
         tmpmap(188) = New CharShiftChar(","c, "<"c)
         tmpmap(189) = New CharShiftChar("-"c, "_"c) '- _
         tmpmap(190) = New CharShiftChar("."c, ">"c)
-        tmpmap(191) = New CharShiftChar("/"c, """"c)
+        tmpmap(191) = New CharShiftChar("/"c, "?"c)
 
         tmpmap(192) = New CharShiftChar("`"c, "~"c)
-        tmpmap(197) = New CharShiftChar("="c, "+"c) 'equal sign +
+        tmpmap(187) = New CharShiftChar("="c, "+"c) 'equal sign +
         tmpmap(219) = New CharShiftChar("["c, "{"c)
         tmpmap(220) = New CharShiftChar("\"c, "|"c)
         tmpmap(221) = New CharShiftChar("]"c, "}"c)
