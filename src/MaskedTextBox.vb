@@ -113,7 +113,7 @@ Public Class MaskedTextBox
 
         Dim provider = textBox.MaskProvider
 
-        textBox.RefreshText(provider, 0)
+        If provider IsNot Nothing Then textBox.RefreshText(provider, 0)
     End Sub
 
     ''' <summary>
@@ -129,6 +129,10 @@ Public Class MaskedTextBox
         Else
             nextCaretPosition = SelectionStart
             Dim myMaskedProvider = MaskProvider
+            If myMaskedProvider Is Nothing Then
+                MyBase.OnPreviewTextInput(e)
+                Return
+            End If
 
             If nextCaretPosition < Me.Text.Length Then
 
@@ -164,6 +168,7 @@ Public Class MaskedTextBox
         MyBase.OnPreviewKeyDown(e)
 
         Dim myMaskProvider As MaskedTextProvider = MaskProvider
+        If Me.IsReadOnly OrElse myMaskProvider Is Nothing Then Return
         Dim position As Integer = Me.SelectionStart
         Dim length As Integer = Me.SelectionLength
         Dim lastPosition As Integer
