@@ -199,6 +199,11 @@ Public Class MasterCalendarControl
     End Sub
 
     Protected Overridable Sub OnSummaryDayDataChanged(e As DependencyPropertyChangedEventArgs)
+        Dim oldSummary = TryCast(e.OldValue, SummaryDaySummary)
+        If oldSummary IsNot Nothing Then
+            RemoveHandler oldSummary.CollectionChanged, New System.Collections.Specialized.NotifyCollectionChangedEventHandler(AddressOf OnSummaryDaySummaryCollectionChanged)
+            RemoveHandler oldSummary.ItemsChangedEvent, New ICalendarSummary.ItemsChangedEventEventHandler(AddressOf OnSummaryDaySummaryItemsChanged)
+        End If
         ' Refresh first, so NodeList is current when the selections are copied over below.
         SummaryDayData.RefreshNodeList()
         ' SummaryDayData must also be a ThreadSafeObservableCollection(Of ICalendarSummary);
