@@ -38,7 +38,7 @@ Public Class CompareAddedCalendarEvent
             ' Resource order is ignored: x = {A, B} and y = {B, A} give 2 found against y's count
             ' of 2, so they match.
             Dim rc As Integer = x.Resources.Where(Function(r) y.Resources.Contains(r)).Count
-            If rc <> y.Resources.Count Then
+            If rc <> y.Resources.Count OrElse rc <> x.Resources.Count Then
                 Return False
             End If
         End If
@@ -88,7 +88,7 @@ Public Class CalendarSelectedTimeSlotsPanel
     End Property
 
     ''' <summary>
-    ''' This default collection instance is shared by every panel that never sets its own.
+    ''' Each panel replaces this default with its own collection in New, so none shares it.
     ''' </summary>
     Public Shared ReadOnly SelectedTimeSlotsProperty As DependencyProperty = DependencyProperty.Register("SelectedTimeSlots", GetType(ThreadSafeObservableCollection(Of ICalendarEvent)),
                                                                                                          GetType(CalendarSelectedTimeSlotsPanel),
@@ -101,6 +101,10 @@ Public Class CalendarSelectedTimeSlotsPanel
             SetValue(SelectedTimeSlotsProperty, value)
         End Set
     End Property
+
+    Public Sub New()
+        SetCurrentValue(SelectedTimeSlotsProperty, New ThreadSafeObservableCollection(Of ICalendarEvent))
+    End Sub
 
     Public Shared ReadOnly EventSubTypeProperty As DependencyProperty = DependencyProperty.Register("EventSubType", GetType(CalendarEventSubType), GetType(CalendarSelectedTimeSlotsPanel), New PropertyMetadata(New CalendarEventSubType))
     Public Property EventSubType As CalendarEventSubType
@@ -148,6 +152,10 @@ Public Class CalendarSelectedTimeSlotsPanel
         DirectCast(d, CalendarSelectedTimeSlotsPanel).OnSelectedTimeSlotsChanged(e)
     End Sub
     Public Overridable Sub OnSelectedTimeSlotsChanged(e As DependencyPropertyChangedEventArgs)
+        Dim oldSlots As ThreadSafeObservableCollection(Of ICalendarEvent) = TryCast(e.OldValue, ThreadSafeObservableCollection(Of ICalendarEvent))
+        If oldSlots IsNot Nothing Then
+            RemoveHandler oldSlots.CollectionChanged, AddressOf OnSelectedTimeSlotsCollectionChanged
+        End If
         RefreshChildren()
         ' Removing before adding keeps the handler attached only once when the same collection is
         ' set again.

@@ -158,6 +158,24 @@ Public Class CalendarTests
         Assert.Equal(2, vm.Summary.OfType(Of CalendarDay).Sum(Function(d) d.Events.Count))
     End Sub
 
+    ''' <summary>
+    ''' The day view's selected slots find the slot to drop by this comparer: an event of the same
+    ''' times but fewer resources is another event, whichever of the two is compared first.
+    ''' </summary>
+    <Fact>
+    Public Sub ASelectedSlotMatchesOnlyAnEventWithTheSameResources()
+        Dim start = #5/6/2031 9:00:00 AM#
+        Dim booked As New CalendarEvent With {.ID = "7", .StartTime = start, .EndTime = start.AddMinutes(30),
+            .Resources = New List(Of CalendarResource) From {New CalendarResource With {.ID = 1}, New CalendarResource With {.ID = 2}, New CalendarResource With {.ID = 3}}}
+        Dim selected As New CalendarEvent With {.ID = "7", .StartTime = start, .EndTime = start.AddMinutes(30),
+            .Resources = New List(Of CalendarResource) From {New CalendarResource With {.ID = 2}, New CalendarResource With {.ID = 1}}}
+        Dim comparer As New Tormevo.Clinic.View.MasterCalendarEqualityCompare.CompareAddedCalendarEvent
+        Assert.False(comparer.Equals(booked, selected))
+        Assert.False(comparer.Equals(selected, booked))
+        selected.Resources.Add(New CalendarResource With {.ID = 3})
+        Assert.True(comparer.Equals(booked, selected))
+    End Sub
+
     <Fact>
     Public Sub TimeDurationNeverEndsBeforeItStarts()
         Dim span As New TimeDuration(#1/1/2031 9:00:00 AM#, TimeSpan.FromHours(1))
