@@ -48,7 +48,7 @@ Partial Public Class MenuHelper
 
 #Region " Menu Check Header Visibility"
     Public Shared ReadOnly CheckMenuHeaderVisibilityProperty As DependencyProperty = DependencyProperty.RegisterAttached("CheckMenuHeaderVisibility", _
-                                                     GetType(Boolean), GetType(MenuHelper), New UIPropertyMetadata(True, AddressOf OnCheckHeaderVisibility))
+                                                     GetType(Boolean), GetType(MenuHelper), New UIPropertyMetadata(False, AddressOf OnCheckHeaderVisibility))
 
     Public Shared Function GetCheckMenuHeaderVisibility(ByVal source As DependencyObject) As Boolean
         Return CType(source.GetValue(CheckMenuHeaderVisibilityProperty), Boolean)
@@ -99,8 +99,8 @@ Partial Public Class MenuHelper
     End Sub
 
     ''' <summary>
-    ''' Collapses each submenu header unless a direct non-separator child is Visible. It recurses
-    ''' only into headers that stay shown. Non-separator children must be MenuItems, or CType
+    ''' Collapses each submenu header unless a direct non-separator child is Visible. It settles
+    ''' nested headers first. Non-separator children must be MenuItems, or CType
     ''' throws.
     ''' </summary>
     Protected Shared Sub CheckSubMenuHasItems(ByVal menuItems As ItemCollection)
@@ -112,6 +112,7 @@ Partial Public Class MenuHelper
 
                     If subMenuItem.HasItems Then
                         Dim showSubMenuHeader As Boolean = False
+                        CheckSubMenuHasItems(subMenuItem.Items)
                         For Each item2 As Object In subMenuItem.Items
                             If Not TypeOf item2 Is Separator Then
                                 Dim item3 As MenuItem = CType(item2, MenuItem)
@@ -123,7 +124,6 @@ Partial Public Class MenuHelper
                         Next
                         If showSubMenuHeader Then
                             subMenuItem.Visibility = Visibility.Visible
-                            CheckSubMenuHasItems(subMenuItem.Items)
                         End If
                     End If
 
