@@ -14,7 +14,7 @@ Public Class MiniMonthControl
 
     Public Shared ReadOnly DaysSourceProperty As DependencyProperty = _
                     DependencyProperty.Register("DaysSource", GetType(ThreadSafeObservableCollection(Of ICalendarSummary)), GetType(MiniMonthControl), _
-                   New FrameworkPropertyMetadata(New ThreadSafeObservableCollection(Of ICalendarSummary), New PropertyChangedCallback(AddressOf OnDaySourceChanged)))
+                   New FrameworkPropertyMetadata(Nothing, New PropertyChangedCallback(AddressOf OnDaySourceChanged)))
     Public Property DaysSource() As ThreadSafeObservableCollection(Of ICalendarSummary)
         Get
             Return CType(GetValue(DaysSourceProperty), ThreadSafeObservableCollection(Of ICalendarSummary))
@@ -23,6 +23,11 @@ Public Class MiniMonthControl
             SetValue(DaysSourceProperty, value)
         End Set
     End Property
+
+    Public Sub New()
+        MyBase.New()
+        SetCurrentValue(DaysSourceProperty, New ThreadSafeObservableCollection(Of ICalendarSummary))
+    End Sub
 
     ''' <summary>
     ''' Read once, when the type is first used. Application.Current and the resource must already
