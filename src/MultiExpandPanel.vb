@@ -155,7 +155,8 @@ Public Class MultiExpandPanel
     ''' </summary>
     Private Sub MultiExpandPanel_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
 
-        AddHandler Me.GetVisualParent(Of FrameworkElement)().SizeChanged, AddressOf OnParentSizeChanged
+        _sizeParent = Me.GetVisualParent(Of FrameworkElement)()
+        AddHandler _sizeParent.SizeChanged, AddressOf OnParentSizeChanged
         For Each item In Items
             ' Binding to the panel lets the panel-level header height and direction reach
             ' every item.
@@ -168,6 +169,15 @@ Public Class MultiExpandPanel
 
     Private Sub OnParentSizeChanged(ByVal sender As Object, ByVal e As SizeChangedEventArgs)
         InvalidateMeasure()
+    End Sub
+
+    Private _sizeParent As FrameworkElement
+
+    Private Sub MultiExpandPanel_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Unloaded
+        If _sizeParent IsNot Nothing Then
+            RemoveHandler _sizeParent.SizeChanged, AddressOf OnParentSizeChanged
+            _sizeParent = Nothing
+        End If
     End Sub
 
     Protected Overloads Overrides Sub OnVisualChildrenChanged(ByVal visualAdded As DependencyObject, ByVal visualRemoved As DependencyObject)
@@ -191,7 +201,7 @@ Public Class MultiExpandPanel
 
         Dim desiredSize As Size = GetDesiredSize()
         Dim numberOfExpanded As Integer = NonFixedSizeItems.Where(Function(item) item.IsExpanded).Count()
-        Dim extraHeight As Double = Math.Max((availableSize.Height - desiredSize.Height) / numberOfExpanded, 0)
+        Dim extraHeight As Double = If(numberOfExpanded = 0, 0.0, Math.Max((availableSize.Height - desiredSize.Height) / numberOfExpanded, 0))
 
         ' Forcing the first item open ensures at least one expanded item. Arrange relies on
         ' this, and numberOfExpanded above was counted before the change.
@@ -223,7 +233,7 @@ Public Class MultiExpandPanel
 
 
         If ControlOrientation = Orientation.Vertical Then
-            remainAvailableSize.Height = Math.Max(remainAvailableSize.Height - (Items.Count * ExpanderButtonHeight - 20), 0)
+            remainAvailableSize.Height = Math.Max(remainAvailableSize.Height - Items.Count * ExpanderButtonHeight, 0)
         Else
             remainAvailableSize.Width = Math.Max(remainAvailableSize.Width - Items.Count * ExpanderButtonHeight, 0)
         End If
@@ -261,11 +271,12 @@ Public Class MultiExpandPanel
             For Each child In NonFixedSizeItems
                 child.InvalidateMeasure()
 
+                Dim childSize As Size = remainAvailableSize
                 If Not child.IsFixedSize Then
-                    remainAvailableSize.Height += extraHeight
+                    childSize.Height += extraHeight
                 End If
 
-                child.Measure(remainAvailableSize)
+                child.Measure(childSize)
 
             Next
         End If
