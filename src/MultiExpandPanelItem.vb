@@ -67,10 +67,10 @@ Public Class MultiExpandPanelItem
 
   Public Property IsContentEnabled As Boolean
     Get
-      Return m_IsContentEnabled
+      Return CBool(GetValue(IsContentEnabledProperty))
     End Get
     Set(value As Boolean)
-      m_IsContentEnabled = value
+      SetValue(IsContentEnabledProperty, value)
     End Set
   End Property
 
@@ -131,7 +131,7 @@ Public Class MultiExpandPanelItem
           m_headerToggleButton.Height = Math.Min(ExpandButtonHeight, constraint.Height)
         End If
         'If the control is expanded and the clips out the side buttons 
-        If m_headerToggleButton.Height <= ExpandButtonHeight And Me.IsExpanded Then
+        If m_headerToggleButton.Height < ExpandButtonHeight And Me.IsExpanded Then
           m_headerToggleButton.Height = Math.Min(ExpandButtonHeight, constraint.Height)
           Me.IsExpanded = False
           Me.GetVisualParent(Of MultiExpandPanel).InvalidateMeasure()
@@ -143,7 +143,7 @@ Public Class MultiExpandPanelItem
           m_headerToggleButton.Width = Math.Min(ExpandButtonHeight, constraint.Width)
         End If
         'If the control is expanded and the clips out the side buttons 
-        If m_headerToggleButton.Width <= ExpandButtonHeight And Me.IsExpanded Then
+        If m_headerToggleButton.Width < ExpandButtonHeight And Me.IsExpanded Then
           m_headerToggleButton.Width = Math.Min(ExpandButtonHeight, constraint.Width)
           Me.IsExpanded = False
           Me.GetVisualParent(Of MultiExpandPanel).InvalidateMeasure()
@@ -151,6 +151,7 @@ Public Class MultiExpandPanelItem
       End If
     End If
 
+    If m_headerToggleButton IsNot Nothing AndAlso m_expanderContentPresenter IsNot Nothing Then
     m_headerToggleButton.Measure(constraint)
     If IsExpanded Then
       ' The content is offered what is left after the header's desired size is taken off both
@@ -159,6 +160,7 @@ Public Class MultiExpandPanelItem
     Else
       ' Collapsed content is measured at zero so it requests no space.
       m_expanderContentPresenter.Measure(New Size(0, 0))
+    End If
     End If
 
     'return base'd since we want base expander behavior
