@@ -58,6 +58,12 @@ Public NotInheritable Class NegativeDecimalTextBoxBehavior
         Dim IsShift = (Keyboard.Modifiers And ModifierKeys.Shift) <> 0
         Dim IsCtrl = (Keyboard.Modifiers And ModifierKeys.Control) <> 0
 
+        ' Shift with "." or "-" yields other symbols, so those keys are swallowed too.
+        If IsShift AndAlso Not IsCtrl AndAlso (e.Key = Key.OemPeriod OrElse e.Key = Key.OemMinus) Then
+            e.Handled = True
+            Return
+        End If
+
         ' Shift+digit is excluded because it yields symbols. Numpad digits are allowed whatever
         ' the modifiers. Any key held with Ctrl is let through.
         If Not ((e.Key >= Key.D0 AndAlso e.Key <= Key.D9 AndAlso Not IsShift) OrElse (e.Key = Key.Back) OrElse (e.Key = Key.Delete) OrElse (e.Key = Key.Left) _
