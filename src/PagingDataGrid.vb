@@ -379,6 +379,9 @@ Public Class PagingDataGrid
             Dim _Column As DataGridColumn = Columns.Where(Function(_Col) _Col.SortMemberPath = SortedColumn.Value.PropertyName).SingleOrDefault
 
             If _Column IsNot Nothing Then
+                For Each _Other As DataGridColumn In Columns
+                    If _Other IsNot _Column Then _Other.SortDirection = Nothing
+                Next
                 _Column.SortDirection = SortedColumn.Value.Direction
             End If
 
