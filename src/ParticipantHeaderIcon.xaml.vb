@@ -309,8 +309,10 @@ Public Class ParticipantHeaderIcon
 			End If
 		Else
 			m_DirtyIndicatorUri = Nothing
-			' Also runs when the part has not been resolved yet.
-			m_DirtyIndicatorIcon.Source = New BitmapImage()
+			' Also runs when the part has not been resolved yet; OnApplyTemplate clears it then.
+			If m_DirtyIndicatorIcon IsNot Nothing Then
+				m_DirtyIndicatorIcon.Source = New BitmapImage()
+			End If
 		End If
 	End Sub
 
