@@ -71,9 +71,13 @@ Partial Public Class PersonIconFamily
                 personIconResourcePath = "/Resources/Images/maleInfantLarge.png"
         End Select
 
-        ' Any value not listed, including Nothing or empty, leaves the path empty. The assembly
-        ' name in this pack path must match the assembly holding the images.
-        GenderIcon.Source = New BitmapImage(New Uri("/Tormevo.Clinic.View;component" & personIconResourcePath, UriKind.RelativeOrAbsolute))
+        ' Any value not listed, including Nothing or empty, leaves the path empty and clears the
+        ' icon. The assembly name in this pack path must match the assembly holding the images.
+        If String.IsNullOrEmpty(personIconResourcePath) Then
+            GenderIcon.Source = Nothing
+        Else
+            GenderIcon.Source = New BitmapImage(New Uri("/Tormevo.Clinic.View;component" & personIconResourcePath, UriKind.RelativeOrAbsolute))
+        End If
     End Sub
 
     ''' <summary>
@@ -123,8 +127,12 @@ Partial Public Class PersonIconFamily
 
         End Select
 
-        ' An unlisted status leaves the path empty, as with the gender icon.
-        StatusIcon.Source = New BitmapImage(New Uri("/Tormevo.Clinic.View;component" & statusIconResourcePath, UriKind.RelativeOrAbsolute))
+        ' An unlisted status leaves the path empty and clears the icon, as with the gender icon.
+        If String.IsNullOrEmpty(statusIconResourcePath) Then
+            StatusIcon.Source = Nothing
+        Else
+            StatusIcon.Source = New BitmapImage(New Uri("/Tormevo.Clinic.View;component" & statusIconResourcePath, UriKind.RelativeOrAbsolute))
+        End If
     End Sub
 
     ''' <summary>
