@@ -216,7 +216,9 @@ Partial Public Class PopupContainer
                         ' The current Z-index is captured before raising the frame grid to 10, so
                         ' that closing can put it back. A null m_OrigShellFrameGridZIndex means
                         ' the grid is not currently raised by this popup.
-                        m_OrigShellFrameGridZIndex = Controls.Panel.GetZIndex(m_ShellFrameGrid)
+                        If Not m_OrigShellFrameGridZIndex.HasValue Then
+                            m_OrigShellFrameGridZIndex = Controls.Panel.GetZIndex(m_ShellFrameGrid)
+                        End If
                         Controls.Panel.SetZIndex(m_ShellFrameGrid, 10)
                     End If
                     SetNavBarZIndex(True)
@@ -917,6 +919,12 @@ Partial Public Class PopupContainer
             ' makes the next comments click create a fresh panel.
             m_ThreadedCommentsControl.Visibility = Visibility.Collapsed
             m_ThreadedCommentsControl = Nothing
+        End If
+
+        If e.OldValue IsNot Nothing Then
+            Dim oldViewModel As C_CHCS.ThreadedComments = CType(e.OldValue, C_CHCS.ThreadedComments)
+            RemoveHandler oldViewModel.CommentAdded, AddressOf OnThreadedCommentsChanged
+            RemoveHandler oldViewModel.CommentDeleted, AddressOf OnThreadedCommentsChanged
         End If
 
         If e.NewValue IsNot Nothing Then
