@@ -160,7 +160,7 @@ Public Class QuestionFlowDocumentReader
         ' A child is shown only when its own parent has ShowChildren set. Otherwise it is
         ' parked in m_DocumentElements with its name intact, so OnUpdateChildren can find and
         ' insert it later.
-        If ParentQuestion Is Nothing Or (ParentQuestion IsNot Nothing AndAlso ParentQuestion.ShowChildren) Then
+        If ParentQuestion Is Nothing Or (ParentQuestion IsNot Nothing AndAlso ParentQuestion.ShowChildren AndAlso Not m_DocumentElements.Any(Function(_Block) _Block.Name = "Question" & ParentQuestion.ID.ToString.Replace("-", "_"))) Then
             m_FlowDocument.Blocks.Add(grid)
         Else
             m_DocumentElements.Add(grid)
@@ -482,11 +482,12 @@ Public Class QuestionFlowDocumentReader
                 Dim toRemove As Integer = m_FlowDocument.Blocks.Count
 
                 If m_ChildQuestions.Count > 0 Then
+                    Dim parkAt As Integer = m_DocumentElements.Count
                     For i As Integer = 0 To toRemove - 1
                         Dim paragraph As Paragraph = m_FlowDocument.Blocks(toRemove - 1 - i)
                         If m_ChildQuestions.Contains(CType(paragraph.Name.Substring(8).Replace("_", "-"), Integer)) Then
                             m_FlowDocument.Blocks.Remove(paragraph)
-                            m_DocumentElements.Add(paragraph)
+                            m_DocumentElements.Insert(parkAt, paragraph)
                         End If
                     Next
                 End If
