@@ -26,6 +26,8 @@ Public Class RichTextBoxBehaviors
             Nothing, _
             AddressOf OnTextCaretPostionChanged))
 
+    Private Shared ReadOnly CaretTextChangedHandler As TextChangedEventHandler = _
+        AddressOf OnCaretRichTextboxTextChanged
 
     'Getters Setters
     Public Shared Function GetTextCaretPosition( _
@@ -35,9 +37,8 @@ Public Class RichTextBoxBehaviors
         If rtb Is Nothing Then
             Return Nothing
         Else
-            ' The stored value is ignored. The result is the next insertion position after the
-            ' caret, which is Nothing at the end of the document.
-            Return rtb.CaretPosition.GetNextInsertionPosition(LogicalDirection.Forward)
+            ' The stored value is ignored. The result is the current caret position.
+            Return rtb.CaretPosition
         End If
 
     End Function
@@ -49,9 +50,9 @@ Public Class RichTextBoxBehaviors
         If rtb Is Nothing Then
             Return 0
         Else
-            ' Measured from the caret back to ContentStart, so the result is zero or negative.
-            Return rtb.CaretPosition.GetOffsetToPosition( _
-                rtb.Document.ContentStart)
+            ' Measured forward from ContentStart to the caret.
+            Return rtb.Document.ContentStart.GetOffsetToPosition( _
+                rtb.CaretPosition)
         End If
 
     End Function
@@ -78,6 +79,8 @@ Public Class RichTextBoxBehaviors
         ' The first value set before the control loads arranges TextChanged tracking for Loaded.
         ' On a control that has already loaded, nothing is wired.
         If rtb.IsLoaded = False Then
+            RemoveHandler rtb.Loaded, New RoutedEventHandler( _
+                AddressOf OnCaretRichTextboxLoaded)
             AddHandler rtb.Loaded, New RoutedEventHandler( _
                 AddressOf OnCaretRichTextboxLoaded)
         End If
@@ -96,6 +99,8 @@ Public Class RichTextBoxBehaviors
 
 
         If rtb.IsLoaded = False Then
+            RemoveHandler rtb.Loaded, New RoutedEventHandler( _
+                AddressOf OnCaretRichTextboxLoaded)
             AddHandler rtb.Loaded, New RoutedEventHandler( _
                 AddressOf OnCaretRichTextboxLoaded)
         End If
@@ -114,7 +119,8 @@ Public Class RichTextBoxBehaviors
         End If
 
         ' From here on, every text change writes the caret back to TextCaretPosition.
-        AddHandler rtb.TextChanged, AddressOf OnCaretRichTextboxTextChanged
+        RemoveHandler rtb.TextChanged, CaretTextChangedHandler
+        AddHandler rtb.TextChanged, CaretTextChangedHandler
 
     End Sub
 
