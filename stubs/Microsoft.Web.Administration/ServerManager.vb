@@ -41,6 +41,7 @@ Namespace Microsoft.Web.Administration
 
   ''' <summary>Reads the local IIS configuration when it is made.</summary>
   Public Class ServerManager
+    Implements IDisposable
 
     Private ReadOnly m_Sites As New SiteCollection
 
@@ -65,6 +66,10 @@ Namespace Microsoft.Web.Administration
         Return m_Sites
       End Get
     End Property
+
+    ''' <summary>Holds nothing once read, so there is nothing to release.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+    End Sub
 
   End Class
 

@@ -148,6 +148,7 @@ Public Class ShellPage
         ' All endpoint and contract behavior changes must happen before CreateChannel, because the
         ' factory description cannot be changed once it is opened.
         Dim Factory = New ChannelFactory(Of IVersioningDataService)(cb, versioningDS.Endpoint.Address)
+        versioningDS.Abort()
         Try
             Dim odBehaviors As System.ServiceModel.Description.ClientCredentials
             ' Exit For right after Remove is required. Continuing to enumerate a collection after
@@ -182,7 +183,9 @@ Public Class ShellPage
             Throw ex
         End Try
 
-        Return Factory.CreateChannel()
+        Dim channel As IVersioningDataService = Factory.CreateChannel()
+        AddHandler DirectCast(channel, ICommunicationObject).Closed, Sub(s, a) Factory.Abort()
+        Return channel
     End Function
 
     ''' <summary>
@@ -296,6 +299,12 @@ Public Class ShellPage
                             ' Any failure while calling the versioning service ends here, and
                             ' loading continues to the login page.
                             MessageBox.Show("Current Version of Tormevo does not support automated update")
+                        Finally
+                            Try
+                                DirectCast(vds, ICommunicationObject).Close()
+                            Catch
+                                DirectCast(vds, ICommunicationObject).Abort()
+                            End Try
                         End Try
 
 
@@ -303,6 +312,7 @@ Public Class ShellPage
 
                 End If
         End Select
+        manager.Dispose()
 
 
         ' Every branch sets the content, then CurrentPage, then UpdateLayout.
@@ -741,6 +751,7 @@ Public Class ShellPage
             If value Is Nothing Then
                 RemoveHandler PreviewKeyDown, AddressOf OnKeyUpNavigationModeEvent
             Else
+                RemoveHandler PreviewKeyDown, AddressOf OnKeyUpNavigationModeEvent
                 AddHandler PreviewKeyDown, AddressOf OnKeyUpNavigationModeEvent
             End If
         End Set
