@@ -273,9 +273,16 @@ Public Partial Class SignaturePadView
         EventAggregatorservice.EventService.GetEvent(Of SignaturePadClearEvent)().Unsubscribe(AddressOf OnClear)
 
         'Clean up and reset to initial state -- yes this is necessary
+        Dim padCtrl As SignaturePadWinFormUserControl = m_SignaturePadAxCtrl
+        If (padCtrl IsNot Nothing) Then
+            OnCloseConnection(Nothing)
+        End If
         m_SignaturePadAxCtrl = Nothing
         ' Detaching the child lets the next Subscribe host a new instance.
         WinFormsHost.Child = Nothing
+        If (padCtrl IsNot Nothing) Then
+            padCtrl.Dispose()
+        End If
     End Sub
 
     Private Sub Subscribe()
