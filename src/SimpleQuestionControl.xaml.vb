@@ -80,6 +80,7 @@ Public Class SimpleQuestionControl
         m_spAnswer.Visibility = Windows.Visibility.Collapsed
 
         m_txtAnswer.Width = 120
+        m_txtAnswer.Height = Double.NaN
         m_txtAnswer.TextWrapping = TextWrapping.NoWrap
         m_txtAnswer.VerticalScrollBarVisibility = Controls.ScrollBarVisibility.Hidden
         m_txtAnswer.AcceptsReturn = False
