@@ -109,6 +109,7 @@ Public Class SliderIgnoreDelta
     ''' <remarks></remarks>
     ''' ---------------------------------------------------------------------------------
     Private Sub FormatAutoToolTip()
+        If AutoTooltip Is Nothing Then Return
         ' if a dictionary to store pagination is here attach the in order to the slider
         If ToolTipIndex IsNot Nothing AndAlso ToolTipIndex.ContainsKey(CInt(Me.Value) - 1) Then
             ' Dictionary keys are zero-based while Value is the 1-based page, so Value 3 reads key
