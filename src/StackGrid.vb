@@ -109,7 +109,7 @@ Public Class StackGrid : Inherits Grid
             Case NotifyCollectionChangedAction.Remove
                 ' Definitions are handled as a stack: a removal always drops the last column
                 ' (Horizontal) or row (Vertical), not one tied to the removed item.
-                If ColumnDefinitions.Count = 0 Then Return
+                If If(Me.Orientation = Controls.Orientation.Horizontal, ColumnDefinitions.Count, RowDefinitions.Count) = 0 Then Return
                 Select Case Me.Orientation
                     Case Controls.Orientation.Horizontal
                         Me.ColumnDefinitions.RemoveAt(Me.ColumnDefinitions.Count - 1)
@@ -152,8 +152,8 @@ Public Class StackGrid : Inherits Grid
     End Sub
 
     Protected Overrides Sub OnVisualChildrenChanged(visualAdded As DependencyObject, visualRemoved As DependencyObject)
-        ' The base call runs first, so Children already reflects the change when UpdateGridItems
-        ' looks up indexes.
+        ' The base call runs first, so for an addition Children already holds the new child; during
+        ' a removal the leaving child's slot is still there but empty.
         MyBase.OnVisualChildrenChanged(visualAdded, visualRemoved)
 
         ' A single change can report both a removal and an addition; the removal is handled first.
@@ -191,14 +191,34 @@ Public Class StackGrid : Inherits Grid
         ' Adding raises CollectionChanged, whose handler creates the matching Grid column or row.
         m_StackGridDefinitions.Add(NewDefinition)
 
-        ' Update the grid value of the added element instance
-        UpdateGridItems(VisualElement, Me)
+        ' Update the grid values and bindings of every element instance
+        RebindStackGridDefinitions()
     End Sub
 
     Private Sub OnUIElementRemoved(ByRef VisualElement As UIElement)
         ' Drops the last definition whichever child left; definitions are positional, not tracked
         ' per child.
         m_StackGridDefinitions.RemoveAt(m_StackGridDefinitions.Count - 1)
+        RebindStackGridDefinitions()
+    End Sub
+
+    ''' <summary>
+    ''' Binds each definition to the child at the same position and updates every child's grid values.
+    ''' During a removal the leaving child's slot is already empty and later children keep their old
+    ''' indexes, so the children are taken in order without that slot.
+    ''' </summary>
+    Private Sub RebindStackGridDefinitions()
+        Dim BooleanToVisibilityConverter As New VisibilityToBooleanConverter
+        Dim Elements As List(Of UIElement) = Me.Children.OfType(Of UIElement).ToList
+        For i As Integer = 0 To m_StackGridDefinitions.Count - 1
+            Dim Element As UIElement = Elements(i)
+            Dim Definition As StackGridDefinition = m_StackGridDefinitions(i)
+            Definition.AddBindingDP(Element, UIElement.VisibilityProperty,
+                                   StackGridDefinition.CollapsedProperty, UpdateSourceTrigger.Default, BooleanToVisibilityConverter,
+                                   Nothing, BindingMode.OneWay, Nothing)
+            Element.SetValue(If(Me.Orientation = Controls.Orientation.Horizontal, Grid.RowProperty, Grid.ColumnProperty), 0)
+            Element.SetValue(If(Me.Orientation = Controls.Orientation.Horizontal, Grid.ColumnProperty, Grid.RowProperty), i)
+        Next
     End Sub
 
     ''' <summary>
