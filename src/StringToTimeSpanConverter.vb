@@ -13,6 +13,6 @@ Public Class StringToTimeSpanConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return (CType(value, TimeSpan)).ToString("h:mm")
+        Return (CType(value, TimeSpan)).ToString("h\:mm")
     End Function
 End Class
