@@ -386,7 +386,7 @@ Public Class TimePickerControl
         If SelectedTime IsNot Nothing Then
             Dim d As System.DateTime = New System.DateTime()
             d = d.Add(SelectedTime.Value)
-            text = d.ToString("t")
+            text = d.ToString("t", GetCultureToUse())
         End If
         inputBox.Text = text
     End Sub
@@ -470,8 +470,10 @@ Public Class TimePickerControl
         Dim clickItem = TryCast(e.OriginalSource, TextBlock)
         If clickItem IsNot Nothing Then
             Dim displatText As String = clickItem.Text
-            Dim amSelect As Boolean = displatText.Contains("AM")
-            FormatAndUpdateInputbox(displatText, amSelect, Not amSelect)
+            Dim dtf As DateTimeFormatInfo = GetCultureToUse().DateTimeFormat
+            Dim amSelect As Boolean = dtf.AMDesignator.Length > 0 AndAlso displatText.Contains(dtf.AMDesignator)
+            Dim pmSelect As Boolean = dtf.PMDesignator.Length > 0 AndAlso displatText.Contains(dtf.PMDesignator)
+            FormatAndUpdateInputbox(displatText, amSelect, pmSelect)
         End If
         ClosePopup()
         ' Runs the close path directly so the popup and toggle close even when IsPopupOpen was
@@ -567,7 +569,7 @@ Public Class TimePickerControl
                 Else
 
                     If availableTimeRanges IsNot Nothing And availableTimeRanges.Count > 0 Then
-                        If hour = 12 Then
+                        If hour = 12 AndAlso availableTimeRanges(0).Hours > 12 Then
                             hour = 0
                         End If
                         If hour < availableTimeRanges(0).Hours Then
@@ -600,7 +602,7 @@ Public Class TimePickerControl
                 Dim interval = (From dictEntry In dictionaryGroup Order By dictEntry.Key Take 1).Single()
                 ' Setting a dependency property to its current value raises no change callback.
                 ' Without the direct call below, the box would keep the raw typed text.
-                If SelectedTime <> interval.Value Then
+                If SelectedTime Is Nothing OrElse SelectedTime <> interval.Value Then
                     SelectedTime = interval.Value
                 Else
                     'If the selected seems did not change, force to refresh it
