@@ -11,7 +11,7 @@ Imports Tormevo.Logging
 Public Class ToggleButtonBase
 
     ''' <summary>
-    ''' Moving keyboard focus to the clicked checkbox lets the following Space or Return key-up
+    ''' Moving keyboard focus to the clicked checkbox lets the following Space key-up
     ''' reach OnPreviewKeyUp.
     ''' </summary>
     Public Shared Sub OnClick(ByVal Sender As Object, ByVal e As RoutedEventArgs)
@@ -29,7 +29,7 @@ Public Class ToggleButtonBase
         ' Marking the key handled in the preview stage keeps the checkbox's own key handling from
         ' toggling it a second time. An indeterminate (Nothing) state stays Nothing, because Not
         ' on Nothing gives Nothing.
-        If e.Key = Key.Space OrElse e.Key = Key.Return Then
+        If e.Key = Key.Space Then
             e.Handled = True
             chk.IsChecked = Not chk.IsChecked
         End If
