@@ -19,7 +19,7 @@ Public Class ToolTipBase
 
 #Region " Public Fields "
     Public Shared ReadOnly DisplayTimeProperty As DependencyProperty = DependencyProperty.Register("DisplayTime", GetType(Integer), GetType(ToolTipBase), New PropertyMetadata(5))
-    Public Shared ReadOnly AlignmentProperty As DependencyProperty = DependencyProperty.Register("Allignment", GetType(ControlAlignment), GetType(ToolTipBase), New PropertyMetadata(ControlAlignment.BottomLeft))
+    Public Shared ReadOnly AlignmentProperty As DependencyProperty = DependencyProperty.Register("Alignment", GetType(ControlAlignment), GetType(ToolTipBase), New PropertyMetadata(ControlAlignment.BottomLeft))
     Public Shared ReadOnly PositionXProperty As DependencyProperty = DependencyProperty.Register("PositionX", GetType(Double), GetType(ToolTipBase), New PropertyMetadata(Double.NaN))
     Public Shared ReadOnly PositionYProperty As DependencyProperty = DependencyProperty.Register("PositionY", GetType(Double), GetType(ToolTipBase), New PropertyMetadata(Double.NaN))
     Public Shared ReadOnly OffsetXProperty As DependencyProperty = DependencyProperty.Register("OffsetX", GetType(Double), GetType(ToolTipBase), New PropertyMetadata(CDbl(0.0)))
@@ -80,9 +80,9 @@ Public Class ToolTipBase
     Private ReadOnly Property DistanceBelowElement() As Double
         Get
             ' Example: page height 600, element at page Y 200 (halved to 100), height 20: 600
-            ' + 10 - 200 + 2 = 412. The 0.001 floor keeps the height term positive for
+            ' - 10 - 200 + 2 = 392. The 0.001 floor keeps the height term positive for
             ' zero-height elements.
-            Return ShellHeight + ((Math.Max(AdorningElement.ActualHeight, 0.001)) / 2) - (DistanceAboveElement * 2) + 2
+            Return ShellHeight - ((Math.Max(AdorningElement.ActualHeight, 0.001)) / 2) - (DistanceAboveElement * 2) + 2
         End Get
     End Property
 
@@ -287,7 +287,7 @@ Public Class ToolTipBase
     Private Sub OnLoaded(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Loaded
         AdorningElement.AddHandler(UIElement.MouseLeaveEvent, New RoutedEventHandler(AddressOf Handles_OnMouseLeave))
         AdorningElement.AddHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
-        AddHandler AdorningElement.LostKeyboardFocus, AddressOf Handles_OnLostFocus
+        AdorningElement.AddHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
         AddHandler AdorningElement.LayoutUpdated, AddressOf AdorningElement_LayoutUpdated
         AddHandler ShellPage.CurrentPage.PreviewMouseWheel, AddressOf Page_PreviewMouseWheel
         AddHandler ShellPage.CurrentPage.PreviewMouseDown, AddressOf Page_PreviewMouseDown
@@ -550,6 +550,14 @@ Public Class ToolTipBase
     End Sub
 
     Public Overloads Sub DisposeMe(ByVal Value As Boolean)
+        If Not m_AdorningElement Is Nothing Then
+            m_AdorningElement.RemoveHandler(UIElement.MouseLeaveEvent, New RoutedEventHandler(AddressOf Handles_OnMouseLeave))
+            m_AdorningElement.RemoveHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
+            m_AdorningElement.RemoveHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
+            RemoveHandler m_AdorningElement.LayoutUpdated, AddressOf AdorningElement_LayoutUpdated
+        End If
+        RemoveHandler ShellPage.CurrentPage.PreviewMouseWheel, AddressOf Page_PreviewMouseWheel
+        RemoveHandler ShellPage.CurrentPage.PreviewMouseDown, AddressOf Page_PreviewMouseDown
         ' When the page has no adorner layer, there is nothing to remove.
         If Not MyAdornerLayer Is Nothing Then
             MyAdornerLayer.Remove(Me)
