@@ -39,6 +39,8 @@ Public Class YesNoConverter
     Public Function ConvertBack _
         (ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
 
+        ' An unchecked button leaves the source value as it is.
+        If Not CBool(value) Then Return Binding.DoNothing
         ' Return based on the radio button's parameter:
         Return String.Compare(CStr(parameter), "No") <> 0
     End Function
