@@ -376,9 +376,9 @@ Namespace Behaviors
             'key, which we would otherwise have to manually implement ourselves,
             'including whether moving forward or backward based on Shift+Tab
             _ProcessingKeystrokes = True
-            ' A key whose character is not a control character is handled entirely here and marked
-            ' handled so the TextBox never inserts it. Other keys keep their default handling.
-            If Not Char.IsControl(KeyEventArgsExtensions.ToChar(e)) Then
+            ' In an editable box, a key whose character is not a control character is handled entirely
+            ' here and marked handled so the TextBox never inserts it. Other keys keep their default handling.
+            If Not AssociatedObject.IsReadOnly AndAlso Not Char.IsControl(KeyEventArgsExtensions.ToChar(e)) Then
                 ProcessInputKeystrokes(e)
                 'we've handled the key.   It does not need to be processed by the
                 'Keydown
