@@ -274,6 +274,8 @@ Public Class AppointmentsPanel
     Public Overridable Sub OnSelectedAvailableEventsChanged(ByVal e As DependencyPropertyChangedEventArgs)
         'This will attach to the Collectin Chaged Event of the underlying collection
         'We need it since we extended a normal ObservableCollection to use a dispatcher
+        Dim oldEvents = TryCast(e.OldValue, ThreadSafeObservableCollection(Of ICalendarEvent))
+        If oldEvents IsNot Nothing Then RemoveHandler oldEvents.CollectionChanged, AddressOf OnSelectedAvailibleEventCollectionChanged
         RemoveHandler SelectedAvailableEvents.CollectionChanged, AddressOf OnSelectedAvailibleEventCollectionChanged
         AddHandler SelectedAvailableEvents.CollectionChanged, AddressOf OnSelectedAvailibleEventCollectionChanged
     End Sub

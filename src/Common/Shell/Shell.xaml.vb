@@ -543,9 +543,11 @@ Public Class ShellPage
     End Sub
 
     ''' <summary>
-    ''' Hooks the newly assigned collection and any wrappers it already holds.
+    ''' Unhooks the collection it replaces, then hooks the newly assigned collection and any wrappers it already holds.
     ''' </summary>
     Public Sub OnFloatingWindowWrappersChanged(ByVal e As DependencyPropertyChangedEventArgs)
+        Dim previousFloatingWindowCollection = TryCast(e.OldValue, ObservableCollection(Of FloatingWindowWrapper))
+        If previousFloatingWindowCollection IsNot Nothing Then RemoveHandler previousFloatingWindowCollection.CollectionChanged, AddressOf FloatingWindowsWrapperItemChanged
         Dim oldFloatingWindowCollection As ObservableCollection(Of FloatingWindowWrapper) = _
                 TryCast(e.NewValue, ObservableCollection(Of FloatingWindowWrapper))
         If oldFloatingWindowCollection IsNot Nothing Then
