@@ -66,6 +66,7 @@ Public Class MasterCalendarControl
     ''' </summary>
     Public Sub New()
         Me.MiniMonth = New MiniMonthControl
+        SetCurrentValue(SidePanelItemsProperty, New ThreadSafeObservableCollection(Of MultiExpandPanelItem))
     End Sub
 
 #Region "Public Control References"
@@ -160,8 +161,8 @@ Public Class MasterCalendarControl
     End Property
 
     ''' <summary>
-    ''' The default collection is created once, at registration. Every control that does not
-    ''' assign its own list shares this same instance and its items.
+    ''' The default collection is created once, at registration; each control replaces it with its
+    ''' own list in New, so no two controls share their items.
     ''' </summary>
     Public Shared ReadOnly SidePanelItemsProperty As DependencyProperty = DependencyProperty.Register(
        "SidePanelItems",
