@@ -228,7 +228,7 @@ Partial Public Class DatePickerBase
                 ' Allowed keys are unshifted digits, numpad digits, editing and navigation keys,
                 ' Enter, the / - . separators from either keyboard area, and any Ctrl combination.
                 ' Everything else is marked handled so it doesn't reach the text box.
-                If Not (((e.Key >= Key.D0 AndAlso e.Key <= Key.D9) AndAlso Not shift) OrElse (e.Key = Key.Back OrElse e.Key = Key.Delete) OrElse (e.Key = Key.Left OrElse e.Key = Key.Right) OrElse e.Key = Key.Tab OrElse e.Key = Key.Home OrElse e.Key = Key.End OrElse e.Key = Key.Enter OrElse e.Key = Key.Divide OrElse e.Key = Key.Subtract OrElse e.Key = Key.Decimal OrElse (e.Key = Key.OemPeriod) OrElse (e.Key = Key.OemMinus AndAlso Not shift) OrElse (e.Key = Key.Oem2 AndAlso Not shift) OrElse (e.Key >= Key.NumPad0 AndAlso e.Key <= Key.NumPad9) OrElse ctrl) Then
+                If Not (((e.Key >= Key.D0 AndAlso e.Key <= Key.D9) AndAlso Not shift) OrElse (e.Key = Key.Back OrElse e.Key = Key.Delete) OrElse (e.Key = Key.Left OrElse e.Key = Key.Right) OrElse e.Key = Key.Tab OrElse e.Key = Key.Home OrElse e.Key = Key.End OrElse e.Key = Key.Enter OrElse e.Key = Key.Divide OrElse e.Key = Key.Subtract OrElse e.Key = Key.Decimal OrElse (e.Key = Key.OemPeriod AndAlso Not shift) OrElse (e.Key = Key.OemMinus AndAlso Not shift) OrElse (e.Key = Key.Oem2 AndAlso Not shift) OrElse (e.Key >= Key.NumPad0 AndAlso e.Key <= Key.NumPad9) OrElse ctrl) Then
                     e.Handled = True
                 End If
             End If

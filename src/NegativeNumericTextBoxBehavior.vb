@@ -58,7 +58,7 @@ Public NotInheritable Class NegativeNumericTextBoxBehavior
 
         ' Shift+digit is blocked because it produces symbols. Any Ctrl combination bypasses the
         ' filter.
-        If Not ((e.Key >= Key.D0 AndAlso e.Key <= Key.D9 AndAlso Not IsShift) OrElse (e.Key = Key.Subtract) OrElse (e.Key = Key.OemMinus) OrElse (e.Key = Key.Back) OrElse (e.Key = Key.Delete) OrElse (e.Key = Key.Left) _
+        If Not ((e.Key >= Key.D0 AndAlso e.Key <= Key.D9 AndAlso Not IsShift) OrElse (e.Key = Key.Subtract) OrElse (e.Key = Key.OemMinus AndAlso Not IsShift) OrElse (e.Key = Key.Back) OrElse (e.Key = Key.Delete) OrElse (e.Key = Key.Left) _
              OrElse (e.Key = Key.Right) OrElse e.Key = Key.Tab OrElse e.Key = Key.End OrElse e.Key = Key.Enter OrElse e.Key = Key.Home OrElse (e.Key >= Key.NumPad0 AndAlso e.Key <= Key.NumPad9)) OrElse IsCtrl Then
             ' Minus toggles the sign on the existing text rather than inserting at the caret: "7"
             ' becomes "-7". A second minus is swallowed. On an empty box the key types normally.
