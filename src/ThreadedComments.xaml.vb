@@ -176,6 +176,9 @@ New FrameworkPropertyMetadata(False))
       Return m_PopupParent
     End Get
     Set(ByVal value As PopupContainer)
+      If m_PopupParent IsNot Nothing Then
+        RemoveHandler m_PopupParent.IsVisibleChanged, AddressOf OnPopupParentIsVisibleChanged
+      End If
       m_PopupParent = value
 
       If m_PopupParent IsNot Nothing Then
@@ -467,20 +470,20 @@ New FrameworkPropertyMetadata(False))
           'Before restoring the size of the comments control set it back to the original width/height.
           Me.Width = m_Width.Value
           Me.Height = m_Height.Value
+        End If
 
-          m_StickyNoteNormal.Visibility = Windows.Visibility.Visible
-          m_StickyNoteMaximized.Visibility = Windows.Visibility.Collapsed
+        m_StickyNoteNormal.Visibility = Windows.Visibility.Visible
+        m_StickyNoteMaximized.Visibility = Windows.Visibility.Collapsed
 
-          ' The TranslateTransform captured on Loaded is put back. m_MainGrid must not be
-          ' Nothing at this point.
-          m_MainGrid.RenderTransform = m_MainGridRenderTransform
+        ' The TranslateTransform captured on Loaded is put back. m_MainGrid must not be
+        ' Nothing at this point.
+        m_MainGrid.RenderTransform = m_MainGridRenderTransform
 
-          ' The same behavior instance that was removed on maximize is added back.
-          m_BehaviorCollection.Add(m_MouseDragElememtBehavior) 'Restore draggable feature
+        ' The same behavior instance that was removed on maximize is added back.
+        m_BehaviorCollection.Add(m_MouseDragElememtBehavior) 'Restore draggable feature
 
-          If rte IsNot Nothing Then
-            SetRichTextEditorMaxHeight(rte, m_RichTextEditorMaxHeightOffsetInNormalMode, 100)
-          End If
+        If rte IsNot Nothing Then
+          SetRichTextEditorMaxHeight(rte, m_RichTextEditorMaxHeightOffsetInNormalMode, 100)
         End If
 
         m_MaxRestoreButton.SetValue(AdvancedToolTip.TextProperty, m_MaxButtonTooltip)
