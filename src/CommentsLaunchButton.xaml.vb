@@ -161,7 +161,7 @@ Public Class CommentsLaunchButton
         ' click builds one whose DataContext is the new view model.
         If Not (m_ThreadedCommentsControl Is Nothing) Then
             m_ThreadedCommentsControl.Visibility = Windows.Visibility.Collapsed
-            RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
         End If
 
@@ -325,22 +325,14 @@ Public Class CommentsLaunchButton
     Private Sub LaunchButtonButton_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
         If Not m_CommentControl Is Nothing Then
             m_CommentControl.Visibility = Windows.Visibility.Collapsed
-            RemoveFromTopLevelViewGrid(m_CommentControl)
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_CommentControl)
             m_CommentControl = Nothing
         End If
 
         If Not m_ThreadedCommentsControl Is Nothing Then
             m_ThreadedCommentsControl.Visibility = Windows.Visibility.Collapsed
-            RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
-        End If
-    End Sub
-
-    Private Sub RemoveFromTopLevelViewGrid(ByVal element As FrameworkElement)
-        BindingOperations.ClearAllBindings(element)
-        Dim parentPanel As Panel = TryCast(element.Parent, Panel)
-        If Not parentPanel Is Nothing Then
-            parentPanel.Children.Remove(element)
         End If
     End Sub
 

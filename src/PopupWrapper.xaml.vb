@@ -915,9 +915,10 @@ Partial Public Class PopupContainer
 
     Private Sub OnThreadedCommentsViewModelPropertyChanged(ByVal e As DependencyPropertyChangedEventArgs)
         If m_ThreadedCommentsControl IsNot Nothing Then
-            ' The old panel is only collapsed; it stays in the top-level grid. Clearing the field
+            ' The old panel is collapsed and taken out of the top-level grid. Clearing the field
             ' makes the next comments click create a fresh panel.
             m_ThreadedCommentsControl.Visibility = Visibility.Collapsed
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
         End If
 
@@ -1449,14 +1450,16 @@ Partial Public Class PopupContainer
     Private Sub PopupWrapper_Unloaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
         If Not m_CommentControl Is Nothing Then
             ' The comment panels live in the top-level grid, outside this control, so they are
-            ' collapsed here rather than removed. The dropped references mean a reloaded popup
+            ' collapsed and taken out of it here. The dropped references mean a reloaded popup
             ' creates new panels.
             m_CommentControl.Visibility = Visibility.Collapsed
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_CommentControl)
             m_CommentControl = Nothing
         End If
 
         If Not m_ThreadedCommentsControl Is Nothing Then
             m_ThreadedCommentsControl.Visibility = Visibility.Collapsed
+            UIElementHelper.RemoveFromTopLevelViewGrid(m_ThreadedCommentsControl)
             m_ThreadedCommentsControl = Nothing
         End If
     End Sub

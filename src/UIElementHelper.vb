@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Data
 Imports System.Windows.Media
 
 
@@ -70,5 +71,16 @@ Public Class UIElementHelper
         ' True is returned whether the control was added now or was already a child.
         Return True
     End Function
+
+    ''' <summary>
+    ''' Takes a panel that AddToTopLevelViewGrid placed back out of the grid, with its bindings cleared.
+    ''' </summary>
+    Public Shared Sub RemoveFromTopLevelViewGrid(ByVal element As FrameworkElement)
+        BindingOperations.ClearAllBindings(element)
+        Dim parentPanel As Panel = TryCast(element.Parent, Panel)
+        If Not parentPanel Is Nothing Then
+            parentPanel.Children.Remove(element)
+        End If
+    End Sub
 
 End Class
