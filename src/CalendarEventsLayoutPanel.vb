@@ -111,6 +111,8 @@ Public Class CalendarEventsLayoutPanel
                 Return m_EventData
             End Get
             Set(ByVal value As ICalendarEvent)
+                Dim OldNotifier As INotifyPropertyChanged = TryCast(m_EventData, INotifyPropertyChanged)
+                If OldNotifier IsNot Nothing Then RemoveHandler OldNotifier.PropertyChanged, AddressOf OnEventDataPropertyChanged
                 m_EventData = value
                 ' value must be non-null and implement INotifyPropertyChanged, otherwise the
                 ' cast or AddHandler throws.
