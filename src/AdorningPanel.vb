@@ -837,6 +837,12 @@ Public Class AdorningPanel
             If disposing Then
                 'Remove from form
                 If Me.MyAdornerLayer IsNot Nothing Then Me.MyAdornerLayer.Remove(Me)
+                If AdorningElement IsNot Nothing Then
+                    AdorningElement.RemoveHandler(UIElement.MouseLeaveEvent, New RoutedEventHandler(AddressOf Handles_OnMouseLeave))
+                    AdorningElement.RemoveHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
+                End If
+                RemoveHandler ShellPage.CurrentPage.PreviewMouseWheel, AddressOf Page_PreviewMouseWheel
+                RemoveHandler ShellPage.CurrentPage.PreviewMouseDown, AddressOf Page_PreviewMouseDown
             End If
             MyBase.Finalize()
             Finalize()
