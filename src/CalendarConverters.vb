@@ -59,8 +59,9 @@ Public Class CalendarViewModeToBooleanConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object,
         ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        ' The bound value is ignored and the parameter alone picks the mode. A null or unparsable
-        ' parameter falls back to Month.
+        ' An unchecked button leaves the source value as it is; a checked one's parameter picks the
+        ' mode. A null or unparsable parameter falls back to Month.
+        If Not CBool(value) Then Return Binding.DoNothing
         Dim valStr As String = CStr(parameter)
         Dim returnVal As CalendarViewMode
 

@@ -165,8 +165,9 @@ Public Class DataSharingConsentConverterAllowNothing
             Return False
         End If
 
-        ' The result depends only on the parameter: anything other than "No" gives True, whatever
-        ' the incoming checked state.
+        ' An unchecked button leaves the source value as it is. For a checked one, anything other
+        ' than "No" gives True.
+        If Not CBool(value) Then Return Binding.DoNothing
         Return String.Compare(CType(parameter, String), "No") <> 0
     End Function
 End Class

@@ -22,6 +22,8 @@ Public Class DayCareStatusConverter
     ''' Any parameter other than "No", including null, gives True.
     ''' </summary>
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
+        ' An unchecked button leaves the source value as it is.
+        If Not CBool(value) Then Return Binding.DoNothing
         Return Not String.Compare(CType(parameter, String), "No") = 0
     End Function
 
