@@ -36,7 +36,7 @@ Public NotInheritable Class WaitSpinner
 
     Public Shared ReadOnly SpinnerImageUrlProperty As DependencyProperty = DependencyProperty.RegisterAttached("SpinnerImageUrl",
                                                                                         GetType(Uri),
-                                                                                        GetType(FrameworkElement),
+                                                                                        GetType(WaitSpinner),
                                                                                         New FrameworkPropertyMetadata(Nothing))
 
     Public Shared Function GetSpinnerImageUrl(ByVal element As DependencyObject) As Uri
@@ -66,7 +66,7 @@ Public NotInheritable Class WaitSpinner
     ''' </summary>
     Public Shared ReadOnly SpinnerTextProperty As DependencyProperty = DependencyProperty.RegisterAttached("SpinnerText",
                                                                                            GetType(String),
-                                                                                           GetType(FrameworkElement),
+                                                                                           GetType(WaitSpinner),
                                                                                            New FrameworkPropertyMetadata("LOADING..."))
 
     Public Shared Function GetSpinnerText(ByVal element As DependencyObject) As String

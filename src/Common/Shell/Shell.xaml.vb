@@ -761,7 +761,7 @@ Public Class ShellPage
     Public Shared ReadOnly NavigationModeProperty As DependencyProperty = _
                         DependencyProperty.Register("NavigationMode", _
                    GetType(System.Windows.DependencyProperty), _
-                   GetType(ViewBase))
+                   GetType(ShellPage))
 
     Private m_CurrentNavigationMode As NavigationModes
     ''' <summary>
