@@ -548,14 +548,14 @@ Public Class ShellPage
     Public Sub OnFloatingWindowWrappersChanged(ByVal e As DependencyPropertyChangedEventArgs)
         Dim previousFloatingWindowCollection = TryCast(e.OldValue, ObservableCollection(Of FloatingWindowWrapper))
         If previousFloatingWindowCollection IsNot Nothing Then RemoveHandler previousFloatingWindowCollection.CollectionChanged, AddressOf FloatingWindowsWrapperItemChanged
-        Dim oldFloatingWindowCollection As ObservableCollection(Of FloatingWindowWrapper) = _
+        Dim newFloatingWindowCollection As ObservableCollection(Of FloatingWindowWrapper) = _
                 TryCast(e.NewValue, ObservableCollection(Of FloatingWindowWrapper))
-        If oldFloatingWindowCollection IsNot Nothing Then
-            AddHandler oldFloatingWindowCollection.CollectionChanged, AddressOf FloatingWindowsWrapperItemChanged
+        If newFloatingWindowCollection IsNot Nothing Then
+            AddHandler newFloatingWindowCollection.CollectionChanged, AddressOf FloatingWindowsWrapperItemChanged
 
             'Add handlers to PropertyChanged for each item already added.  Currently code should always add this binding
             'and collection is always empty 
-            For Each item As FloatingWindowWrapper In oldFloatingWindowCollection
+            For Each item As FloatingWindowWrapper In newFloatingWindowCollection
                 AddHandler item.FloatingWindowViewAndDataContextChangedEvent, AddressOf OnFloatingWindowViewAndDataContextChangedEvent
             Next
         End If
