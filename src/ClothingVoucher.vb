@@ -1,6 +1,6 @@
 ''' <summary>
-''' The voucher section of the vendor application form (VendorApplication.xaml). The first commit
-''' gives it no fields, so the section is empty.
+''' The voucher section of the vendor application form (VendorApplication.xaml). It has no
+''' fields, so the section is empty.
 ''' </summary>
 Public Class ClothingVoucher
     Inherits UserControl

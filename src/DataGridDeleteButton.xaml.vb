@@ -184,9 +184,9 @@ Public Class ConfirmDeleteCommand
         ' The row holding the source element is selected first so that the DataGrid's Delete acts
         ' on that row. CanExecuteChanged is raised because the selection can change whether Delete
         ' is allowed.
-        Dim aDataGridCell As Controls.DataGridRow = TryCast(SourceElement, Media.Visual).GetVisualParent(Of DataGridRow)()
-        If Not aDataGridCell Is Nothing Then
-            aDataGridCell.IsSelected = True
+        Dim aDataGridRow As Controls.DataGridRow = TryCast(SourceElement, Media.Visual).GetVisualParent(Of DataGridRow)()
+        If Not aDataGridRow Is Nothing Then
+            aDataGridRow.IsSelected = True
             RaiseEvent CanExecuteChanged(Parameter, EventArgs.Empty)
         End If
         ApplicationCommands.Delete.Execute(Parameter, SourceElement)

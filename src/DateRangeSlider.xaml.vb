@@ -464,14 +464,13 @@ Public Class DateRangeSlider
         ' Maximum equals Minimum, the division yields NaN or infinity.
         Dim startPoint = CDbl((Value.StartTime.Ticks - Minimum.Ticks)) / CDbl((Maximum.Ticks - Minimum.Ticks))
         Dim endPoint = CDbl((Value.EndTime.Ticks - Minimum.Ticks)) / CDbl((Maximum.Ticks - Minimum.Ticks))
-        ' This is the fraction of the range the band covers, not a midpoint.
-        Dim midPoint = endPoint - startPoint
+        Dim bandFraction = endPoint - startPoint
 
         ' The floor of 1 covers the case before layout, when ActualWidth is 0.
         Dim totalSliderSize As Double = Math.Max(LowerSlider.ActualWidth - (m_thumbWidth * 1.5), 1)
         ' Example: a 500 px lower slider and a 10 px thumb give 485. A band covering half the
         ' range gets 242.5 + 10 = 252.5 px, and a start at 0.25 gives a margin of 121.25.
-        Dim gripWidth = (totalSliderSize * midPoint) + m_thumbWidth
+        Dim gripWidth = (totalSliderSize * bandFraction) + m_thumbWidth
         Dim gripMargin = (totalSliderSize * startPoint)
 
         ' NaN or negative results, which occur when the range is empty or the start lies below

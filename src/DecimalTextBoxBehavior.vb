@@ -60,12 +60,12 @@ Public NotInheritable Class DecimalTextBoxBehavior
     ' Disallow the paste from occurring if any non-numeric data is in the clipboard.
     Private Shared Sub OnClipboardPaste(ByVal sender As Object, ByVal e As DataObjectPastingEventArgs)
         ' Empty, missing or non-string clipboard data falls through to the cancel below.
-        Dim isText As String = TryCast(e.SourceDataObject.GetData(e.FormatToApply), String)
+        Dim pastedText As String = TryCast(e.SourceDataObject.GetData(e.FormatToApply), String)
 
-        If Not String.IsNullOrEmpty(isText) Then
+        If Not String.IsNullOrEmpty(pastedText) Then
             ' Only Char.IsNumber passes, so a pasted "1.5" is rejected because of the point, and
             ' so is a leading minus sign.
-            If isText.Count(Function(ch) (Not Char.IsNumber(ch))) = 0 Then
+            If pastedText.Count(Function(ch) (Not Char.IsNumber(ch))) = 0 Then
                 Return
             End If
         End If

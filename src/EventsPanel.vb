@@ -114,9 +114,9 @@ Public Class EventsPanel : Inherits DayGridBase
         Get
             ' Reading EventsSelected never returns Nothing. The first read creates a
             ' collection, stores it as the local value and listens to its changes.
-            Dim empty = GetValue(EventsSelectedProperty)
+            Dim storedValue = GetValue(EventsSelectedProperty)
 
-            If empty Is Nothing Then
+            If storedValue Is Nothing Then
                 Dim CreateRetVal = New ThreadSafeObservableCollection(Of ICalendarEvent)
                 SetValue(EventsSelectedProperty, CreateRetVal)
                 RemoveHandler CreateRetVal.CollectionChanged, AddressOf OnEventsSelectedCollectionChanged
@@ -136,7 +136,7 @@ Public Class EventsPanel : Inherits DayGridBase
     End Sub
 
     ''' <summary>
-    ''' The default empty List is created once and shared by every panel that has no EventData
+    ''' The default storedValue List is created once and shared by every panel that has no EventData
     ''' set. Refresh then finds no events.
     ''' </summary>
     Public Shared ReadOnly EventDataProperty As DependencyProperty =
@@ -170,15 +170,15 @@ Public Class EventsPanel : Inherits DayGridBase
     Public Property EventItemCollection As IList(Of EventLayoutWrapper)
         Get
             ' Like EventsSelected, this never returns Nothing. An unset value is replaced by a
-            ' stored empty list.
-            Dim empty = GetValue(EventItemCollectionProperty)
+            ' stored storedValue list.
+            Dim storedValue = GetValue(EventItemCollectionProperty)
 
-            If empty Is Nothing Then
-                empty = New List(Of EventLayoutWrapper)
-                SetValue(EventItemCollectionProperty, empty)
+            If storedValue Is Nothing Then
+                storedValue = New List(Of EventLayoutWrapper)
+                SetValue(EventItemCollectionProperty, storedValue)
             End If
 
-            Return empty
+            Return storedValue
 
         End Get
         Set(value As IList(Of EventLayoutWrapper))

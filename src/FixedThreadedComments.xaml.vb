@@ -228,14 +228,14 @@ Public Class FixedThreadedComments
                                                                    " at " + commentItemBeingDeleted.CommentDate.ToShortTimeString
 
                     'Disable the button's command (to prevent change of state due to dirty cascade)
-                    Dim commandUponfinal As ICommand = deleteButton.Command
+                    Dim deleteCommand As ICommand = deleteButton.Command
                     ' The command stays detached until OnDeleteMessageBoxClosed restores it. If
                     ' that callback is never reached, the button stays without a command.
                     deleteButton.Command = Nothing
 
                     ' Item3 is the item that was in edit mode, or Nothing. A "No" answer uses it
                     ' to reopen that edit.
-                    Dim passedParameter As Tuple(Of Button, ICommand, CommentItem) = New Tuple(Of Button, ICommand, CommentItem)(deleteButton, commandUponfinal, editedCommentItem)
+                    Dim passedParameter As Tuple(Of Button, ICommand, CommentItem) = New Tuple(Of Button, ICommand, CommentItem)(deleteButton, deleteCommand, editedCommentItem)
 
                     'if this is a new record with no text, we want to avoid the message box confirmation
                     If commentItemBeingDeleted.IsNew AndAlso String.IsNullOrWhiteSpace(commentItemBeingDeleted.PreviousCommentText) Then

@@ -152,11 +152,11 @@ Public Class FocusHelper
         Dim element As FrameworkElement = TryCast(sender, FrameworkElement)
         If element Is Nothing Then Return
 
-        Dim tabConroll As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
+        Dim parentPopup As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
 
         ' Inside a PopupContainer, focus waits until the element becomes visible. The Loaded
         ' handler is removed so this setup happens only once.
-        If tabConroll IsNot Nothing Then
+        If parentPopup IsNot Nothing Then
             RemoveHandler element.Loaded, AddressOf OnElementLoaded
             RemoveHandler element.IsVisibleChanged, AddressOf OnElementIsVisibleChanged
             ' Removing the handler before adding it keeps a single copy when this runs more than
@@ -185,20 +185,20 @@ Public Class FocusHelper
             RemoveHandler _focusElement.LostKeyboardFocus, AddressOf OnLostKeyBoardFocus
             AddHandler _focusElement.LostKeyboardFocus, AddressOf OnLostKeyBoardFocus
         ElseIf TypeOf _focusElement Is RadioButton Then
-            Dim cbox As RadioButton = TryCast(_focusElement, RadioButton)
-            Dim rect As Rectangle = DirectCast(cbox.Template.FindName("Rectangle", cbox), Rectangle)
+            Dim radioButton As RadioButton = TryCast(_focusElement, RadioButton)
+            Dim rect As Rectangle = DirectCast(radioButton.Template.FindName("Rectangle", radioButton), Rectangle)
             If rect IsNot Nothing Then
-                If cbox.HasContent = True Then rect.Visibility = Windows.Visibility.Visible
+                If radioButton.HasContent = True Then rect.Visibility = Windows.Visibility.Visible
             End If
             RemoveHandler _focusElement.LostKeyboardFocus, AddressOf OnLostKeyBoardFocus
             AddHandler _focusElement.LostKeyboardFocus, AddressOf OnLostKeyBoardFocus
         ElseIf TypeOf _focusElement Is Button Then
-            Dim cbox As Button = TryCast(_focusElement, Button)
-            Dim rect As Rectangle = DirectCast(cbox.Template.FindName("Rectangle", cbox), Rectangle)
+            Dim button As Button = TryCast(_focusElement, Button)
+            Dim rect As Rectangle = DirectCast(button.Template.FindName("Rectangle", button), Rectangle)
             If rect IsNot Nothing Then
-                If cbox.HasContent = True Then rect.Visibility = Windows.Visibility.Visible
+                If button.HasContent = True Then rect.Visibility = Windows.Visibility.Visible
             End If
-            Dim border As Border = DirectCast(cbox.Template.FindName("border1", cbox), Border)
+            Dim border As Border = DirectCast(button.Template.FindName("border1", button), Border)
             If border IsNot Nothing Then
                 border.BorderBrush = rect.Stroke
             End If
@@ -222,20 +222,20 @@ Public Class FocusHelper
                 rect.Visibility = Windows.Visibility.Hidden
             End If
         Else
-            Dim chkbox2 As RadioButton = TryCast(sender, RadioButton)
-            If chkbox2 IsNot Nothing Then
-                Dim rect As Rectangle = DirectCast(chkbox2.Template.FindName("Rectangle", chkbox2), Rectangle)
+            Dim radioButton As RadioButton = TryCast(sender, RadioButton)
+            If radioButton IsNot Nothing Then
+                Dim rect As Rectangle = DirectCast(radioButton.Template.FindName("Rectangle", radioButton), Rectangle)
                 If rect IsNot Nothing Then
                     rect.Visibility = Windows.Visibility.Hidden
                 End If
             Else
-                Dim chkbox3 As Button = TryCast(sender, Button)
-                If chkbox3 IsNot Nothing Then
-                    Dim rect As Rectangle = DirectCast(chkbox3.Template.FindName("Rectangle", chkbox3), Rectangle)
+                Dim button As Button = TryCast(sender, Button)
+                If button IsNot Nothing Then
+                    Dim rect As Rectangle = DirectCast(button.Template.FindName("Rectangle", button), Rectangle)
                     If rect IsNot Nothing Then
                         rect.Visibility = Windows.Visibility.Hidden
                     End If
-                    Dim border As Border = DirectCast(chkbox3.Template.FindName("border1", chkbox3), Border)
+                    Dim border As Border = DirectCast(button.Template.FindName("border1", button), Border)
                     If border IsNot Nothing Then
                         border.BorderBrush = System.Windows.Media.Brushes.White
                     End If
@@ -254,9 +254,9 @@ Public Class FocusHelper
         Dim isVisible As Boolean = If((e.NewValue IsNot Nothing AndAlso e.NewValue.[GetType]() Is GetType(Boolean)), CBool(e.NewValue), False)
 
         If isVisible Then
-            Dim parentTab As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
+            Dim parentPopup As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
 
-            If parentTab IsNot Nothing Then
+            If parentPopup IsNot Nothing Then
                 Keyboard.Focus(element)
                 SetDefaultFocusStyle(element)
             End If
@@ -305,12 +305,12 @@ Public Class FocusHelper
             FocusManager.SetIsFocusScope(focusScope, True)
         End If
 
-        Dim tabConroll As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
+        Dim parentPopup As PopupContainer = FindLogicalParent(Of PopupContainer)(element)
 
         'Set the focus on this object if:
         '  a) There is no tab control containing this object
         '  b) There is a tab control containing this object, but it is visible
-        If tabConroll Is Nothing OrElse (tabConroll IsNot Nothing AndAlso tabConroll.Visibility = Visibility.Visible) Then
+        If parentPopup Is Nothing OrElse (parentPopup IsNot Nothing AndAlso parentPopup.Visibility = Visibility.Visible) Then
             Keyboard.Focus(element)
         End If
     End Sub
@@ -566,8 +566,8 @@ Public Class FocusHelper
         isTextBoxFocused = _txtBox.IsKeyboardFocusWithin
 
         ' Read-only groups never move focus automatically.
-        Dim readOnly__1 As Boolean = CBool(_txtBox.GetValue(SecurityBehaviors.GroupReadOnlyProperty))
-        If readOnly__1 Then
+        Dim isGroupReadOnly As Boolean = CBool(_txtBox.GetValue(SecurityBehaviors.GroupReadOnlyProperty))
+        If isGroupReadOnly Then
             Return
         End If
         If CBool(_txtBox.GetValue(TrimSpacesInTextboxProperty)) Then
@@ -641,8 +641,8 @@ Public Class FocusHelper
         'Ensure there is a max length applied to the textbox
         isTextBoxFocused = _txtBox.IsKeyboardFocusWithin
 
-        Dim readOnly__1 As Boolean = CBool(_txtBox.GetValue(SecurityBehaviors.GroupReadOnlyProperty))
-        If readOnly__1 Then
+        Dim isGroupReadOnly As Boolean = CBool(_txtBox.GetValue(SecurityBehaviors.GroupReadOnlyProperty))
+        If isGroupReadOnly Then
             Return
         End If
         If Not _txtBox.Text.Length < _txtBox.MaxLength Then

@@ -279,7 +279,6 @@ Public Class DollarInMillions : Implements IValueConverter
         Try
             ' Divides by 1000000, so 2,500,000 gives 2.5, and ConvertBack multiplies 2.5 back to
             ' 2,500,000. Unconvertible values pass through unchanged.
-            Dim resultValue As Double = CDbl(value) / 1000000
             Return CDbl(value) / 1000000
         Catch ex As Exception
 

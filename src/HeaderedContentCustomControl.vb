@@ -10,7 +10,7 @@ Public Class HeaderedContentCustomControl
                   DependencyProperty.Register("IsRequired", _
                         GetType(Boolean), _
                         GetType(HeaderedContentCustomControl), _
-                        New FrameworkPropertyMetadata(CType(False, Boolean), _
+                        New FrameworkPropertyMetadata(False, _
                         AddressOf IsRequired_PropertyChanged))
 
     ''' <summary>

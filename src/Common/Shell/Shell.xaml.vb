@@ -141,8 +141,8 @@ Public Class ShellPage
     End Sub
 
     Public Function GetVersioningService(vdir As String) As IVersioningDataService
-        Dim auditingServiceURi As String = vdir & "/VersioningDataService.svc"
-        Dim versioningDS As New VersioningDataService.VersioningDataServiceClient("WSHttpBinding_IVersioningDataService", auditingServiceURi)
+        Dim versioningServiceUri As String = vdir & "/VersioningDataService.svc"
+        Dim versioningDS As New VersioningDataService.VersioningDataServiceClient("WSHttpBinding_IVersioningDataService", versioningServiceUri)
         Dim cb = New System.ServiceModel.Channels.CustomBinding("HttpBindingSecureTimeSkew")
 
         ' All endpoint and contract behavior changes must happen before CreateChannel, because the
@@ -880,7 +880,7 @@ Public Class ShellPage
 
 
 #Region "SetKeyEvents"
-    '13399    Shortcut Key events for Navigation Modes
+    'Shortcut Key events for Navigation Modes
     Public Shared Sub OnKeyUpEvent(sender As Object, e As KeyEventArgs)
         If (Keyboard.IsKeyDown(Key.LeftShift) Or Keyboard.IsKeyDown(Key.RightShift)) AndAlso
             (Keyboard.IsKeyDown(Key.LeftCtrl) Or Keyboard.IsKeyDown(Key.RightCtrl)) Then
