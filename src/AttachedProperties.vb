@@ -10,7 +10,6 @@ Public Class AttachedProperties
     ''' focus control on gotFocus
     ''' </summary>
 
-    '14.1.31.28 - Added for EMR-695 - Tech Story - UI-Auto select the name of the DID when user enters in DID field in Inmate Search -  Allow auto select on Inmate Search
     Public Shared ReadOnly AutoSelectTextProperty _
          As DependencyProperty =
              DependencyProperty.RegisterAttached("AutoSelectText",

@@ -346,7 +346,6 @@ Public Class ParticipantHeaderIcon
 		' Matching uses exact strings. Every status except "Issued" and "Available" maps to
 		' the red icon and differs only in its tooltip.
 		Select Case CStr(e.NewValue)
-			' CHG-1740 - FoodScriptInfo should show status always for earliest month
 			Case "Issued"
 				ImagePath = "/Resources/Images/BlueCircleSmall.png"
 				m_FirstMonthFoodIssuanceStatusIconToolTip = "Issued"
@@ -415,7 +414,6 @@ Public Class ParticipantHeaderIcon
 		' icon appears only for an active participant.
 		Select Case CStr(e.NewValue)
 			Case "Issued"
-				'CHG0033629
 				ImagePath = "/Resources/Images/BlueCircleSmall.png"
 				m_SecondMonthFoodIssuanceStatusIconToolTip = "Issued"
 			Case "Available"
@@ -484,7 +482,6 @@ Public Class ParticipantHeaderIcon
 		' icon without checking PersonStatus.
 		Select Case CStr(e.NewValue)
 			Case "Issued"
-				'CHG0033629
 				ImagePath = "/Resources/Images/BlueCircleSmall.png"
 				m_ThirdMonthFoodIssuanceStatusIconToolTip = "Issued"
 			Case "Available"

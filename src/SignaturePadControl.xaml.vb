@@ -139,7 +139,6 @@ Public Partial Class SignaturePadView
             errorString = StringTable.Signature.ErrorMessages.ControlNotInitializedError
         End If
 
-        'Respond to PMS-654.
         If e.Callback IsNot Nothing Then
             e.Callback(New SignaturePadResponseEventArgs(connectionOpen, errorString))
         End If
@@ -148,7 +147,7 @@ Public Partial Class SignaturePadView
 #End Region
 #Region "Subject to OnChanged Dependency Property Event"
     Private Sub OnCloseConnection(ByVal param As Object)
-        'PBI 455299: If there is an error during clean up, someone wants to log it (?).
+        ' Errors during clean up are swallowed, not logged.
         Try
             ' If the pad control is Nothing, this throws and the exception is caught below, so
             ' the request has no effect.
@@ -167,7 +166,7 @@ Public Partial Class SignaturePadView
         Dim SavedStatus As Boolean = False
         Dim FilePath As String = Nothing
         Try
-            'PBI 419840: Eliminate silent failure of signature save to file.
+            ' Every failure is reported through the callback, never dropped silently.
             If (m_SignaturePadAxCtrl IsNot Nothing) Then
                 If Not String.IsNullOrEmpty(e.ParamString) Then
                     ' On the failure branches and on an exception, the second value of the
@@ -184,7 +183,6 @@ Public Partial Class SignaturePadView
         Catch ex As Exception
             FilePath = ex.Message()
         Finally
-            'Respond to PMS-654.
             If e.Callback IsNot Nothing Then
                 ' This runs in Finally, so the caller gets exactly one response on every path,
                 ' including an exception.
@@ -199,7 +197,7 @@ Public Partial Class SignaturePadView
 
 #Region "Subject to OnChanged Dependency Property Event"
     Private Sub OnClear(ByVal param As Object)
-        'PBI 455299: If there is an error, someone wants to log it (?).
+        ' Errors are swallowed, not logged.
         Try
             m_SignaturePadAxCtrl.ClearSignature()
             SignatureView.Source = Nothing
@@ -219,7 +217,7 @@ Public Partial Class SignaturePadView
 #End Region
 #Region "Subject to OnChanged Dependency Property Event"
     Private Sub OnClearSignature(sender As Object, e As DependencyPropertyChangedEventArgs)
-        'PBI 455299: If there is an error, someone wants to log it (?).
+        ' Errors are swallowed, not logged.
         Try
             ' IsVisibleChanged fires on both show and hide; the signature is cleared only when
             ' the control becomes hidden.
@@ -238,7 +236,7 @@ Public Partial Class SignaturePadView
 
 #Region "Signature PadControl Event Handlers"
 
-    'PBI 455299: Loaded/Unloaded events are needed; otherwise, if the VM is shared,
+    'Loaded/Unloaded events are needed; otherwise, if the VM is shared,
     '  you get multiple subscriptions to the same event.
     Private Sub SignaturePadControl_Loaded(sender As Object, e As RoutedEventArgs)
         ' Subscribe builds a new pad control and host child each time, so this guard keeps one

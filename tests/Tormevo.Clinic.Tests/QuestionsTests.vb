@@ -51,7 +51,7 @@ Public Class QuestionsTests
         Assert.True(questions(1).QuestionAnswers(1).IsFreeForm)
         ' A free-text question without listed answers gets one to hold its text.
         Assert.True(Assert.Single(questions(3).QuestionAnswers).IsFreeForm)
-        ' The view's child lookup as mended: a top-level question (parent Nothing) compares
+        ' The view's child lookup (Equals, not =): a top-level question (parent Nothing) compares
         ' False instead of throwing, and children are found by their parent's ID.
         Assert.Throws(Of InvalidOperationException)(Function() questions.Where(Function(q) q.QuestionParentID = top.ID).ToList())
         Assert.Equal(2, Assert.Single(questions.Where(Function(q) q.QuestionParentID.Equals(top.ID))).ID)

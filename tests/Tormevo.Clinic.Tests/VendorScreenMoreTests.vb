@@ -5,7 +5,7 @@ Imports Tormevo.Clinic.ViewModel.Events
 Imports Tormevo.ProxyService
 Imports Xunit
 
-''' <summary>The vendor screens of issue 14 after the application screens, each on a server of its own.</summary>
+''' <summary>The remaining vendor screens (after the application screens), each on a server of its own.</summary>
 Public Class VendorScreenMoreTests
     Implements IDisposable
 
