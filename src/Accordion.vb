@@ -42,7 +42,7 @@ Public Class Accordion
 
     Protected Sub InitializeAccordion()
         For Each es In Me.Children
-            Dim ex = TryCast(CType(es, UIElement), Expander)
+            Dim ex = TryCast(es, Expander)
             AddHandler ex.Expanded, AddressOf SelectedExpander_Expanded
         Next
     End Sub

@@ -237,7 +237,7 @@ Public Class AdornedPanelService
 
     ' Content that is already a CalloutContentControl is used as is rather than wrapped.
     If TypeOf toolTipContent Is CalloutContentControl Then
-      contentControl = CType(toolTipContent, CalloutContentControl)
+      contentControl = toolTipContent
     Else
       contentControl = New CalloutContentControl()
       contentControl.Content = Element.GetValue(PanelContentProperty)
@@ -268,7 +268,7 @@ Public Class AdornedPanelService
 
     ' This is the page's layer, the same one the removal at the start of this method works on, not
     ' a layer found from Element.
-    Dim aLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(CType(ShellPage.CurrentPage, Visual))
+    Dim aLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(ShellPage.CurrentPage)
     aLayer.Add(Tooltip)
 
   End Sub
@@ -301,7 +301,7 @@ Public Class AdornedPanelService
     ' constructor.
     Tooltip.DisplayTime = DisplayDuration
 
-    Dim aLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(CType(ShellPage.CurrentPage, Visual))
+    Dim aLayer As AdornerLayer = AdornerLayer.GetAdornerLayer(ShellPage.CurrentPage)
     aLayer.Add(Tooltip)
 
   End Sub
@@ -548,7 +548,7 @@ Public Class AdornedPanelService
   ''' element by hash code.
   ''' </summary>
   Public Sub RemoveAdornedPanelFromElement(ByVal Element As FrameworkElement)
-    Dim layer As AdornerLayer = AdornerLayer.GetAdornerLayer(CType(ShellPage.CurrentPage, Visual))
+    Dim layer As AdornerLayer = AdornerLayer.GetAdornerLayer(ShellPage.CurrentPage)
 
     If layer Is Nothing Then Exit Sub
 

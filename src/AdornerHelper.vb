@@ -509,16 +509,14 @@ Sub New(ByVal adornedElement As UIElement)
                 Else
                     Dim ContentWidth = m_ContentPresenter.DesiredSize.Width
                     Dim AdornedWidth = AdornedElement.ActualWidth
-                    Dim XDegree = AdornedWidth - ContentWidth
-                    Return XDegree + OffsetX
+                    Return AdornedWidth - ContentWidth + OffsetX
                 End If
 
             Case HorizontalAlignment.Center
                 Dim ContentWidth = m_ContentPresenter.DesiredSize.Width
                 Dim AdornedWidth = AdornedElement.ActualWidth
                 ' Example: adorned element 200 wide, content 80 wide gives 60.
-                Dim XDegree = (AdornedWidth / 2) - (ContentWidth / 2)
-                Return XDegree + OffsetX
+                Return (AdornedWidth / 2) - (ContentWidth / 2) + OffsetX
             Case HorizontalAlignment.Stretch
                 Dim AnchorStretch As Boolean = True
                 Return 20
@@ -551,14 +549,12 @@ Sub New(ByVal adornedElement As UIElement)
                     Case Else
                         Dim ContentHeight = m_ContentPresenter.DesiredSize.Height
                         Dim AdornedHeight = AdornedElement.ActualHeight
-                        Dim XDegree2 = AdornedHeight - ContentHeight
-                        Return XDegree2 + OffsetY
+                        Return AdornedHeight - ContentHeight + OffsetY
                 End Select
             Case VerticalAlignment.Center
                 Dim ContentHeight = m_ContentPresenter.DesiredSize.Height ' The content's Height
                 Dim AdornedHeight = AdornedElement.ActualHeight ' The AdornedElement's Height
-                Dim XDegree2 = (AdornedHeight / 2) - (ContentHeight / 2)
-                Return XDegree2 + OffsetY
+                Return (AdornedHeight / 2) - (ContentHeight / 2) + OffsetY
             Case VerticalAlignment.Stretch
                 ' Whilst stretching the control X,Y,should be taken from the AdornedElement's origin
                 Return 0.0R

@@ -209,8 +209,7 @@ Public Class AdorningPanel
     Public ReadOnly Property CloseCommand As ICommand
         Get
             ' Each read returns a new command. Running it disposes the panel.
-            Dim objICommand As System.Action(Of Object) = AddressOf OnClose
-            Return New ViewModel.RelayCommand(objICommand)
+            Return New ViewModel.RelayCommand(AddressOf OnClose)
         End Get
     End Property
     Private ReadOnly Property CalloutVerticalOffset As Double

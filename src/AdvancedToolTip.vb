@@ -138,7 +138,7 @@ Public Class AdvancedToolTip
             ' in.
             t.DisplayTime = CInt(Element.GetValue(AdvancedToolTip.DisplayDurationProperty))
             ' The callout goes on the current page's adorner layer, not the element's own.
-            Dim a As AdornerLayer = AdornerLayer.GetAdornerLayer(CType(ShellPage.CurrentPage, Visual))
+            Dim a As AdornerLayer = AdornerLayer.GetAdornerLayer(ShellPage.CurrentPage)
             a.Add(t)
 
         End If

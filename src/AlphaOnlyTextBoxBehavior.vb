@@ -55,12 +55,12 @@ Public NotInheritable Class AlphaOnlyTextBoxBehavior
     ' Disallow the paste from occurring if any non-alphabetic data is in the clipboard.
     Private Shared Sub OnClipboardPaste(ByVal sender As Object, ByVal e As DataObjectPastingEventArgs)
         ' Empty, missing or non-string clipboard data falls through to the cancel below.
-        Dim isText As String = TryCast(e.SourceDataObject.GetData(e.FormatToApply), String)
+        Dim pastedText As String = TryCast(e.SourceDataObject.GetData(e.FormatToApply), String)
 
-        If Not String.IsNullOrEmpty(isText) Then
+        If Not String.IsNullOrEmpty(pastedText) Then
             ' Char.IsLetter rejects spaces, so pasting two words is cancelled even though Space
             ' can be typed.
-            If isText.Count(Function(ch) (Not Char.IsLetter(ch))) = 0 Then
+            If pastedText.Count(Function(ch) (Not Char.IsLetter(ch))) = 0 Then
                 Return
             End If
         End If

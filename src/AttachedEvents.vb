@@ -134,7 +134,7 @@ Public Class AttachedEvents
         ' A command runs only for events whose sender is the associated element.
         If sender Is AssociatedObject Then
             ' The command is read from this behavior's own value of dp.
-            Dim c As ICommand = TryCast(GetValue(DirectCast(dp, DependencyProperty)), ICommand)
+            Dim c As ICommand = TryCast(GetValue(dp), ICommand)
             If c IsNot Nothing Then
                 ' The array is passed as a single object, so CanExecute and Execute both get the
                 ' whole array, for example {sender, e}, not just the event args.

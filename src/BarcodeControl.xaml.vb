@@ -50,7 +50,7 @@ Partial Public Class BarcodeControl
 
             ' Claim it for exclusive use. Handle a failure condition.
             m_ActiveScanner.Open()
-            m_ActiveScanner.Claim(CInt(1000))
+            m_ActiveScanner.Claim(1000)
 
             ' Enable the scanner to begin decoding barcodes.
             m_ActiveScanner.DecodeData = True

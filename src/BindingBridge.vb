@@ -35,8 +35,8 @@ Public Class BindingBridge
     ''' FrameworkElements, are ignored.
     ''' </summary>
     Private Shared Sub OnMappingsChanged(ByVal target As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
-        Dim commands As BindingBridgeCollection = TryCast(e.NewValue, BindingBridgeCollection)
-        If commands Is Nothing Then
+        Dim items As BindingBridgeCollection = TryCast(e.NewValue, BindingBridgeCollection)
+        If items Is Nothing Then
             Return
         End If
 
@@ -45,11 +45,11 @@ Public Class BindingBridge
             Return
         End If
 
-        For Each command As BindingBridgeItem In commands
-            command.Source = fe
+        For Each item As BindingBridgeItem In items
+            item.Source = fe
         Next
 
-        Dim notify As INotifyCollectionChanged = TryCast(commands, INotifyCollectionChanged)
+        Dim notify As INotifyCollectionChanged = TryCast(items, INotifyCollectionChanged)
         If notify IsNot Nothing Then
             AddHandler notify.CollectionChanged, Sub(sender As Object, args As NotifyCollectionChangedEventArgs)
                                                      If args.NewItems Is Nothing Then

@@ -71,22 +71,22 @@ Public Class BindingErrorTraceListener
         Dispatcher.CurrentDispatcher.BeginInvoke(
             New ParameterlessAction(
             Sub()
-                Dim ViewModel As String
+                Dim ViewName As String
                 ' Any failure reading the current page falls back to an empty name, so the error
                 ' is still reported.
                 Try
                     If NavigationManager.CurrentPage IsNot Nothing Then
-                        ViewModel = NavigationManager.CurrentPage.View
+                        ViewName = NavigationManager.CurrentPage.View
                     Else
-                        ViewModel = ""
+                        ViewName = ""
                     End If
                 Catch ex As Exception
-                    ViewModel = ""
+                    ViewName = ""
                 End Try
 
                 ' With no current page, the text begins "CurrentPage.View=;" followed by the
                 ' buffered message.
-                Dim DebugInfo = "CurrentPage.View=" & ViewModel & ";" & FullMessage
+                Dim DebugInfo = "CurrentPage.View=" & ViewName & ";" & FullMessage
 
                 ' m_Window is never cleared, so only the first error creates and shows the window.
                 If m_Window Is Nothing Then

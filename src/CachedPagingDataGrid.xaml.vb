@@ -102,7 +102,7 @@ Public Class CachedPagingDataGrid
             SetValue(SliderIsDraggingProperty, aValue)
         End Set
     End Property
-    Private Shared ReadOnly SliderIsDraggingProperty As DependencyProperty = DependencyProperty.Register("SliderIsDragging", GetType(Boolean), GetType(CachedPagingDataGrid), New PropertyMetadata(CType(False, Object), AddressOf SliderIsDraggingChangedCallback))
+    Private Shared ReadOnly SliderIsDraggingProperty As DependencyProperty = DependencyProperty.Register("SliderIsDragging", GetType(Boolean), GetType(CachedPagingDataGrid), New PropertyMetadata(False, AddressOf SliderIsDraggingChangedCallback))
     Private Shared Sub SliderIsDraggingChangedCallback(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         DirectCast(sender, CachedPagingDataGrid).OnSliderIsDraggingChanged(CType(e.OldValue, Boolean), CType(e.NewValue, Boolean))
     End Sub
@@ -144,7 +144,7 @@ Public Class CachedPagingDataGrid
             SetValue(PagingControlsVisiblePropertyKey, aValue)
         End Set
     End Property
-    Private Shared ReadOnly PagingControlsVisiblePropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly("PagingControlsVisible", GetType(Boolean), GetType(CachedPagingDataGrid), New PropertyMetadata(CType(False, Object), AddressOf PagingControlsVisibleChangedCallback))
+    Private Shared ReadOnly PagingControlsVisiblePropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly("PagingControlsVisible", GetType(Boolean), GetType(CachedPagingDataGrid), New PropertyMetadata(False, AddressOf PagingControlsVisibleChangedCallback))
     Private Shared ReadOnly PagingControlsVisibleProperty As DependencyProperty = PagingControlsVisiblePropertyKey.DependencyProperty
     Private Shared Sub PagingControlsVisibleChangedCallback(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         DirectCast(sender, CachedPagingDataGrid).OnPagingControlsVisibleChanged(CType(e.OldValue, Boolean), CType(e.NewValue, Boolean))

@@ -261,10 +261,10 @@ Public Class CalendarEventAttendeesToFirstNameListConverter
         Dim returnString As New StringBuilder
 
         ' Counts distinct last names, not attendees. The count is zero only for an empty list.
-        Dim numberTormevoSystemAuthors As Integer = sourceList.Select(Function(contact) contact.LastName).Distinct().Count()
+        Dim distinctLastNameCount As Integer = sourceList.Select(Function(contact) contact.LastName).Distinct().Count()
 
-        If numberTormevoSystemAuthors > 0 Then
-            If numberTormevoSystemAuthors = 1 Then 'if there's one, get the name of each of them
+        If distinctLastNameCount > 0 Then
+            If distinctLastNameCount = 1 Then 'if there's one, get the name of each of them
                 For Each thisAttendee As CalendarContact In sourceList
                     returnString.Append(thisAttendee.FirstName & ", ")
                 Next

@@ -24,10 +24,10 @@ Public Class CalloutContentControl
 	DependencyProperty = DependencyProperty.Register("AnchorVerticalHeight", GetType(Double), GetType(CalloutContentControl), New FrameworkPropertyMetadata(CType(10, Double), FrameworkPropertyMetadataOptions.AffectsArrange))
 
 	Public Shared ReadOnly AncorHorizontalPositionProperty As _
-	DependencyProperty = DependencyProperty.Register("AncorHorizontalPosition", GetType(Double), GetType(FrameworkElement), New FrameworkPropertyMetadata(CType(0.1, Double), FrameworkPropertyMetadataOptions.AffectsArrange))
+	DependencyProperty = DependencyProperty.Register("AncorHorizontalPosition", GetType(Double), GetType(FrameworkElement), New FrameworkPropertyMetadata(0.1, FrameworkPropertyMetadataOptions.AffectsArrange))
 
 	Public Shared ReadOnly IsDropStyleProperty As _
-	DependencyProperty = DependencyProperty.Register("IsDropStyle", GetType(Boolean), GetType(CalloutContentControl), New FrameworkPropertyMetadata(CType(True, Boolean), FrameworkPropertyMetadataOptions.AffectsArrange))
+	DependencyProperty = DependencyProperty.Register("IsDropStyle", GetType(Boolean), GetType(CalloutContentControl), New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.AffectsArrange))
 
 	
 
@@ -97,7 +97,7 @@ Public Class CalloutContentControl
 		End Set
 	End Property
 
-	Private Shared ReadOnly IsFixedSizePropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly(NameOf(IsFixedSize), GetType(Boolean), GetType(CalloutContentControl), New FrameworkPropertyMetadata(CType(False, Boolean)))
+	Private Shared ReadOnly IsFixedSizePropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly(NameOf(IsFixedSize), GetType(Boolean), GetType(CalloutContentControl), New FrameworkPropertyMetadata(False))
 	Public Shared ReadOnly IsFixedSizeProperty As DependencyProperty = IsFixedSizePropertyKey.DependencyProperty
 	Public ReadOnly Property IsFixedSize As Boolean
 		Get
@@ -120,9 +120,9 @@ Public Class CalloutContentControl
 	''' negative value, including the default -1, clears it.
 	''' </summary>
 	Public Shared Sub OnFixedHeightChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-		Dim foo = TryCast(d, CalloutContentControl)
-		If foo Is Nothing Then Return
-		foo.OnFixedHeightChanged(e)
+		Dim callout = TryCast(d, CalloutContentControl)
+		If callout Is Nothing Then Return
+		callout.OnFixedHeightChanged(e)
 	End Sub
 	Public Sub OnFixedHeightChanged(e As DependencyPropertyChangedEventArgs)
 		If CDbl(e.NewValue) < 0 Then
@@ -151,9 +151,9 @@ Public Class CalloutContentControl
 		End Set
 	End Property
 	Public Shared Sub OnFixedWidthChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-		Dim foo = TryCast(d, CalloutContentControl)
-		If foo Is Nothing Then Return
-		foo.OnFixedWidthChanged(e)
+		Dim callout = TryCast(d, CalloutContentControl)
+		If callout Is Nothing Then Return
+		callout.OnFixedWidthChanged(e)
 	End Sub
 	Public Sub OnFixedWidthChanged(e As DependencyPropertyChangedEventArgs)
 		If CDbl(e.NewValue) < 0 Then
@@ -230,24 +230,24 @@ Public Class CalloutContentControl
 		' AnchorVerticalHeight above the top, and the other style puts it that far below the
 		' bottom. With 10 and Height 102, drop style gives about -0.098 and the other gives about
 		' 1.098. A height of 0 places it exactly on the edge, at 0 or 1.
-		Dim NulHeight As Double = 0.0
+		Dim AnchorY As Double = 0.0
 
 		If IsDropStyle Then
 			If AnchorVerticalHeight = 0 Then
-				NulHeight = 0
+				AnchorY = 0
 			Else
-				NulHeight = (-(AnchorVerticalHeight / Me.Height))
+				AnchorY = (-(AnchorVerticalHeight / Me.Height))
 			End If
 		Else
 			If AnchorVerticalHeight = 0 Then
-				NulHeight = 1
+				AnchorY = 1
 			Else
-				NulHeight = (1 + AnchorVerticalHeight / Me.Height)
+				AnchorY = (1 + AnchorVerticalHeight / Me.Height)
 			End If
 		End If
 		' The template must supply Part_CalloutControl, because this line assumes CalloutControl
 		' is not Nothing.
-		CalloutControl.AnchorPoint = New Point(AncorHorizontalPosition, NulHeight)
+		CalloutControl.AnchorPoint = New Point(AncorHorizontalPosition, AnchorY)
 
 		Return MyBase.ArrangeOverride(arrangeBounds)
 

@@ -5,23 +5,23 @@ Public Class InvertAdditiveDoubleConverter
 
   Private Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
     ' Value must be a boxed Double; other types throw.
-    Dim wholeNumber As Double = DirectCast(value, Double)
+    Dim result As Double = DirectCast(value, Double)
     Dim param As Double =  CType(parameter, Double)
     Try
       If param <> 0 Then
-        wholeNumber = wholeNumber + param
+        result = result + param
       End If
     Catch ex As Exception
     End Try
     ' Example: value 5, parameter 2 returns -7.
-    wholeNumber = wholeNumber * -1
-    Return wholeNumber
+    result = result * -1
+    Return result
   End Function
 
   Private Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-    Dim wholeNumber As  Double = DirectCast(value, Double)
+    Dim result As  Double = DirectCast(value, Double)
     ' Offset isn't removed; inverts Convert only when parameter is zero.
-    wholeNumber = wholeNumber * -1
-    Return wholeNumber
+    result = result * -1
+    Return result
   End Function
 End Class

@@ -347,13 +347,13 @@ Public NotInheritable Class KeyBindingHelper
             ' With validations in the footer, the first press minimizes any open summary. Only
             ' when none was open is the footer list hidden.
             If pageViewModel.ShowValidationsInFooter Then
-                Dim foundSomethingToMinimize As Boolean = IsValidationErrorSummaryVisible(sender)
+                Dim foundSomethingToMinimize As Boolean = MinimizeValidationErrorSummaries(sender)
                 If Not foundSomethingToMinimize Then
                     pageViewModel.HideValidationsInFooterCommand.Execute(Nothing)
                 End If
             Else
                 ' Called for its minimizing side effect; the result is not needed here.
-                IsValidationErrorSummaryVisible(sender)
+                MinimizeValidationErrorSummaries(sender)
             End If
         End If
         ' Alt+Left arrives as Key.System with the real key in SystemKey. Both keys are swallowed
@@ -495,7 +495,7 @@ Public NotInheritable Class KeyBindingHelper
     ''' Part_ViewBaseTopMostGrid and Part_ViewBaseValidationErrorSummary; the popup summary may be
     ''' absent.
     ''' </summary>
-    Private Shared Function IsValidationErrorSummaryVisible(ByVal sender As Object) As Boolean
+    Private Shared Function MinimizeValidationErrorSummaries(ByVal sender As Object) As Boolean
         Dim _CurrentPage As Page = TryCast(sender, Page)
         If _CurrentPage Is Nothing Then
             Return False

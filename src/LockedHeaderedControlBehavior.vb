@@ -34,9 +34,9 @@ Public NotInheritable Class LockedHeaderedControlBehavior
             AddHandler headeredcontrol.Loaded, New RoutedEventHandler(AddressOf OnLockedHeaderedContentControlLoaded)
         Else
             ' Hiding happens at once, and only if the part is already in the visual tree.
-            Dim thumb = TryCast(FindPartByName(headeredcontrol, "PART_LockedIcon"), Image)
-            If thumb IsNot Nothing Then
-                thumb.Visibility = Visibility.Collapsed
+            Dim lockedIcon = TryCast(FindPartByName(headeredcontrol, "PART_LockedIcon"), Image)
+            If lockedIcon IsNot Nothing Then
+                lockedIcon.Visibility = Visibility.Collapsed
             End If
         End If
     End Sub
@@ -44,9 +44,9 @@ Public NotInheritable Class LockedHeaderedControlBehavior
     Private Shared Sub OnLockedHeaderedContentControlLoaded(ByVal sender As Object, ByVal e As EventArgs)
         Dim headeredcontrol As HeaderedContentControl = TryCast(sender, HeaderedContentControl)
         If headeredcontrol Is Nothing Then Return 'craziness
-        Dim thumb = TryCast(FindPartByName(headeredcontrol, "PART_LockedIcon"), Image)
-        If thumb IsNot Nothing Then
-            thumb.Visibility = Visibility.Visible
+        Dim lockedIcon = TryCast(FindPartByName(headeredcontrol, "PART_LockedIcon"), Image)
+        If lockedIcon IsNot Nothing Then
+            lockedIcon.Visibility = Visibility.Visible
         End If
     End Sub
 

@@ -23,10 +23,10 @@ Partial Public Class MenuHelper
     ''' Hovering a top-level header opens its submenu without a click. Every MenuItem raising
     ''' MouseEnter publishes the event below, whatever its role.
     ''' </summary>
-    Public Sub OnMouseEnter(e As Object, obj As MouseEventArgs)
+    Public Sub OnMouseEnter(sender As Object, e As MouseEventArgs)
         Dim m As MenuItem
         ' The style targets MenuItem, so the sender is a MenuItem.
-        m = CType(e, MenuItem)
+        m = CType(sender, MenuItem)
         If m.Role = MenuItemRole.TopLevelHeader Then
             m.IsSubmenuOpen = True
         End If
@@ -37,9 +37,9 @@ Partial Public Class MenuHelper
     ''' Closes the hovered top-level submenu and publishes the closing event for every MenuItem
     ''' left.
     ''' </summary>
-    Public Sub OnMouseLeave(e As Object, obj As MouseEventArgs)
+    Public Sub OnMouseLeave(sender As Object, e As MouseEventArgs)
         Dim m As MenuItem
-        m = CType(e, MenuItem)
+        m = CType(sender, MenuItem)
         If m.Role = MenuItemRole.TopLevelHeader Then
             m.IsSubmenuOpen = False
         End If

@@ -86,7 +86,7 @@ Public NotInheritable Class NegativeDecimalTextBoxBehavior
                     targetBox = CType(sender, TextBox)
                     If targetBox.Text.Contains("-") Then
                         e.Handled = True
-                    ElseIf CType(sender, TextBox).Text.Trim.Length > 0 Then
+                    ElseIf targetBox.Text.Trim.Length > 0 Then
                         targetBox.Text = "-" & targetBox.Text
                         e.Handled = True
                     End If

@@ -69,7 +69,7 @@ Public NotInheritable Class NegativeNumericTextBoxBehavior
                     If targetBox.Text.Contains("-") Then
                         e.Handled = True
                     Else
-                        If CType(sender, TextBox).Text.Trim.Length > 0 Then
+                        If targetBox.Text.Trim.Length > 0 Then
                             targetBox.Text = "-" & targetBox.Text
                             e.Handled = True
                         End If

@@ -451,9 +451,9 @@ Partial Public Class PopupContainer
     Public Shared Sub OnIsContentConstrainedChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         ' When set from XAML the parent may not exist yet, so 
         ' the appropriate check will be done later in OnElementLoaded
-        Dim objContentConstrainedConstraintSet = DirectCast(d, FrameworkElement).Parent
-        If objContentConstrainedConstraintSet IsNot Nothing AndAlso TypeOf objContentConstrainedConstraintSet Is PopupContainer Then
-            Dim popup As PopupContainer = DirectCast(objContentConstrainedConstraintSet, PopupContainer)
+        Dim objParent = DirectCast(d, FrameworkElement).Parent
+        If objParent IsNot Nothing AndAlso TypeOf objParent Is PopupContainer Then
+            Dim popup As PopupContainer = DirectCast(objParent, PopupContainer)
             popup.IsContentConstrained = CBool(e.NewValue)
         Else
             Dim frameworkElement = TryCast(d, FrameworkElement)
@@ -1039,7 +1039,7 @@ Partial Public Class PopupContainer
         If Not m_AuditButton Is Nothing Then
             ' The audit button's DataContext follows the view model only once the button has been
             ' found on Loaded. Values set earlier are picked up there from AuditDetailsViewModel.
-            m_AuditButton.DataContext = CType(e.NewValue, C_CHCS.AuditDetails)
+            m_AuditButton.DataContext = e.NewValue
         End If
     End Sub
 #End Region
@@ -1483,9 +1483,9 @@ Partial Public Class PopupContainer
                 ' popup. Only a Panel's first child is checked, which matches how
                 ' PopupWrapper_Loaded picks the user control. A popup whose content is not a Panel
                 ' leaves the summary's DataContext unchanged.
-                Dim modalPopups As FrameworkElement = m_ViewBase.Popups.Where(Function(p) Convert.ToBoolean(p.GetValue(PopupContainer.ShowPopupProperty)) And Convert.ToBoolean(p.GetValue(PopupContainer.IsModalProperty))).FirstOrDefault
-                If TypeOf modalPopups Is Panel Then
-                    Dim firstContentInPanel As FrameworkElement = TryCast(CType(modalPopups, Panel).Children(0), FrameworkElement)
+                Dim firstModalPopup As FrameworkElement = m_ViewBase.Popups.Where(Function(p) Convert.ToBoolean(p.GetValue(PopupContainer.ShowPopupProperty)) And Convert.ToBoolean(p.GetValue(PopupContainer.IsModalProperty))).FirstOrDefault
+                If TypeOf firstModalPopup Is Panel Then
+                    Dim firstContentInPanel As FrameworkElement = TryCast(CType(firstModalPopup, Panel).Children(0), FrameworkElement)
                     If m_PopupValidationErrorSummary IsNot Nothing AndAlso firstContentInPanel IsNot Nothing Then
                         m_PopupValidationErrorSummary.DataContext = firstContentInPanel.DataContext
                     End If

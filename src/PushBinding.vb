@@ -15,9 +15,9 @@ Public Class PushBindingCollection
     Inherits System.Windows.FreezableCollection(Of PushBinding)
     Private m_TargetObject As FrameworkElement
 
-    Public Sub New(targetObject__1 As FrameworkElement)
+    Public Sub New(target As FrameworkElement)
 
-        Me.TargetObject = targetObject__1
+        Me.TargetObject = target
         AddHandler DirectCast(Me, System.Collections.Specialized.INotifyCollectionChanged).CollectionChanged, AddressOf Me.CollectionChanged
     End Sub
 

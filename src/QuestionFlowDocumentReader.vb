@@ -132,38 +132,38 @@ Public Class QuestionFlowDocumentReader
     End Sub
 
     Private Sub SetupQuestion(ByVal Question As QuestionVM, Optional ByVal TopLevelQuestion_Number As Integer = 0, Optional ByVal ParentQuestion As QuestionVM = Nothing)
-        Dim grid As New Paragraph
+        Dim block As New Paragraph
         Dim childQuestionNumber As Integer = 1
         ' For a type ID outside 1 to 7, the empty Paragraph created above is kept. The
         ' question still gets a named, empty block, and its children are still laid out.
         Select Case Question.QuestionTypeID
             Case 1, 2, 3, 4
-                grid = SetupMultipleChoiceQuestion(Question)
+                block = SetupMultipleChoiceQuestion(Question)
 
             Case 5
-                grid = SetupMultipleSelectQuestion(Question)
+                block = SetupMultipleSelectQuestion(Question)
 
             Case 6
-                grid = SetupFreeFormTextQuestion(Question)
+                block = SetupFreeFormTextQuestion(Question)
 
             Case 7
-                grid = SetupDropDownChoiceQuestion(Question)
+                block = SetupDropDownChoiceQuestion(Question)
         End Select
 
         ' Every question gets the handler, including ones with no children. OnUpdateChildren
         ' then finds nothing to show or hide.
         AddHandler Question.OnAnswerUpdate, AddressOf OnUpdateChildren
 
-        grid.Name = "Question" & Question.ID.ToString.Replace("-", "_")
-        grid.Margin = New Thickness(0)
-        grid.Padding = New Thickness(0)
+        block.Name = "Question" & Question.ID.ToString.Replace("-", "_")
+        block.Margin = New Thickness(0)
+        block.Padding = New Thickness(0)
         ' A child is shown only when its own parent has ShowChildren set. Otherwise it is
         ' parked in m_DocumentElements with its name intact, so OnUpdateChildren can find and
         ' insert it later.
         If ParentQuestion Is Nothing Or (ParentQuestion IsNot Nothing AndAlso ParentQuestion.ShowChildren AndAlso Not m_DocumentElements.Any(Function(_Block) _Block.Name = "Question" & ParentQuestion.ID.ToString.Replace("-", "_"))) Then
-            m_FlowDocument.Blocks.Add(grid)
+            m_FlowDocument.Blocks.Add(block)
         Else
-            m_DocumentElements.Add(grid)
+            m_DocumentElements.Add(block)
         End If
 
         ' SetupQuestion recurses before returning, so blocks are added depth-first and each
@@ -452,7 +452,7 @@ Public Class QuestionFlowDocumentReader
                 ' FrameworkContentElement name cannot hold "-". Substring(8) drops the
                 ' 8-character "Question" prefix and the Replace restores the sign, so ID -12
                 ' is stored as "Question_12" and read back as "-12".
-                Dim Parent As Block = m_FlowDocument.Blocks.Where(Function(_Question) CType(_Question.Name.Substring(8).Replace("_", "-"), Integer) = Question.ID).SingleOrDefault
+                Dim Parent As Block = m_FlowDocument.Blocks.Where(Function(_Block) CType(_Block.Name.Substring(8).Replace("_", "-"), Integer) = Question.ID).SingleOrDefault
                 Dim ChildQuestions As List(Of Integer) = m_Questions.Where(Function(_Question) _Question.QuestionParentID.Equals(Question.ID)).Select(Function(_Question) _Question.ID).ToList
                 'Add in any blocks found in Document Elements
                 Dim toRemove As Integer = m_DocumentElements.Count

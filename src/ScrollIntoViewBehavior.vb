@@ -34,7 +34,7 @@ Public Class ScrollIntoViewBehavior
             ' SelectedItem was updated, therefore update View
             If Not targetListBox.SelectedItem Is Nothing Then
 
-                Dim isFocusCalendarEvent As ICalendarEvent = CType(targetListBox.SelectedItem, ICalendarEvent)
+                Dim selectedEvent As ICalendarEvent = CType(targetListBox.SelectedItem, ICalendarEvent)
 
                 ' BeginInvoke defers the scroll until this selection change has finished. The
                 ' selection is checked again because it may have cleared in the meantime.

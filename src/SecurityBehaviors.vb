@@ -106,7 +106,7 @@ Public Class SecurityBehaviors
         ApplySecurityReadOnlyBehavior(obj, GroupReadOnlyProperty, CBool(e.NewValue))
     End Sub
 
-    Private Shared Sub ApplySecurityReadOnlyBehavior(obj As DependencyObject, behavior As DependencyProperty, isReadOnly As Boolean)
+    Private Shared Sub ApplySecurityReadOnlyBehavior(obj As DependencyObject, readOnlyProperty As DependencyProperty, isReadOnly As Boolean)
         Dim element As FrameworkElement = TryCast(obj, FrameworkElement)
         If element IsNot Nothing Then
             ' Parent is the logical parent. Without one, the group check below is skipped and the
@@ -122,7 +122,7 @@ Public Class SecurityBehaviors
                         element = DirectCast(DirectCast(element, ContentPresenter).Content, FrameworkElement)
                     End If
 
-                    element.SetValue(behavior, isReadOnly)
+                    element.SetValue(readOnlyProperty, isReadOnly)
                     Dim uiElements As List(Of Media.Visual) = element.GetVisualChildsWithGroupReadOnlyProperty(New List(Of Media.Visual)())
                     For Each item In uiElements
                         element = TryCast(item, FrameworkElement)
@@ -137,11 +137,11 @@ Public Class SecurityBehaviors
 
                                 'Set Group ReadOnly if container has group readonly is true and element GroupReadOnly property is false;
                                 If CBool(container.GetValue(GroupReadOnlyProperty)) AndAlso Not CBool(element.GetValue(IsGroupReadOnlyProperty)) Then
-                                    element.SetValue(behavior, True)
+                                    element.SetValue(readOnlyProperty, True)
                                     'Remove read only if container has Group read only is false and element GroupReadOnly is false and "element GroupReadonly property is true"
                                 ElseIf Not CBool(container.GetValue(GroupReadOnlyProperty)) AndAlso Not CBool(element.GetValue(IsGroupReadOnlyProperty)) AndAlso
                                 CBool(element.GetValue(GroupReadOnlyProperty)) Then
-                                    element.SetValue(behavior, False)
+                                    element.SetValue(readOnlyProperty, False)
                                 End If
                             End If
                         End If
@@ -154,7 +154,7 @@ Public Class SecurityBehaviors
                     element = DirectCast(DirectCast(element, ContentPresenter).Content, FrameworkElement)
                 End If
 
-                element.SetValue(behavior, isReadOnly)
+                element.SetValue(readOnlyProperty, isReadOnly)
                 Dim uiElements As List(Of Media.Visual) = element.GetVisualChildsWithGroupReadOnlyProperty(New List(Of Media.Visual)())
                 For Each item In uiElements
                     element = TryCast(item, FrameworkElement)
@@ -167,11 +167,11 @@ Public Class SecurityBehaviors
 
                             'Set Group ReadOnly if container has group readonly is true and element GroupReadOnly property is false;
                             If CBool(container.GetValue(GroupReadOnlyProperty)) AndAlso Not CBool(element.GetValue(IsGroupReadOnlyProperty)) Then
-                                element.SetValue(behavior, True)
+                                element.SetValue(readOnlyProperty, True)
                                 'Remove read only if container has Group read only is false and element GroupReadOnly is false and "element GroupReadonly property is true"
                             ElseIf Not CBool(container.GetValue(GroupReadOnlyProperty)) AndAlso Not CBool(element.GetValue(IsGroupReadOnlyProperty)) AndAlso
                             CBool(element.GetValue(GroupReadOnlyProperty)) Then
-                                element.SetValue(behavior, False)
+                                element.SetValue(readOnlyProperty, False)
                             End If
 
                         End If

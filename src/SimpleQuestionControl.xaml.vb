@@ -30,14 +30,14 @@ Public Class SimpleQuestionControl
 
         ' The answer is stored on LostFocus, so typed text reaches the question only when focus
         ' leaves the box.
-        AddHandler m_txtAnswer.LostFocus, AddressOf OnTextChanged
+        AddHandler m_txtAnswer.LostFocus, AddressOf OnAnswerLostFocus
         AddHandler m_chkAnswer.Checked, AddressOf OnChecked
         AddHandler m_chkAnswer.Unchecked, AddressOf OnChecked
         Me.Orientation = Controls.Orientation.Horizontal
 
     End Sub
 
-    Private Sub OnTextChanged(ByVal sender As Object, ByVal Args As RoutedEventArgs)
+    Private Sub OnAnswerLostFocus(ByVal sender As Object, ByVal Args As RoutedEventArgs)
         With CType(m_Question, TextQuestion)
             .Answer = m_txtAnswer.Text
             ' DataContext already holds this question, so reassigning it raises no

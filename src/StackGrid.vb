@@ -176,7 +176,7 @@ Public Class StackGrid : Inherits Grid
     ''' </summary>
     Private Sub OnUIElementAdded(ByRef VisualElement As UIElement)
         ' grab the Value Converter that maps the element's visibility to the collapsed flag
-        Dim BooleanToVisibilityConverter As New VisibilityToBooleanConverter
+        Dim visibilityConverter As New VisibilityToBooleanConverter
 
         ' create a new star definition with a collapsed value we bind to the VisibilityProperty of the added element
         ' using the VisibilityToBooleanConverter to flip the bool value.  This allows the width to be '0' when
@@ -185,7 +185,7 @@ Public Class StackGrid : Inherits Grid
         Dim NewDefinition As New StackGridDefinition With {
             .Length = New GridLength(1, GridUnitType.Star)}
         NewDefinition.AddBindingDP(VisualElement, UIElement.VisibilityProperty,
-                                   StackGridDefinition.CollapsedProperty, UpdateSourceTrigger.Default, BooleanToVisibilityConverter,
+                                   StackGridDefinition.CollapsedProperty, UpdateSourceTrigger.Default, visibilityConverter,
                                    Nothing, BindingMode.OneWay, Nothing)
 
         ' Adding raises CollectionChanged, whose handler creates the matching Grid column or row.
@@ -208,13 +208,13 @@ Public Class StackGrid : Inherits Grid
     ''' indexes, so the children are taken in order without that slot.
     ''' </summary>
     Private Sub RebindStackGridDefinitions()
-        Dim BooleanToVisibilityConverter As New VisibilityToBooleanConverter
+        Dim visibilityConverter As New VisibilityToBooleanConverter
         Dim Elements As List(Of UIElement) = Me.Children.OfType(Of UIElement).ToList
         For i As Integer = 0 To m_StackGridDefinitions.Count - 1
             Dim Element As UIElement = Elements(i)
             Dim Definition As StackGridDefinition = m_StackGridDefinitions(i)
             Definition.AddBindingDP(Element, UIElement.VisibilityProperty,
-                                   StackGridDefinition.CollapsedProperty, UpdateSourceTrigger.Default, BooleanToVisibilityConverter,
+                                   StackGridDefinition.CollapsedProperty, UpdateSourceTrigger.Default, visibilityConverter,
                                    Nothing, BindingMode.OneWay, Nothing)
             Element.SetValue(If(Me.Orientation = Controls.Orientation.Horizontal, Grid.RowProperty, Grid.ColumnProperty), 0)
             Element.SetValue(If(Me.Orientation = Controls.Orientation.Horizontal, Grid.ColumnProperty, Grid.RowProperty), i)

@@ -61,10 +61,10 @@ Public Class StatusMessageBox
 #Region " Functions"
     Private Sub ShowStatusBox()
         Dim length As TimeSpan
-        length = TimeSpan.FromSeconds(CType(8, Double))
+        length = TimeSpan.FromSeconds(8)
         If (Me.m_CurrentMessage.StatusMessageType = StatusMessageTypeEnum.Warning) Then
             'Show for longer as it is important
-            length = TimeSpan.FromSeconds(CType(15, Double))
+            length = TimeSpan.FromSeconds(15)
         End If
 
         ' A message arriving during display replaces the running storyboard, so the new message
@@ -83,7 +83,7 @@ Public Class StatusMessageBox
         ' Fade IN animation
         Dim fadeInLayoutAnimation As New DoubleAnimation
 
-        fadeInLayoutAnimation.Duration = New Duration(TimeSpan.FromSeconds(CType(0.5, Double))) ' Seconds
+        fadeInLayoutAnimation.Duration = New Duration(TimeSpan.FromSeconds(0.5)) ' Seconds
         fadeInLayoutAnimation.From = 0
         fadeInLayoutAnimation.To = 1
 
@@ -92,7 +92,7 @@ Public Class StatusMessageBox
         ' The fade-out starts once the hold ends, so Completed fires after 8.5 s, or 15.5 s for
         ' warnings.
         fadeOutLayoutAninmation.BeginTime = length
-        fadeOutLayoutAninmation.Duration = New Duration(TimeSpan.FromSeconds(CType(0.5, Double))) ' Seconds
+        fadeOutLayoutAninmation.Duration = New Duration(TimeSpan.FromSeconds(0.5)) ' Seconds
         fadeOutLayoutAninmation.From = 1
         fadeOutLayoutAninmation.To = 0
 

@@ -293,8 +293,8 @@ New FrameworkPropertyMetadata(False))
       If Not Me.IsReadOnly AndAlso Not CBool(Me.GetValue(SecurityBehaviors.GroupReadOnlyProperty)) Then
         ' A new comment is added only when no item is already in edit mode. Otherwise the
         ' existing editor gets focus instead.
-        Dim addCommand As Boolean = If(m_ThreadedCommentVM IsNot Nothing, Not m_ThreadedCommentVM.CommentItems.Any(Function(c) c.IsInEditMode), False)
-        If addCommand Then
+        Dim shouldAddComment As Boolean = If(m_ThreadedCommentVM IsNot Nothing, Not m_ThreadedCommentVM.CommentItems.Any(Function(c) c.IsInEditMode), False)
+        If shouldAddComment Then
           ScrollToTop()
           'Execute the add comand, the new CommentItem will automatically be in edit mode.
           m_ThreadedCommentVM.AddCommand.Execute(Nothing)

@@ -516,33 +516,33 @@ Public Class TimePickerControl
         If Not String.IsNullOrEmpty(timeText) Then
 
             'filter out all non number chars
-            Dim formatString As String = timeText.ToLower().Replace("am", String.Empty).Replace("pm", String.Empty).Trim().Replace(" ", String.Empty)
+            Dim cleanedText As String = timeText.ToLower().Replace("am", String.Empty).Replace("pm", String.Empty).Trim().Replace(" ", String.Empty)
             ' Lone "a" or "p" letters are dropped so "9a" and "9p" parse as digits. AM/PM comes
             ' only from the hasAM and hasPM flags.
-            formatString = formatString.Replace("a", String.Empty).Replace("p", String.Empty)
+            cleanedText = cleanedText.Replace("a", String.Empty).Replace("p", String.Empty)
 
-            If formatString.IndexOf(":"c) >= 0 Then
+            If cleanedText.IndexOf(":"c) >= 0 Then
                 ' Only the first two colon-separated fields are used. A field that is not a number
                 ' counts as 0.
-                Dim h As String = formatString.Split(":"c)(0)
-                Dim m As String = formatString.Split(":"c)(1)
+                Dim h As String = cleanedText.Split(":"c)(0)
+                Dim m As String = cleanedText.Split(":"c)(1)
 
                 hour = If(Integer.TryParse(h, result), result, 0)
                 minute = If(Integer.TryParse(m, result), result, 0)
 
             Else
 
-                If formatString.Length > 4 Then
-                    formatString = formatString.Substring(0, 4)
+                If cleanedText.Length > 4 Then
+                    cleanedText = cleanedText.Substring(0, 4)
                 End If
 
-                Select Case formatString.Length
+                Select Case cleanedText.Length
                     Case 1, 3
-                        hour = If(Integer.TryParse(formatString.Substring(0, 1), result), result, 0)
-                        minute = If(Integer.TryParse(formatString.Substring(1, formatString.Length - 1), result), result, 0)
+                        hour = If(Integer.TryParse(cleanedText.Substring(0, 1), result), result, 0)
+                        minute = If(Integer.TryParse(cleanedText.Substring(1, cleanedText.Length - 1), result), result, 0)
                     Case 2, 4
-                        hour = If(Integer.TryParse(formatString.Substring(0, 2), result), result, 0)
-                        minute = If(Integer.TryParse(formatString.Substring(2, formatString.Length - 2), result), result, 0)
+                        hour = If(Integer.TryParse(cleanedText.Substring(0, 2), result), result, 0)
+                        minute = If(Integer.TryParse(cleanedText.Substring(2, cleanedText.Length - 2), result), result, 0)
                 End Select
 
             End If
@@ -599,14 +599,14 @@ Public Class TimePickerControl
                         dictionaryGroup.Add(diffTicks, timeRange)
                     End If
                 Next
-                Dim interval = (From dictEntry In dictionaryGroup Order By dictEntry.Key Take 1).Single()
+                Dim nearest = (From dictEntry In dictionaryGroup Order By dictEntry.Key Take 1).Single()
                 ' Setting a dependency property to its current value raises no change callback.
                 ' Without the direct call below, the box would keep the raw typed text.
-                If SelectedTime Is Nothing OrElse SelectedTime <> interval.Value Then
-                    SelectedTime = interval.Value
+                If SelectedTime Is Nothing OrElse SelectedTime <> nearest.Value Then
+                    SelectedTime = nearest.Value
                 Else
                     'If the selected seems did not change, force to refresh it
-                    OnSelectedTimePropertyChanged(New DependencyPropertyChangedEventArgs(TimePickerControl.SelectedTimeProperty, interval.Value, interval.Value))
+                    OnSelectedTimePropertyChanged(New DependencyPropertyChangedEventArgs(TimePickerControl.SelectedTimeProperty, nearest.Value, nearest.Value))
                 End If
             Else
                 ' Comparing a Nothing SelectedTime with <> yields Nothing, which If treats as

@@ -292,29 +292,27 @@ Partial Public Class TypeAheadComboBox
                 ' The first item is used only when the text is empty and the list has items, and
                 ' only if it passes IsItemActive.
                 If Text = String.Empty AndAlso Items IsNot Nothing AndAlso Items.Count > 0 Then
-                    ' This local Text hides the control's Text property inside this block, so the
-                    ' property is reached as Me.Text below.
-                    Dim Item As Object, Text As String
+                    Dim Item As Object, itemText As String
                     Item = Me.Items(0)
                     If IsItemActive(Item) = True Then
 
-                        Dim PropertyValue As PropertyInfo
+                        Dim displayProperty As PropertyInfo
                         ' GetProperty takes a single property name, so an empty or dotted
                         ' DisplayMemberPath falls back to ToString.
-                        PropertyValue = Item.GetType.GetProperty(DisplayMemberPath)
+                        displayProperty = Item.GetType.GetProperty(DisplayMemberPath)
 
-                        If PropertyValue Is Nothing = False Then
+                        If displayProperty Is Nothing = False Then
                             ' A null property value throws here, and the Catch leaves the text
                             ' unchanged.
-                            Text = (PropertyValue.GetValue(Item, Nothing)).ToString
+                            itemText = (displayProperty.GetValue(Item, Nothing)).ToString
                         Else
                             'I had an issue with my dropdown list not binding properly to the DisplayMemberPath (although the IntelliSense allowed me to use it).  In this case
                             'I was getting it wrong.  I ended up just using the ToString display value...
-                            Text = Item.ToString
+                            itemText = Item.ToString
                         End If
 
                         'Overrides the text in the control and sets the selected item to Item1 once focus is lost on the control if in the lookup is empty.
-                        Me.Text = Text
+                        Me.Text = itemText
                         SelectedItem = Items(SelectedIndex)
 
                     End If

@@ -244,8 +244,8 @@ Module UIExtentionMethods
                     If KeyboardNavigation.GetIsTabStop(Child) AndAlso CType(Child, T).Focusable Then
                         Return CType(Child, T)
                     Else
-                        Dim button = GetFirstTabstopWithin(Of T)(Child)
-                        If button IsNot Nothing Then Return button
+                        Dim found = GetFirstTabstopWithin(Of T)(Child)
+                        If found IsNot Nothing Then Return found
                     End If
                 End If
             End If
@@ -314,10 +314,10 @@ Module UIExtentionMethods
         ' Depth-first, with the parent itself excluded. ReadLocalValue sees only locally set
         ' values, so a value coming from a style or inheritance does not add the element. Results
         ' are appended to the list passed in, and that same list is returned.
-        Dim childrenCount As Integer = VisualTreeHelper.GetChildrenCount(CType(parent, DependencyObject))
+        Dim childrenCount As Integer = VisualTreeHelper.GetChildrenCount(parent)
 
         For Index As Integer = 0 To childrenCount - 1
-            Dim v As Visual = CType(VisualTreeHelper.GetChild(CType(parent, DependencyObject), Index), Visual)
+            Dim v As Visual = CType(VisualTreeHelper.GetChild(parent, Index), Visual)
             Dim value As Object = v.ReadLocalValue(SecurityBehaviors.IsGroupReadOnlyProperty)
             If Not value Is DependencyProperty.UnsetValue Then
                 DependencyPropertyVisuals.Add(v)
@@ -1059,7 +1059,7 @@ Module UIExtentionMethods
 
         Dim Path() As String = PropertyPath.Split(New Char() {"."c})
         Dim FullPath As New List(Of String)
-        Dim InfoMsg As String = String.Empty
+        Dim ownerTypeName As String = String.Empty
         Dim Nspace As String = String.Empty
         ' Namespace-prefixed segments rewrite the path. With Namespaces holding "ns=My.Types", the
         ' path "Child.ns:Owner.Flag" becomes Child and My.Types.Owner.FlagProperty. A prefixed
@@ -1068,7 +1068,7 @@ Module UIExtentionMethods
             If item.Contains(":") Then
                 Dim NSItems() As String = item.Split(New Char() {":"c})
                 If NSItems.Count > 1 Then
-                    InfoMsg = NSItems(1)
+                    ownerTypeName = NSItems(1)
                     ' Every prefix used in the path must appear in Namespaces as
                     ' "prefix=namespace". FirstOrDefault gives Nothing for an unknown prefix, and
                     ' the Replace below then throws NullReferenceException.
@@ -1078,9 +1078,9 @@ Module UIExtentionMethods
                         Nspace += "."
                     End If
                 End If
-            ElseIf InfoMsg IsNot String.Empty Then
-                FullPath.Add(Nspace & InfoMsg & "." & item & "Property")
-                InfoMsg = String.Empty
+            ElseIf ownerTypeName IsNot String.Empty Then
+                FullPath.Add(Nspace & ownerTypeName & "." & item & "Property")
+                ownerTypeName = String.Empty
                 Nspace = String.Empty
             Else
                 FullPath.Add(item)

@@ -9,7 +9,7 @@ Public Class ValueToOppositeVisibilityConverter
 
         ' Only zero shows content. CInt turns Nothing into 0, so Nothing shows it too, and
         ' non-numeric values throw.
-        Return If(CInt(value) = CInt(0), Visibility.Visible, Visibility.Hidden)
+        Return If(CInt(value) = 0, Visibility.Visible, Visibility.Hidden)
 
     End Function
 

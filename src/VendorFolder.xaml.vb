@@ -26,7 +26,7 @@ Partial Public Class VendorFolder
         ' DataContext must be a ViewModel.VendorFolder, or every sort request fails here,
         ' whichever column was clicked.
         Dim _vm As Tormevo.Clinic.ViewModel.VendorFolder = DirectCast(Me.DataContext, Tormevo.Clinic.ViewModel.VendorFolder)
-        Dim _StartingSortDirection As ListSortDirection
+        Dim newSortDirection As ListSortDirection
         Dim _AscendingSortDirection As Boolean
 
         If e.Column.SortMemberPath = "EventDisplayDate" Then
@@ -34,13 +34,13 @@ Partial Public Class VendorFolder
             e.Handled = True
             ' Descending flips to Ascending; Ascending or unsorted becomes Descending, so the
             ' first click sorts newest first.
-            _StartingSortDirection = If(e.Column.SortDirection = ListSortDirection.Descending, ListSortDirection.Ascending, ListSortDirection.Descending)
-            _AscendingSortDirection = (_StartingSortDirection = ListSortDirection.Ascending)
+            newSortDirection = If(e.Column.SortDirection = ListSortDirection.Descending, ListSortDirection.Ascending, ListSortDirection.Descending)
+            _AscendingSortDirection = (newSortDirection = ListSortDirection.Ascending)
             _vm.SortGrid(_AscendingSortDirection)
             m_CurrentSortColumn.SortDirection = Nothing
-            e.Column.SortDirection = _StartingSortDirection
+            e.Column.SortDirection = newSortDirection
             m_CurrentSortColumn = e.Column
-            m_CurrentSortDirection = _StartingSortDirection
+            m_CurrentSortDirection = newSortDirection
         End If
 
     End Sub

@@ -197,8 +197,8 @@ Public NotInheritable Class WaitSpinner
                 'We will be removing ALL custom adorners added to this layer
                 'Futurue versions of this attached property may want to add additional flags so that
                 'not all adorners in the adornerlayer are removed
-                Dim myObject As WaitSpinnerGraphic = DataGridHelper.GetVisualChild(Of WaitSpinnerGraphic)(adornerLayer)
-                If myObject IsNot Nothing Then
+                Dim existingGraphic As WaitSpinnerGraphic = DataGridHelper.GetVisualChild(Of WaitSpinnerGraphic)(adornerLayer)
+                If existingGraphic IsNot Nothing Then
                     adornerLayer.Remove(passedAdornerList(i))
                 End If
             Next
@@ -208,33 +208,33 @@ Public NotInheritable Class WaitSpinner
 
         If showSpinner Then
             ' Add the Wait Spinner Adorner
-            Dim waitSpinner = New WaitSpinnerGraphic()
-            Dim bindingMyBinding As System.Windows.Data.Binding
-            Dim bindingMyBinding2 As System.Windows.Data.Binding
+            Dim spinnerGraphic = New WaitSpinnerGraphic()
+            Dim widthBinding As System.Windows.Data.Binding
+            Dim heightBinding As System.Windows.Data.Binding
 
             Dim myspinnerImageUri As Uri
 
             'Bind it's width and height properties to the control's actualwidth min 16 and actual height min 16
-            bindingMyBinding = New System.Windows.Data.Binding
-            With bindingMyBinding
+            widthBinding = New System.Windows.Data.Binding
+            With widthBinding
                 'Bind this property on the adorner to the width of the visible area of the CONTROL
                 .Mode = BindingMode.OneWay
                 .Source = visibleArea
                 .Path = New PropertyPath("Width")
             End With
 
-            waitSpinner.SetBinding(FrameworkElement.WidthProperty, bindingMyBinding)
+            spinnerGraphic.SetBinding(FrameworkElement.WidthProperty, widthBinding)
 
             'Bind it's width and height properties to the control's actualwidth min 16 and actual height min 16
-            bindingMyBinding2 = New System.Windows.Data.Binding
-            With bindingMyBinding2
+            heightBinding = New System.Windows.Data.Binding
+            With heightBinding
                 'Bind this property on the adorner to the height of the visible area of the CONTROL
                 .Mode = BindingMode.OneWay
                 .Source = visibleArea
                 .Path = New PropertyPath("Height")
             End With
 
-            waitSpinner.SetBinding(FrameworkElement.HeightProperty, bindingMyBinding2)
+            spinnerGraphic.SetBinding(FrameworkElement.HeightProperty, heightBinding)
 
             'Although the WaitSpinnerGraphic control may already be configured to display a certain style and set of contents, we
             'give the developer the option to urither configure what the control displays in terms of style. This is done by
@@ -250,12 +250,12 @@ Public NotInheritable Class WaitSpinner
             Dim spText As String = CType(passedControl.GetValue(SpinnerTextProperty), String)
 
             'Create the image the image and textblock sources on the WaitSpinnerGraphic control
-            SetSpinnerImage(waitSpinner, myspinnerImageUri)
-            SetSpinnerLabelText(waitSpinner, spText)
+            SetSpinnerImage(spinnerGraphic, myspinnerImageUri)
+            SetSpinnerLabelText(spinnerGraphic, spText)
 
             'Create a new instance of the FrameworkElementAdorner
             'Pass by reference the passedcontrol( of type FrameworkElemnt) and the adorner (also heraiting from FrameworkElement) to the custom adorner class.
-            Dim fwAdorner = New FrameworkElementAdorner(waitSpinner, passedControl)
+            Dim fwAdorner = New FrameworkElementAdorner(spinnerGraphic, passedControl)
             ' Clipping keeps the overlay inside the control's bounds.
             fwAdorner.ClipToBounds = True
             'Add the adorner; repeat process for each child
@@ -281,15 +281,15 @@ Public NotInheritable Class WaitSpinner
             imageControl.GifDecoder = New GifBitmapDecoder(spinnerGraphicUri, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
 
             'The number of frames is acquired from the GIFDecoder.
-            Dim MetaDataFrames = imageControl.GifDecoder.Frames.Count
+            Dim frameCount = imageControl.GifDecoder.Frames.Count
 
             ' Each frame lasts a tenth of a second. For example, 25 frames give 2 seconds plus 500
             ' ms, so one cycle takes 2.5 s.
-            imageControl.Animation = New Int32Animation(0, MetaDataFrames - 1, New Duration(New TimeSpan(0,
+            imageControl.Animation = New Int32Animation(0, frameCount - 1, New Duration(New TimeSpan(0,
                                                                                                     0,
                                                                                                     0,
-                                                                                                    (MetaDataFrames \ 10),
-                                                                                                    CInt(((MetaDataFrames / 10) - (MetaDataFrames \ 10)) * 1000))))
+                                                                                                    (frameCount \ 10),
+                                                                                                    CInt(((frameCount / 10) - (frameCount \ 10)) * 1000))))
             imageControl.Animation.RepeatBehavior = RepeatBehavior.Forever
             ' The first frame is shown at once, before the animation moves the index.
             imageControl.Source = imageControl.GifDecoder.Frames(0)

@@ -7,8 +7,8 @@ Public Class WidthConverter
         ' Positive widths lose 5 before scaling; zero and negative pass unchanged. Width 205 with
         ' parameter 0.5 gives 100.
         Dim width = If(CDbl(value) > 0, CDbl(value) - 5, CDbl(value))
-        Dim divider = CSng(parameter)
-        Return width * divider
+        Dim factor = CSng(parameter)
+        Return width * factor
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack

@@ -6,11 +6,9 @@ Public Class ZeroOrGreaterConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' Only strictly positive values give 1; zero and negatives give 0. Nothing converts to 0.
         If CDec(value) > 0 Then
-            Const attach As Integer = 1
-            Return attach
+            Return 1
         Else
-            Const attach As Integer = 0
-            Return attach
+            Return 0
         End If
     End Function
 

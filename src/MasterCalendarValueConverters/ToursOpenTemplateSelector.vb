@@ -9,7 +9,7 @@ Namespace MasterCalendarValueConverters
 Public Class ConvertNodeToCalendarDay
     Implements System.Windows.Data.IMultiValueConverter
 
-#Region " ITemplateSelector implementation "
+#Region " IMultiValueConverter implementation "
 
 
     ''' <summary>
@@ -199,7 +199,7 @@ End Class
 Public Class ConvertCalendarViewStateToBool
     Implements System.Windows.Data.IMultiValueConverter
 
-#Region " ITemplateSelector implementation "
+#Region " IMultiValueConverter implementation "
 
     Public Function Convert(ByVal values() As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IMultiValueConverter.Convert
         ' Fewer than three values gives True, although only values(0) and values(1) are read
@@ -235,7 +235,7 @@ End Class
 Public Class ConvertCalenderEventsListsByResource
     Implements System.Windows.Data.IMultiValueConverter
 
-#Region " ITemplateSelector implementation "
+#Region " IMultiValueConverter implementation "
 
 
     ''' <summary>
@@ -267,7 +267,7 @@ End Class
 Public Class ConvertEmptyDay
     Implements System.Windows.Data.IMultiValueConverter
 
-#Region " ITemplateSelector implementation "
+#Region " IMultiValueConverter implementation "
 
     Public Function Convert(ByVal values() As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IMultiValueConverter.Convert
         ' values must not be Nothing. Fewer than three values counts as an empty day.
@@ -305,7 +305,7 @@ End Class
 Public Class ConvertEventsToThreadSafeObservableCollectionRemovingNullsAddingResources
     Implements System.Windows.Data.IMultiValueConverter
 
-#Region " ITemplateSelector implementation "
+#Region " IMultiValueConverter implementation "
 
 
     ''' <summary>

@@ -69,12 +69,12 @@ Public Class DeviceTests
             Assert.True(host.IsConnectionOpen)
 
             Dim pad As Control = If(CType(host.EPadInkControl, Control), host.AxSigPlusControl)
-            Dim pen = Record.Exception(Sub()
+            Dim thrown = Record.Exception(Sub()
                                            For Each stroke In {"OnMouseDown", "OnMouseMove", "OnMouseUp"}
                                                GetType(Control).GetMethod(stroke, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pad, {New MouseEventArgs(MouseButtons.Left, 1, 120, 80, 0)})
                                            Next
                                        End Sub)
-            Assert.Contains("PresentationCore", pen.InnerException.Message)
+            Assert.Contains("PresentationCore", thrown.InnerException.Message)
         End Using
     End Sub
 
