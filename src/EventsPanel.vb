@@ -136,7 +136,7 @@ Public Class EventsPanel : Inherits DayGridBase
     End Sub
 
     ''' <summary>
-    ''' The default storedValue List is created once and shared by every panel that has no EventData
+    ''' The default empty List is created once and shared by every panel that has no EventData
     ''' set. Refresh then finds no events.
     ''' </summary>
     Public Shared ReadOnly EventDataProperty As DependencyProperty =
@@ -170,7 +170,7 @@ Public Class EventsPanel : Inherits DayGridBase
     Public Property EventItemCollection As IList(Of EventLayoutWrapper)
         Get
             ' Like EventsSelected, this never returns Nothing. An unset value is replaced by a
-            ' stored storedValue list.
+            ' stored empty list.
             Dim storedValue = GetValue(EventItemCollectionProperty)
 
             If storedValue Is Nothing Then
