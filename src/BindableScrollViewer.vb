@@ -15,7 +15,7 @@ Public Class BindableScrollViewer
     Inherits System.Windows.Controls.ScrollViewer
 
     ' Set by the first ScrollChanged, once the viewer has a measured extent to clamp against.
-    Private hasScrolled As Boolean
+    Private m_HasScrolled As Boolean
 
 #Region " Scrollable Height "
 
@@ -208,7 +208,7 @@ Public Class BindableScrollViewer
     ''' </summary>
     Private Sub BindableScrollViewer_ScrollChanged(ByVal sender As Object, ByVal e As ScrollChangedEventArgs) Handles Me.ScrollChanged
 
-        hasScrolled = True
+        m_HasScrolled = True
         ' The "Scrollable" properties receive the extent minus the viewport, as ScrollViewer's own do.
         ' The extents must be set before the offsets, because offset coercion clamps against them.
         ' For example, content grows from 500 to 900 and the offset moves to 700. Set first, the
@@ -264,7 +264,7 @@ Public Class BindableScrollViewer
         ' Clamps to the range 0 to the scrollable width. With a scrollable width of 800, -20 becomes
         ' 0 and 1000 becomes 800. Until the first ScrollChanged, only the lower bound applies and
         ' the viewer clamps the rest once it has laid out.
-        If (Not hasScrolled) Then
+        If (Not m_HasScrolled) Then
             Return Math.Max(0.0, offset)
         End If
         Return Math.Max(0.0, Math.Min(offset, Me.BindableScrollableWidth))
@@ -311,7 +311,7 @@ Public Class BindableScrollViewer
         Dim offset As Double = CType(value, Double)
         ' Clamps to the range 0 to the scrollable height. For example, with a height of 1200, 1500
         ' becomes 1200. Until the first ScrollChanged, only the lower bound applies.
-        If (Not hasScrolled) Then
+        If (Not m_HasScrolled) Then
             Return Math.Max(0.0, offset)
         End If
         Return Math.Max(0.0, Math.Min(offset, Me.BindableScrollableHeight))

@@ -155,8 +155,8 @@ Public Class MultiExpandPanel
     ''' </summary>
     Private Sub MultiExpandPanel_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
 
-        _sizeParent = Me.GetVisualParent(Of FrameworkElement)()
-        AddHandler _sizeParent.SizeChanged, AddressOf OnParentSizeChanged
+        m_SizeParent = Me.GetVisualParent(Of FrameworkElement)()
+        AddHandler m_SizeParent.SizeChanged, AddressOf OnParentSizeChanged
         For Each item In Items
             ' Binding to the panel lets the panel-level header height and direction reach
             ' every item.
@@ -171,12 +171,12 @@ Public Class MultiExpandPanel
         InvalidateMeasure()
     End Sub
 
-    Private _sizeParent As FrameworkElement
+    Private m_SizeParent As FrameworkElement
 
     Private Sub MultiExpandPanel_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Unloaded
-        If _sizeParent IsNot Nothing Then
-            RemoveHandler _sizeParent.SizeChanged, AddressOf OnParentSizeChanged
-            _sizeParent = Nothing
+        If m_SizeParent IsNot Nothing Then
+            RemoveHandler m_SizeParent.SizeChanged, AddressOf OnParentSizeChanged
+            m_SizeParent = Nothing
         End If
     End Sub
 
