@@ -559,7 +559,10 @@ Public Class AdorningPanel
 
         'This is called when the Layout is updated AND InvalidateMeasure is called
 
-        If AdorningElement Is Nothing Then Dispose()
+        If AdorningElement Is Nothing Then
+            Dispose()
+            Return constraint
+        End If
         If AdorningElement.IsLoaded = False Then Dispose()
 
         Try
@@ -710,9 +713,9 @@ Public Class AdorningPanel
             Case AdornedVerticalAlignments.Bottom
                 If CheckSpaceBelow() Then ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Bottom Else ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Top
             Case AdornedVerticalAlignments.TopDocked
-                If CheckSpaceBelow() Then ActualAdornedVerticalAlignment = AdornedVerticalAlignments.TopDocked Else ActualAdornedVerticalAlignment = AdornedVerticalAlignments.BottomDocked
+                If CheckSpaceAbove() Then ActualAdornedVerticalAlignment = AdornedVerticalAlignments.TopDocked Else ActualAdornedVerticalAlignment = AdornedVerticalAlignments.BottomDocked
             Case AdornedVerticalAlignments.Top
-                If CheckSpaceBelow() Then ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Top Else ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Bottom
+                If CheckSpaceAbove() Then ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Top Else ActualAdornedVerticalAlignment = AdornedVerticalAlignments.Bottom
         End Select
     End Sub
     Function CheckSpaceBelow() As Boolean
@@ -730,7 +733,7 @@ Public Class AdorningPanel
     Function CheckSpaceAbove() As Boolean
         Dim DistanceAbove As Double = DistanceAboveElement
 
-        If InitialSize.Height < DistanceAbove And DistanceAbove < DistanceBelowElement Then
+        If InitialSize.Height > DistanceAbove And DistanceAbove < DistanceBelowElement Then
             Return False
         Else
             Return True
