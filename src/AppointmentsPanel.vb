@@ -30,6 +30,7 @@ Public Class AppointmentsPanel
         m_FilterTimeSlots.AddBindingDP(Me, EventSubTypeProperty, MasterCalendarValueConverters.FilterTimeSlots.EventSubTypeProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
         ' A click on a slot's button in the template picks the slot.
         [AddHandler](Primitives.ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf OnItemSelected))
+        SetCurrentValue(SelectedAvailableEventsProperty, New ThreadSafeObservableCollection(Of ICalendarEvent))
     End Sub
 #Region "Dependency Properties"
 
