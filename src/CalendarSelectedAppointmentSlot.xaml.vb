@@ -387,7 +387,7 @@ Public Class CalendarSelectedAppointmentSlot
 
         If NewStartTime = EndTime Then
             StartTime = NewStartTime
-            EndTime = NewStartTime
+            EndTime = NewEndTime
             StartTime = StartTime.AddMinutes(1)
         ElseIf NewStartTime > EndTime Then
             EndTime = NewEndTime
