@@ -120,12 +120,10 @@ Public Class ClockItem
     End Sub
 
     Private Sub OnGotFocus(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        MyBase.OnGotFocus(e)
         IsFocused = True
     End Sub
 
     Private Sub OnLostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        MyBase.OnLostFocus(e)
         IsFocused = False
     End Sub
 
