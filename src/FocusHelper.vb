@@ -442,13 +442,14 @@ Public Class FocusHelper
             If focused Is Nothing Then Return
 
             ' The handler is taken off while focus moves and the command runs, and is added back
-            ' on the paths below that return normally.
+            ' on every path below.
             AccessKeyManager.RemoveAccessKeyPressedHandler(element, AddressOf OnDefaultAccessKeyPressed)
 
             Dim sourceElement As UIElement = TryCast(e.Source, UIElement)
             If sourceElement Is Nothing OrElse e.Handled Then
-                If Not m_ReentranceyManager.CheckReentrancy(MonitorType.EnhancedFocusScope_MoveFocus) Then Return
                 AccessKeyManager.AddAccessKeyPressedHandler(element, AddressOf OnDefaultAccessKeyPressed)
+                If Not m_ReentranceyManager.CheckReentrancy(MonitorType.EnhancedFocusScope_MoveFocus) Then Return
+                m_ReentranceyManager.ExitBlock(MonitorType.EnhancedFocusScope_MoveFocus)
                 Return
             End If
 
@@ -466,7 +467,10 @@ Public Class FocusHelper
 
             ' CanExecute is asked with Nothing, while Execute is passed the command itself.
             If Not CBool(element.GetValue(SecurityBehaviors.GroupReadOnlyProperty)) AndAlso command.CanExecute(Nothing) Then
-                If Not m_ReentranceyManager.CheckReentrancy(MonitorType.EnhancedFocusScope_MoveFocus) Then Return
+                If Not m_ReentranceyManager.CheckReentrancy(MonitorType.EnhancedFocusScope_MoveFocus) Then
+                    AccessKeyManager.AddAccessKeyPressedHandler(element, AddressOf OnDefaultAccessKeyPressed)
+                    Return
+                End If
                 command.Execute(command)
                 LastDefaultCommandExecuteTime = Now
             End If
