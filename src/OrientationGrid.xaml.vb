@@ -227,9 +227,9 @@ Public Class OrientationGrid
         Dim tmpVal As Integer = CInt(value)
         If tmpVal < 0 Then tmpVal = 0
         If CType(d.GetValue(GridOrientationProperty), System.Windows.Controls.Orientation) = Controls.Orientation.Vertical Then
-            d.SetValue(Controls.Grid.RowProperty, tmpVal)
-        Else
             d.SetValue(Controls.Grid.ColumnProperty, tmpVal)
+        Else
+            d.SetValue(Controls.Grid.RowProperty, tmpVal)
         End If
         Return tmpVal
     End Function
@@ -240,13 +240,13 @@ Public Class OrientationGrid
         element.SetValue(LayoutIndexProperty, value)
     End Sub
     ''' <summary>
-    ''' In Vertical, the fill index drives Grid.Column; in Horizontal, Grid.Row.
+    ''' In Vertical, the fill index drives Grid.Row; in Horizontal, Grid.Column.
     ''' </summary>
     Public Shared Sub OnFillIndexChanged(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         If CType(sender.GetValue(GridOrientationProperty), System.Windows.Controls.Orientation) = Controls.Orientation.Vertical Then
-            sender.SetValue(Controls.Grid.ColumnProperty, e.NewValue)
-        Else
             sender.SetValue(Controls.Grid.RowProperty, e.NewValue)
+        Else
+            sender.SetValue(Controls.Grid.ColumnProperty, e.NewValue)
         End If
     End Sub
     Public Shared Function GetFillIndex(ByVal element As DependencyObject) As Integer
