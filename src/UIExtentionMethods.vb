@@ -686,7 +686,7 @@ Module UIExtentionMethods
                 If Binding.UpdateSourceTrigger = UpdateSourceTrigger.LostFocus _
                 OrElse Binding.UpdateSourceTrigger = UpdateSourceTrigger.Default Then
                     ' but the bound property value has not been updated
-                    If Not BindingExpression.DataItem.Equals(d.GetValue(DP)) _
+                    If BindingExpression.IsDirty _
                     AndAlso Not BindingExpression.Status = BindingStatus.Inactive Then
                         ' update it
                         BindingExpression.UpdateSource()
