@@ -440,13 +440,14 @@ Sub New(ByVal adornedElement As UIElement)
 
     Public Function GetWrappedHeight() As Double
         ' Determine iteration required for full text wrap
-        If m_ContentPresenter.DesiredSize.Width <= ShellWidth Then
+        Dim wrappedWidth As Double = GetWrappedWidth()
+        If m_ContentPresenter.DesiredSize.Width <= wrappedWidth OrElse wrappedWidth = 0R Then
             Return m_ContentPresenter.DesiredSize.Height
         Else
             ' Estimates the number of wrapped lines as the natural width divided by the wrapped
             ' width. Example: 600 wide, 20 high, wrapped width 250 gives Ceiling(2.4) = 3 lines,
             ' so 60.
-            Return m_ContentPresenter.DesiredSize.Height * Math.Ceiling(m_ContentPresenter.DesiredSize.Width / GetWrappedWidth)
+            Return m_ContentPresenter.DesiredSize.Height * Math.Ceiling(m_ContentPresenter.DesiredSize.Width / wrappedWidth)
         End If
 
     End Function
