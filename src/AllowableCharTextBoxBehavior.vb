@@ -18,12 +18,13 @@ Public NotInheritable Class AllowableCharTextBoxBehavior
 
     ''' <summary>
     ''' Shared by every TextBox using this behavior; it holds the TextBox whose InputPattern last
-    ''' changed.
+    ''' changed, or that last took a key press.
     ''' </summary>
     Private Shared _TextBoxDP As DependencyObject
 
     ''' <summary>
-    ''' Shared key table. Its keys are compared directly against CInt(e.Key) in OnKeyDown.
+    ''' Shared key table, filled again from one TextBox's pattern on each key press. Its keys are
+    ''' compared directly against CInt(e.Key) in OnKeyDown.
     ''' </summary>
     Private Shared _Dictionary As New Dictionary(Of Integer, Boolean)
 
@@ -60,6 +61,7 @@ Public NotInheritable Class AllowableCharTextBoxBehavior
     ''' </summary>
     Public Shared Function ProcessInputPattern() As Dictionary(Of Integer, Boolean)
 
+        _Dictionary.Clear()
         Dim InputPattern As String = GetInputPattern(_TextBoxDP).ToUpper
         Dim inputpatterncount As Integer = InputPattern.Length
 
@@ -130,7 +132,8 @@ Public NotInheritable Class AllowableCharTextBoxBehavior
         '  NORMAL CHARACTER entry is allowed on the keyboard
         Dim inputpatternconverter As New KeyConverter
 
-        ' The pattern is processed again on every key press.
+        ' The pattern of the TextBox that took the key is processed again on every key press.
+        _TextBoxDP = TryCast(sender, DependencyObject)
         Dim _Dictionary1 As Dictionary(Of Integer, Boolean) = ProcessInputPattern()
 
         If _Dictionary1.ContainsKey(CInt(e.Key)) Then
