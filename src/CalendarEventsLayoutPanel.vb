@@ -71,15 +71,17 @@ Public Class CalendarEventsLayoutPanel
 
         Public Sub Add(NewItem As ICalendarEvent)
             Dim EventItem As New EventLayoutWrapper With {.EventData = NewItem}
-            ' And binds tighter than Or, so this reads as (new starts before the item and ends
-            ' after it starts) or (new starts inside the item), with every operand evaluated.
-            ' Comparisons are strict, so an item with the same start, or one ending exactly
-            ' when the new event starts, is not counted. Example: items 09:00–10:00 and
-            ' 09:30–10:30 with a new event at 09:45 give 2.
-            Dim OverlappingCount As Integer = Events.Where(Function(_Item As EventLayoutWrapper) EventItem.StartTime < _Item.StartTime And EventItem.EndTime > _Item.StartTime Or EventItem.StartTime > _Item.StartTime And EventItem.StartTime < _Item.EndTime).Count
-            ' The column is the number of overlapping earlier items, not the lowest free
-            ' column.
-            EventItem.Column = OverlappingCount
+            ' An item overlaps when the new event starts before it ends and ends after it starts,
+            ' so an item with the same start counts, and one ending exactly when the new event
+            ' starts does not.
+            Dim OverlappingColumns = Events.Where(Function(_Item As EventLayoutWrapper) EventItem.StartTime < _Item.EndTime AndAlso EventItem.EndTime > _Item.StartTime).Select(Function(_Item) _Item.Column).ToList
+            ' The column is the lowest one that no overlapping item holds. Example: items
+            ' 09:00–10:00 in column 0 and 09:30–10:30 in column 1 with a new event 10:15–11:00
+            ' give column 0.
+            EventItem.Column = 0
+            While OverlappingColumns.Contains(EventItem.Column)
+                EventItem.Column += 1
+            End While
             Events.Add(EventItem)
         End Sub
 
