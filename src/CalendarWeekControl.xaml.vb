@@ -260,15 +260,16 @@ Public Class CalendarWeekControl
     ''' <summary>
     ''' Searches DisplayDate and the six days before it. Any seven consecutive days contain every
     ''' weekday, so a match is always found. Example: DisplayDate a Wednesday, FirstDayOfWeek Monday
-    ''' gives index -2, the Monday two days earlier. The time of day is kept.
+    ''' gives index -2, the Monday two days earlier. The time of day is dropped, so the result
+    ''' equals the dates of the days in DaysSource.
     ''' </summary>
     Public Function GetFirstDate() As DateTime
         For aIndex As Integer = 0 To -6 Step -1
             If DisplayDate.AddDays(aIndex).DayOfWeek = FirstDayOfWeek Then
                 Try
-                    Return DisplayDate.AddDays(aIndex)
+                    Return DisplayDate.AddDays(aIndex).Date
                 Catch
-                    Return DisplayDate
+                    Return DisplayDate.Date
                 End Try
             End If
         Next
