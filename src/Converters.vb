@@ -512,7 +512,7 @@ Implements IMultiValueConverter
         If values.Count < 2 Then Return False
         ' The DataGrid new-row placeholder is recognised only by its ToString text. Both known
         ' spellings are excluded so the blank entry row never offers removal.
-        Return CBool(values(1)) AndAlso values(0) IsNot Nothing AndAlso values(0).ToString <> "{DataGrid.NewItemPlaceholder}" AndAlso values(0).ToString <> "NewItemPlaceholder"
+        Return CBool(values(1)) AndAlso values(0) IsNot Nothing AndAlso values(0).ToString <> "{DataGrid.NewItemPlaceholder}" AndAlso values(0).ToString <> "{NewItemPlaceholder}"
     End Function
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
         Return Nothing
