@@ -104,12 +104,12 @@ Public Class UniformConstrainingStackPanel
         Select Case Me.Orientation
             Case Controls.Orientation.Horizontal
                 arrangeSize.Height = finalSize.Height
-                ' A width of 900 with 3 children gives 300-wide slots; the divisor is
-                ' VisualChildrenCount.
-                arrangeSize.Width = finalSize.Width / Me.VisualChildrenCount
+                ' A width of 900 with 3 visible children gives 300-wide slots; hidden and
+                ' collapsed children get no slot.
+                arrangeSize.Width = finalSize.Width / Me.VisibleChildren.Count
             Case Controls.Orientation.Vertical
                 arrangeSize.Width = finalSize.Width
-                arrangeSize.Height = finalSize.Height / Me.VisualChildrenCount
+                arrangeSize.Height = finalSize.Height / Me.VisibleChildren.Count
         End Select
 
         ' apply the Container constraint to each child element
