@@ -57,6 +57,15 @@ Namespace Tormevo.Framework
             AddSource(container.SourceCollection)
         End Sub
 
+        ''' <summary>Drops every container and its items, and follows none of them any more.</summary>
+        Public Sub ClearContainers()
+            For Each c In m_Containers
+                RemoveHandler c.SourceCollectionChanged, AddressOf OnContainerChanged
+            Next
+            m_Containers.Clear()
+            RemoveSources()
+        End Sub
+
         Private Sub OnContainerChanged(sender As Object, e As EventArgs)
             RemoveSources()
             For Each c In m_Containers

@@ -431,10 +431,11 @@ Public Class DayControl
   End Sub
 
   ''' <summary>
-  ''' Only the row list is emptied. Containers already added to SelectedAvailableEvents are kept.
+  ''' The row list is emptied, and the rows' containers leave SelectedAvailableEvents with them.
   ''' </summary>
   Public Sub Clear()
     AppointmentDataList.Clear()
+    SelectedAvailableEvents.ClearContainers()
   End Sub
 
   Public Property AppointmentDataList As IList(Of AppointmentData)
