@@ -89,9 +89,9 @@ Public Class UniformConstrainingStackPanel
     Protected Overrides Function ArrangeOverride(ByVal finalSize As Size) As Size
         MyBase.ArrangeOverride(finalSize)
 
-        ' Before Loaded, or with no children, nothing is arranged. Returning here also keeps the
-        ' divisions below from dividing by zero.
-        If Not (IsLoaded) Or Me.VisualChildrenCount = 0 Then
+        ' Before Loaded, or with no visible children, nothing is arranged. Returning here also
+        ' keeps the divisions below from dividing by zero.
+        If Not (IsLoaded) Or Me.VisibleChildren.Count = 0 Then
             Return finalSize
         End If
 
