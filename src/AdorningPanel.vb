@@ -497,12 +497,18 @@ Public Class AdorningPanel
     Private Sub OnLoaded(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Loaded
 
         'Monitor 
+        ' Loaded can come more than once, so handlers on the element and the page are taken off
+        ' first, and Dispose removes the only copy.
+        AdorningElement.RemoveHandler(UIElement.MouseLeaveEvent, New RoutedEventHandler(AddressOf Handles_OnMouseLeave))
+        AdorningElement.RemoveHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
         AdorningElement.AddHandler(UIElement.MouseLeaveEvent, New RoutedEventHandler(AddressOf Handles_OnMouseLeave))
         AdorningElement.AddHandler(UIElement.LostKeyboardFocusEvent, New RoutedEventHandler(AddressOf Handles_OnLostFocus))
         ' The LayoutUpdated subscription is made weak so the page does not keep this panel
         ' alive through it.
         AddHandler ShellPage.CurrentPage.LayoutUpdated, New EventHandler(AddressOf AdorningElement_LayoutUpdated).MakeWeak(Sub(hndlr) RemoveHandler ShellPage.CurrentPage.LayoutUpdated, hndlr)
 
+        RemoveHandler ShellPage.CurrentPage.PreviewMouseWheel, AddressOf Page_PreviewMouseWheel
+        RemoveHandler ShellPage.CurrentPage.PreviewMouseDown, AddressOf Page_PreviewMouseDown
         AddHandler ShellPage.CurrentPage.PreviewMouseWheel, AddressOf Page_PreviewMouseWheel
         AddHandler ShellPage.CurrentPage.PreviewMouseDown, AddressOf Page_PreviewMouseDown
 
@@ -664,9 +670,9 @@ Public Class AdorningPanel
             Case AdornedHorizontalAlignments.Left
                 returnValue = Math.Max(Math.Min((Me.ShellWidth - Me.Content.DesiredSize.Width / 2) / 2, Me.GetAdorningElementPosition.X), 0)
             Case AdornedHorizontalAlignments.Right
-                returnValue = Math.Max(Math.Min((Me.ShellWidth - Me.Content.DesiredSize.Width) / 2, Me.GetAdorningElementPosition.X + Math.Max(Me.AdorningElement.ActualHeight, 0.0001) / 2 - Me.Content.DesiredSize.Width / 2), 0)
+                returnValue = Math.Max(Math.Min((Me.ShellWidth - Me.Content.DesiredSize.Width) / 2, Me.GetAdorningElementPosition.X + Math.Max(Me.AdorningElement.ActualWidth, 0.0001) / 2 - Me.Content.DesiredSize.Width / 2), 0)
             Case AdornedHorizontalAlignments.RightDocked
-                returnValue = Math.Max(Math.Min((Me.ShellWidth - Me.Content.DesiredSize.Width) / 2, Me.GetAdorningElementPosition.X + Math.Max(Me.AdorningElement.ActualHeight, 0.0001) / 2), 0)
+                returnValue = Math.Max(Math.Min((Me.ShellWidth - Me.Content.DesiredSize.Width) / 2, Me.GetAdorningElementPosition.X + Math.Max(Me.AdorningElement.ActualWidth, 0.0001) / 2), 0)
         End Select
 
         'Add Offset
