@@ -258,9 +258,9 @@ Public Class OrientationGrid
     Public Shared Sub OnLayoutSpanChanged(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         If CType(sender.GetValue(GridOrientationProperty), System.Windows.Controls.Orientation) = Controls.Orientation.Vertical Then
             ' Grid spans must be at least 1, so 0 or a negative layout span becomes 1.
-            sender.SetValue(Controls.Grid.RowSpanProperty, Math.Max(CInt(e.NewValue), 1))
-        Else
             sender.SetValue(Controls.Grid.ColumnSpanProperty, Math.Max(CInt(e.NewValue), 1))
+        Else
+            sender.SetValue(Controls.Grid.RowSpanProperty, Math.Max(CInt(e.NewValue), 1))
         End If
     End Sub
     Public Shared Function GetLayoutSpan(ByVal element As DependencyObject) As Integer
@@ -271,9 +271,9 @@ Public Class OrientationGrid
     End Sub
     Public Shared Sub OnFillSpanChanged(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         If CType(sender.GetValue(GridOrientationProperty), System.Windows.Controls.Orientation) = Controls.Orientation.Vertical Then
-            sender.SetValue(Controls.Grid.ColumnSpanProperty, e.NewValue)
-        Else
             sender.SetValue(Controls.Grid.RowSpanProperty, e.NewValue)
+        Else
+            sender.SetValue(Controls.Grid.ColumnSpanProperty, e.NewValue)
         End If
     End Sub
     Public Shared Function GetFillSpan(ByVal element As DependencyObject) As Integer
@@ -287,13 +287,13 @@ Public Class OrientationGrid
         If CType(e.NewValue, System.Windows.Controls.Orientation) = Controls.Orientation.Vertical Then
             sender.SetValue(Controls.Grid.ColumnProperty, sender.GetValue(OrientationGrid.LayoutIndexProperty))
             sender.SetValue(Controls.Grid.RowProperty, sender.GetValue(OrientationGrid.FillIndexProperty))
-            sender.SetValue(Controls.Grid.RowSpanProperty, sender.GetValue(OrientationGrid.LayoutSpanProperty))
-            sender.SetValue(Controls.Grid.ColumnSpanProperty, sender.GetValue(OrientationGrid.FillSpanProperty))
+            sender.SetValue(Controls.Grid.ColumnSpanProperty, sender.GetValue(OrientationGrid.LayoutSpanProperty))
+            sender.SetValue(Controls.Grid.RowSpanProperty, sender.GetValue(OrientationGrid.FillSpanProperty))
         Else
             sender.SetValue(Controls.Grid.RowProperty, sender.GetValue(OrientationGrid.LayoutIndexProperty))
             sender.SetValue(Controls.Grid.ColumnProperty, sender.GetValue(OrientationGrid.FillIndexProperty))
-            sender.SetValue(Controls.Grid.ColumnSpanProperty, sender.GetValue(OrientationGrid.LayoutSpanProperty))
-            sender.SetValue(Controls.Grid.RowSpanProperty, sender.GetValue(OrientationGrid.FillSpanProperty))
+            sender.SetValue(Controls.Grid.RowSpanProperty, sender.GetValue(OrientationGrid.LayoutSpanProperty))
+            sender.SetValue(Controls.Grid.ColumnSpanProperty, sender.GetValue(OrientationGrid.FillSpanProperty))
         End If
     End Sub
     Public Shared Function GetGridOrientation(ByVal element As DependencyObject) As System.Windows.Controls.Orientation
@@ -310,13 +310,13 @@ Public Class OrientationGrid
         Sender.Direction = OrientationDirections.Layout
         If Me.Orientation = Controls.Orientation.Vertical Then
             Dim tmpCD As New ColumnDefinition
-            Me.ColumnDefinitions.Add(tmpCD)
+            Me.ColumnDefinitions.Insert(Me.LayoutDefinitions.IndexOf(Sender), tmpCD)
             ' OneWay binding to ActualLength means later Length or Collapsed changes resize this
             ' column without rebuilding the grid.
             UIExtentionMethods.AddBindingDP(Of ColumnDefinition, OrientationDefinition)(tmpCD, Sender, OrientationDefinition.ActualLengthProperty, ColumnDefinition.WidthProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
         Else
             Dim tmpRD As New RowDefinition
-            Me.RowDefinitions.Add(tmpRD)
+            Me.RowDefinitions.Insert(Me.LayoutDefinitions.IndexOf(Sender), tmpRD)
             UIExtentionMethods.AddBindingDP(Of RowDefinition, OrientationDefinition)(tmpRD, Sender, OrientationDefinition.ActualLengthProperty, RowDefinition.HeightProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
         End If
     End Sub
@@ -339,11 +339,11 @@ Public Class OrientationGrid
         Sender.Direction = OrientationDirections.Fill
         If Me.Orientation = Controls.Orientation.Vertical Then
             Dim tmpRD As New RowDefinition
-            Me.RowDefinitions.Add(tmpRD)
+            Me.RowDefinitions.Insert(Me.FillDefinitions.IndexOf(Sender), tmpRD)
             UIExtentionMethods.AddBindingDP(Of RowDefinition, OrientationDefinition)(tmpRD, Sender, OrientationDefinition.ActualLengthProperty, RowDefinition.HeightProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
         Else
             Dim tmpCD As New ColumnDefinition
-            Me.ColumnDefinitions.Add(tmpCD)
+            Me.ColumnDefinitions.Insert(Me.FillDefinitions.IndexOf(Sender), tmpCD)
             UIExtentionMethods.AddBindingDP(Of ColumnDefinition, OrientationDefinition)(tmpCD, Sender, OrientationDefinition.ActualLengthProperty, ColumnDefinition.WidthProperty, UpdateSourceTrigger.Default, Nothing, Nothing, BindingMode.OneWay, Nothing)
         End If
     End Sub
@@ -444,13 +444,13 @@ Public Class OrientationGrid
         If Me.Orientation = Controls.Orientation.Vertical Then
             VisualAdded.SetValue(Controls.Grid.ColumnProperty, VisualAdded.GetValue(OrientationGrid.LayoutIndexProperty))
             VisualAdded.SetValue(Controls.Grid.RowProperty, VisualAdded.GetValue(OrientationGrid.FillIndexProperty))
-            VisualAdded.SetValue(Controls.Grid.RowSpanProperty, VisualAdded.GetValue(OrientationGrid.LayoutSpanProperty))
-            VisualAdded.SetValue(Controls.Grid.ColumnSpanProperty, VisualAdded.GetValue(OrientationGrid.FillSpanProperty))
+            VisualAdded.SetValue(Controls.Grid.ColumnSpanProperty, VisualAdded.GetValue(OrientationGrid.LayoutSpanProperty))
+            VisualAdded.SetValue(Controls.Grid.RowSpanProperty, VisualAdded.GetValue(OrientationGrid.FillSpanProperty))
         Else
             VisualAdded.SetValue(Controls.Grid.RowProperty, VisualAdded.GetValue(OrientationGrid.LayoutIndexProperty))
             VisualAdded.SetValue(Controls.Grid.ColumnProperty, VisualAdded.GetValue(OrientationGrid.FillIndexProperty))
-            VisualAdded.SetValue(Controls.Grid.ColumnSpanProperty, VisualAdded.GetValue(OrientationGrid.LayoutSpanProperty))
-            VisualAdded.SetValue(Controls.Grid.RowSpanProperty, VisualAdded.GetValue(OrientationGrid.FillSpanProperty))
+            VisualAdded.SetValue(Controls.Grid.RowSpanProperty, VisualAdded.GetValue(OrientationGrid.LayoutSpanProperty))
+            VisualAdded.SetValue(Controls.Grid.ColumnSpanProperty, VisualAdded.GetValue(OrientationGrid.FillSpanProperty))
         End If
     End Sub
     Public Overridable Sub VisualChildRemoved(ByVal VisualRemoved As DependencyObject)
