@@ -102,6 +102,15 @@ Public Class FocusHelper
     DependencyProperty.RegisterAttached("IsEnhancedFocusScope",
                                         GetType(Boolean), GetType(FocusHelper),
                                         New UIPropertyMetadata(False, AddressOf OnIsEnhancedFocusScopeChanged))
+
+    ''' <summary>
+    ''' Bound to a ContentPresenter's own Content while the presenter passes the enhanced focus scope
+    ''' on, so content that arrives later gets the flag as well.
+    ''' </summary>
+    Private Shared ReadOnly EnhancedFocusScopeContentProperty As DependencyProperty =
+    DependencyProperty.RegisterAttached("EnhancedFocusScopeContent",
+                                        GetType(Object), GetType(FocusHelper),
+                                        New UIPropertyMetadata(Nothing, AddressOf OnContentPresenterContentChanged))
     ''' <summary>
     ''' Inherits passes this value down to every descendant, so each FrameworkElement inside a scope
     ''' gets its own GotKeyboardFocus handler through OnIsInEnhancedFocusScopeChanged.
@@ -431,9 +440,9 @@ Public Class FocusHelper
     Public Shared Sub OnDefaultAccessKeyPressed(ByVal sender As Object, ByVal e As AccessKeyPressedEventArgs)
         If Keyboard.IsKeyDown(Key.Return) AndAlso Not Keyboard.IsKeyDown(Key.Tab) AndAlso Not Keyboard.IsKeyDown(Key.LeftShift) AndAlso Not Keyboard.IsKeyDown(Key.RightShift) Then
             ' Pressing Enter again less than one second after the last command run is ignored.
-            ' Example: last run at 36000.5 seconds into the day and now 36001.2, so 36001.2 - 1 =
-            ' 36000.2 is below 36000.5 and the handler returns.
-            If Now.TimeOfDay.TotalSeconds - 1 < LastDefaultCommandExecuteTime.TimeOfDay.TotalSeconds Then Return
+            ' Example: last run at 23:59:59.5 and now 00:00:00.2 the next day, 0.7 seconds later,
+            ' so the handler returns.
+            If (Now - LastDefaultCommandExecuteTime).TotalSeconds < 1 Then Return
 
             Dim element As DependencyObject = TryCast(sender, DependencyObject)
             If element Is Nothing Then Return
@@ -505,7 +514,7 @@ Public Class FocusHelper
 
         ' Trim extra spaces in textbox and set the textbox text to the trimmed text.
         If e.Key = Key.Space Then
-            txtb.Text = txtb.Text.Trim()
+            TrimExtraSpaces(txtb)
         End If
     End Sub
     Public Shared Sub OnTrimSpacesInTextboxKeyUp(ByVal sender As Object, ByVal e As KeyEventArgs)
@@ -517,11 +526,21 @@ Public Class FocusHelper
 
         ' Trim extra spaces in textbox and set the textbox text to the trimmed text.
         If e.Key = Key.Space Then
-            ' The whole text is trimmed on each Space key-up, including leading spaces. Example:
-            ' after typing "John " the text becomes "John", so a trailing space never stays in the
-            ' box.
-            txtb.Text = txtb.Text.Trim()
+            TrimExtraSpaces(txtb)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Trims the text, leading spaces and all, but keeps one trailing space to part the next word. Example: "  John  " becomes "John ", and "John Smith" can be typed. The
+    ''' caret keeps its distance from the end of the text.
+    ''' </summary>
+    Private Shared Sub TrimExtraSpaces(ByVal txtb As TextBox)
+        Dim caretFromEnd As Integer = txtb.Text.Length - txtb.CaretIndex
+        Dim trimmed As String = txtb.Text.Trim()
+        If trimmed.Length > 0 AndAlso txtb.Text.EndsWith(" ") Then trimmed &= " "
+        If trimmed = txtb.Text Then Return
+        txtb.Text = trimmed
+        txtb.CaretIndex = Math.Max(trimmed.Length - caretFromEnd, 0)
     End Sub
 
     Public Shared Function GetTrimSpacesInTextbox(ByVal element As DependencyObject) As Boolean
@@ -575,7 +594,7 @@ Public Class FocusHelper
             Return
         End If
         If CBool(_txtBox.GetValue(TrimSpacesInTextboxProperty)) Then
-            _txtBox.Text = _txtBox.Text.Trim()
+            TrimExtraSpaces(_txtBox)
         End If
         ' A length at or above MaxLength counts as full. Focus moves only if this box still holds
         ' keyboard focus.
@@ -807,7 +826,7 @@ Public Class FocusHelper
             If CBool(e.NewValue) Then
                 If TypeOf element Is ContentPresenter Then
                     Dim presenter As ContentPresenter = DirectCast(element, ContentPresenter)
-                    AddHandler presenter.SourceUpdated, New EventHandler(Of DataTransferEventArgs)(AddressOf OnContentPresenterSourceUpdated)
+                    BindingOperations.SetBinding(presenter, EnhancedFocusScopeContentProperty, New Binding("Content") With {.Source = presenter})
                     If d IsNot Nothing Then
                         Dim targetElement As UIElement = TryCast(presenter.Content, UIElement)
                         If targetElement IsNot Nothing Then
@@ -842,7 +861,7 @@ Public Class FocusHelper
 
             If TypeOf element Is ContentPresenter Then
                 Dim presenter As ContentPresenter = DirectCast(element, ContentPresenter)
-                RemoveHandler presenter.SourceUpdated, AddressOf OnContentPresenterSourceUpdated
+                BindingOperations.ClearBinding(presenter, EnhancedFocusScopeContentProperty)
                 If d IsNot Nothing Then
                     Dim targetElement As UIElement = TryCast(presenter.Content, UIElement)
                     If targetElement IsNot Nothing Then
@@ -884,7 +903,7 @@ Public Class FocusHelper
         End If
     End Sub
 
-    Private Shared Sub OnContentPresenterSourceUpdated(source As Object, e As DataTransferEventArgs)
+    Private Shared Sub OnContentPresenterContentChanged(source As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim sourcePresenter As ContentPresenter = TryCast(source, ContentPresenter)
         Dim targetElement As UIElement = TryCast(sourcePresenter.Content, UIElement)
         If targetElement IsNot Nothing Then
@@ -1032,7 +1051,9 @@ Public Class FocusHelper
 
         ' The container of the selected item gets focus only while the list is visible.
         If (listBox.SelectedItem IsNot Nothing) AndAlso listBox.IsVisible Then
-            CType(listBox.ItemContainerGenerator.ContainerFromIndex(listBox.SelectedIndex), ListBoxItem).Focus()
+            ' An item whose container is not generated, such as one virtualized out of view, gets no
+            ' focus.
+            TryCast(listBox.ItemContainerGenerator.ContainerFromIndex(listBox.SelectedIndex), ListBoxItem)?.Focus()
         End If
     End Sub
 #End Region
