@@ -239,8 +239,8 @@ Public NotInheritable Class KeyBindingHelper
         Next
 
         ' Runs whenever the held-key text changes while the bound key and all of its modifiers are
-        ' down.
-        keyBinding.Command.Execute(keyBinding.CommandParameter)
+        ' down, and only if the command can execute.
+        If keyBinding.Command.CanExecute(keyBinding.CommandParameter) Then keyBinding.Command.Execute(keyBinding.CommandParameter)
 
 
     End Sub
@@ -326,7 +326,8 @@ Public NotInheritable Class KeyBindingHelper
 
         ' Only when Add reports a change: hints are reset, the wait restarts if only modifiers are
         ' held, and the held-key text is published.
-        If m_KeysDown.Add(e.Key) Then
+        ' With Alt held the key arrives as Key.System, and the real key is in SystemKey.
+        If m_KeysDown.Add(If(e.Key = Key.System, e.SystemKey, e.Key)) Then
             IsHotkeysDisplayed = False
             m_KeyTimer.Stop()
             ' Pressing a non-modifier stops the wait, so hints appear only after modifiers alone
@@ -407,7 +408,7 @@ Public NotInheritable Class KeyBindingHelper
         If _CurrentPage Is Nothing Then
             Return
         End If
-        m_KeysDown.Remove(e.Key)
+        m_KeysDown.Remove(If(e.Key = Key.System, e.SystemKey, e.Key))
         ' If only modifiers remain after a release, the 2-second wait starts again.
         If m_KeysDown.IsModifierOnlyList() Then
             m_KeyTimer.Start()
@@ -502,6 +503,7 @@ Public NotInheritable Class KeyBindingHelper
         End If
 
         Dim topMostViewBase As ViewBase = _CurrentPage.GetVisualChild(Of ViewBase)()
+        If topMostViewBase Is Nothing Then Return False
         Dim topMostGrid As Grid = DirectCast(topMostViewBase.Template.FindName("Part_ViewBaseTopMostGrid", topMostViewBase), Grid)
 
         Dim _ValidationErrorSummary As ValidationErrorSummary = topMostGrid.GetNamedChild(Of ValidationErrorSummary)("Part_ViewBaseValidationErrorSummary")
