@@ -12,10 +12,13 @@ Public Class ForeignKeyToValueFromDataSetConverter
 		' Values[1] = Integer value for the specific row's "ForeignKeyValue".  This is the value we need to replace by looking up the primary table (FoodType, Protein, etc.)
 		' parameter = data field name
 
-		If values.Count <= 1 OrElse values(1) Is Nothing OrElse values(0).Equals(DependencyProperty.UnsetValue) OrElse values(1).Equals(DependencyProperty.UnsetValue) Then
-			' An unset or Nothing key is handed back unchanged instead of being looked up.
+		If values.Count <= 1 OrElse values(1) Is Nothing OrElse values(0) Is Nothing OrElse values(0).Equals(DependencyProperty.UnsetValue) OrElse values(1).Equals(DependencyProperty.UnsetValue) Then
+			' An unset or Nothing key, or a data set not there yet, hands the key back unchanged
+			' instead of looking it up.
 			Return values(1)
 		End If
+		' A database null key has nothing to look up and shows as empty.
+		If IsDBNull(values(1)) Then Return String.Empty
 		Dim foreignKeyValue = System.Convert.ToInt32(values(1))
 		Dim parameterAsString = parameter.ToString
 		' Only fields ending in "ID" are looked up; other fields, a missing table or an unmatched
