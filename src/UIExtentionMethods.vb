@@ -344,6 +344,8 @@ Module UIExtentionMethods
                     Exit While
                 Else
                     ControlIndex += 1
+                    ' Not the one asked for, so a search that runs out returns Nothing.
+                    child = Nothing
                 End If
             Else
                 Dim numVisuals As Integer = VisualTreeHelper.GetChildrenCount(v)
@@ -1156,8 +1158,10 @@ Module UIExtentionMethods
             Dim columnIndex As Integer = SelectedDataGrid.Columns.IndexOf(CellInfo.Column)
 
             If columnIndex > -1 Then
-                ' The row must already have its template applied, or no presenter is found.
+                ' The row must already have its template applied, or no presenter is found and
+                ' the result is Nothing.
                 Dim presenter = GetVisualChild(Of DataGridCellsPresenter)(selectedRow)
+                If presenter Is Nothing Then Return Nothing
                 ' Cells are generated in Columns order, so the Columns index applies here. A cell
                 ' that has not been generated gives Nothing.
                 Dim c As DependencyObject = presenter.ItemContainerGenerator.ContainerFromIndex(columnIndex)
@@ -1308,17 +1312,17 @@ Module UIExtentionMethods
 
     Public Function CreateNewGeneric(Of S As Class, T As Type)(ByVal TypeSignature As S, ByVal Type As Type) As Object
         Return Activator.CreateInstance(
-               GetType(S()).MakeGenericType(New System.Type() {Type}))
+               GetType(S).GetGenericTypeDefinition().MakeGenericType(New System.Type() {Type}))
     End Function
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type)(ByVal TypeSignature As S,
                                                                           ByVal Type As Type, Type1 As T1) As Object
         Return Activator.CreateInstance(
-               GetType(S(,)).MakeGenericType(New System.Type() {Type, Type1}))
+               GetType(S).GetGenericTypeDefinition().MakeGenericType(New System.Type() {Type, Type1}))
     End Function
     Public Function CreateNewGeneric(Of S As Class, T As Type, T1 As Type, _
                                                         T2 As Type)(ByVal TypeSignature As S,
                                                                           ByVal Type As Type, Type1 As T1, Type2 As T2) As Object
         Return Activator.CreateInstance(
-               GetType(S(,,)).MakeGenericType(New System.Type() {Type, Type1, Type2}))
+               GetType(S).GetGenericTypeDefinition().MakeGenericType(New System.Type() {Type, Type1, Type2}))
     End Function
 End Module
