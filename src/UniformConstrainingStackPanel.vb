@@ -12,6 +12,12 @@ Imports System.Windows.Media.Animation
 ''' </summary>
 Public Class UniformConstrainingStackPanel
     Inherits Panel
+
+    Public Sub New()
+        ' Arrange returns early until the panel is loaded, and Loaded comes after the first layout
+        ' pass, so the children are arranged once it is loaded.
+        AddHandler Loaded, Sub() InvalidateArrange()
+    End Sub
 #Region " Dependency Properties "
     ''' <summary>
     ''' Only AffectsArrange: measuring does not depend on orientation, so a change re-runs arrange
