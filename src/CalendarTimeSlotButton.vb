@@ -19,5 +19,15 @@ Public Class CalendarTimeSlotButton
 
   End Sub
 
+  ''' <summary>
+  ''' A new interval moves the end as well, so the end keeps following the start.
+  ''' </summary>
+  Public Overrides Sub OnLogicalIntervalChanged(ByVal Value As TimeSpan)
+
+    MyBase.OnLogicalIntervalChanged(Value)
+    EndTime = StartTime.AddMinutes(Value.TotalMinutes)
+
+  End Sub
+
 
 End Class
