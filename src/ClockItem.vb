@@ -158,8 +158,8 @@ Public Class ClockItem
     End Sub
 
     ''' <summary>
-    ''' Within a state group the last call wins. When an item is selected but not hovered, this only
-    ''' applies Normal, with no Selected or Focused call.
+    ''' Within a state group the last call wins. A selected item applies Selected, and Focused while
+    ''' it has focus, whether or not it is hovered.
     ''' </summary>
     Private Sub GoToState(ByVal useTransitions As Boolean)
         If Not IsMouseOver Then
@@ -173,7 +173,7 @@ Public Class ClockItem
         If IsMouseOver Then
             VisualStateManager.GoToState(Me, "MouseOver", useTransitions)
         End If
-        If IsSelected AndAlso IsMouseOver Then
+        If IsSelected Then
             VisualStateManager.GoToState(Me, "Selected", useTransitions)
             If IsFocused Then
                 VisualStateManager.GoToState(Me, "Focused", useTransitions)
