@@ -524,7 +524,7 @@ Public Class StringToNullableDecimalConverter
 
 	Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
 		' The text uses the binding's culture, so the decimal separator follows that culture.
-		Dim nullableDecimal As Decimal? = CDec(value)
+		Dim nullableDecimal As Decimal? = If(value Is Nothing, New Decimal?(), CDec(value))
 		If nullableDecimal.HasValue Then
 			Return nullableDecimal.Value.ToString(culture)
 		End If
